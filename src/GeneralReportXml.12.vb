@@ -16,7 +16,7 @@ Partial Public Class GeneralReportXml
     ''' CalnoRixConstant.MinDate. Any exception is rethrown to the caller, and the open connection
     ''' is closed in Finally.
     ''' </summary>
-    Public Shared Sub WriteUpdateXML(ByVal objTradeNetMessages As TradeNetMessages,
+    Public Overloads Shared Sub WriteUpdateXML(ByVal objTradeNetMessages As TradeNetMessages,
                                      ByVal strCompanyCRNumber As String,
                                      ByVal strUserID As String,
                                      ByVal strSelectedMessageType As String,
