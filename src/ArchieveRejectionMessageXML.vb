@@ -34,12 +34,12 @@ Public Class ArchieveRejectionMessageXML
 
         ' A date equal to MinDate() or to the bare midnight literal counts as unset, and its
         ' element is left out. A set date is written as 14 digits with no separators.
-        If DateTime.Compare(objRejectionMessage.TradeNetMessage.DateReceived, CLord.Utilities.CLordConstant.MinDate()) = 0 Or DateTime.Compare(objRejectionMessage.TradeNetMessage.DateReceived, #12:00:00 AM#) = 0 Then
+        If DateTime.Compare(objRejectionMessage.TradeNetMessage.DateReceived, CalnoRix.Utilities.CalnoRixConstant.MinDate()) = 0 Or DateTime.Compare(objRejectionMessage.TradeNetMessage.DateReceived, #12:00:00 AM#) = 0 Then
         Else
             strXML.Append("<cbc:DateReceived>" & Format(objRejectionMessage.TradeNetMessage.DateReceived, "yyyyMMddhhmmss") & "</cbc:DateReceived>")
         End If
 
-        If DateTime.Compare(objRejectionMessage.TradeNetMessage.DateSubmitted, CLord.Utilities.CLordConstant.MinDate()) = 0 Or DateTime.Compare(objRejectionMessage.TradeNetMessage.DateSubmitted, #12:00:00 AM#) = 0 Then
+        If DateTime.Compare(objRejectionMessage.TradeNetMessage.DateSubmitted, CalnoRix.Utilities.CalnoRixConstant.MinDate()) = 0 Or DateTime.Compare(objRejectionMessage.TradeNetMessage.DateSubmitted, #12:00:00 AM#) = 0 Then
         Else
             strXML.Append("<cbc:DateSubmitted>" & Format(objRejectionMessage.TradeNetMessage.DateSubmitted, "yyyyMMddhhmmss") & "</cbc:DateSubmitted>")
         End If

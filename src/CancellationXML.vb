@@ -128,8 +128,8 @@ Public Class CancellationXML
         Dim strUpdateCode1 As String
         ' The directory and the file name are joined with no separator, so getXMLDirectory must
         ' return a path ending in one. strUpdateCode1 holds this file path, not a code.
-        strUpdateCode1 = CLord.Utilities.CLordRegReader.getXMLDirectory() & "UpdateIndicator.xml"
-        strFilename = CLord.Utilities.CLordRegReader.getXMLDirectory() & "ReasonForCancellation.xml"
+        strUpdateCode1 = CalnoRix.Utilities.CalnoRixRegReader.getXMLDirectory() & "UpdateIndicator.xml"
+        strFilename = CalnoRix.Utilities.CalnoRixRegReader.getXMLDirectory() & "ReasonForCancellation.xml"
         strXML.Append("<cac:Cancellation>")
         strXML.Append("<cbc:UpdateConditionCode>" & EscapeXmlText(strUpdatecode) & "</cbc:UpdateConditionCode>")
         ' Each code is written beside the text looked up for it: the update code in the

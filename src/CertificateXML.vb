@@ -1,7 +1,7 @@
 Imports TradEPermit.UC
 Imports System.Data.SqlClient
 Imports System.Text
-Imports CLord.Utilities
+Imports CalnoRix.Utilities
 
 Public Class CertificateXML
     ''' <summary>
@@ -133,7 +133,7 @@ Public Class CertificateXML
         Dim Output As New StringBuilder
         Dim i As Integer
         i = 0
-        Dim objUtil As New CLordData
+        Dim objUtil As New CalnoRixData
         Dim strDesc As String
         Output.Append("<Certificate>")
         Dim strEnter As String = objCertificate.ApplicationProductType.Replace("&", "&amp;")
@@ -162,7 +162,7 @@ Public Class CertificateXML
                     strEnter = strEnter.Replace("<", "&lt;")
                     strEnter = strEnter.Replace(">", "&gt;")
                     Output.Append("<cbc:CertificateType>" & strEnter & "</cbc:CertificateType>")
-                    strDesc = objUtil.GetDescription(strEnter, CLordRegReader.getXMLDirectory() & "COOCertificateType.xml", Nothing, 1)
+                    strDesc = objUtil.GetDescription(strEnter, CalnoRixRegReader.getXMLDirectory() & "COOCertificateType.xml", Nothing, 1)
                     ' Keeps the text after the first "|", trimmed, e.g. "X | Some text" gives
                     ' "Some text". With no "|", IndexOf returns -1 and the whole string is kept.
                     strDesc = Trim(strDesc.Substring(strDesc.IndexOf("|") + 1))

@@ -2,7 +2,7 @@ Imports TradEPermit.UC
 Imports System.Data.SqlClient
 Imports System.Xml
 Imports System.IO
-Imports CLord.Utilities
+Imports CalnoRix.Utilities
 Imports System.Text
 
 
@@ -48,7 +48,7 @@ Partial Public Class GeneralReportXml
 
         sbSqlCommandString = New System.Text.StringBuilder
 
-        strConnStr = CLord.Utilities.CLordRegReader.getConnString("SQLEXPRESS", "")
+        strConnStr = CalnoRix.Utilities.CalnoRixRegReader.getConnString("SQLEXPRESS", "")
         objSqlConnection = New SqlConnection(strConnStr)
         objSqlCommand = New SqlCommand
 
@@ -67,14 +67,14 @@ Partial Public Class GeneralReportXml
             ' MinDate marks a date that was not given, and it produces an empty DateFrom
             ' element. Any other date is written day first with no zero padding, so 5 March
             ' 2010 becomes "5/3/2010".
-            If dteDateFrom = CLord.Utilities.CLordConstant.MinDate Then
+            If dteDateFrom = CalnoRix.Utilities.CalnoRixConstant.MinDate Then
                 strDateFrom = ""
             Else
                 strDateFrom = dteDateFrom.Day.ToString & "/" & dteDateFrom.Month.ToString & "/" & dteDateFrom.Year.ToString
             End If
 
             strDateTo = ""
-            If dteDateTo = CLord.Utilities.CLordConstant.MinDate Then
+            If dteDateTo = CalnoRix.Utilities.CalnoRixConstant.MinDate Then
                 strDateTo = ""
             Else
                 strDateTo = dteDateTo.Day.ToString & "/" & dteDateTo.Month.ToString & "/" & dteDateTo.Year.ToString
@@ -285,7 +285,7 @@ Partial Public Class GeneralReportXml
             Dim strDBdir As String
             Dim strXmlFile As String
 
-            strDBdir = CLord.Utilities.CLordRegReader.getDatabaseDirectory
+            strDBdir = CalnoRix.Utilities.CalnoRixRegReader.getDatabaseDirectory
             ' The directory is joined to the file name with no separator added, so it must
             ' already end with one. Every run writes to this same fixed file name.
             strXmlFile = strDBdir & "GSTDutyReport.xml"
@@ -351,7 +351,7 @@ Partial Public Class GeneralReportXml
 
         sbSqlCommandString = New System.Text.StringBuilder
 
-        strConnStr = CLord.Utilities.CLordRegReader.getConnString("SQLEXPRESS", "")
+        strConnStr = CalnoRix.Utilities.CalnoRixRegReader.getConnString("SQLEXPRESS", "")
         objSqlConnection = New SqlConnection(strConnStr)
         objSqlCommand = New SqlCommand
 
@@ -367,14 +367,14 @@ Partial Public Class GeneralReportXml
             strDateFrom = ""
             ' MinDate means no date and gives an empty element. Other dates are written day
             ' first without padding, for example "5/3/2010".
-            If dteDateFrom = CLord.Utilities.CLordConstant.MinDate Then
+            If dteDateFrom = CalnoRix.Utilities.CalnoRixConstant.MinDate Then
                 strDateFrom = ""
             Else
                 strDateFrom = dteDateFrom.Day.ToString & "/" & dteDateFrom.Month.ToString & "/" & dteDateFrom.Year.ToString
             End If
 
             strDateTo = ""
-            If dteDateTo = CLord.Utilities.CLordConstant.MinDate Then
+            If dteDateTo = CalnoRix.Utilities.CalnoRixConstant.MinDate Then
                 strDateTo = ""
             Else
                 strDateTo = dteDateTo.Day.ToString & "/" & dteDateTo.Month.ToString & "/" & dteDateTo.Year.ToString
@@ -563,7 +563,7 @@ Partial Public Class GeneralReportXml
             Dim strDBdir As String
             Dim strXmlFile As String
 
-            strDBdir = CLord.Utilities.CLordRegReader.getDatabaseDirectory
+            strDBdir = CalnoRix.Utilities.CalnoRixRegReader.getDatabaseDirectory
             ' The directory must already end with a path separator, because the file name is
             ' joined to it directly.
             strXmlFile = strDBdir & "GSTDutyReport.xml"

@@ -4,7 +4,7 @@ Imports System.IO
 Imports System.Text
 Imports System.Xml
 Imports System.Windows.Forms
-Imports CLord.Utilities
+Imports CalnoRix.Utilities
 Imports TradEPermit
 
 ''' <summary>
@@ -28,7 +28,7 @@ Public Class HeaderXML
     Dim closeFlag As Boolean
     Dim strOutput As New StringBuilder
     Dim strTemp As String
-    Dim objClord As CLordData
+    Dim objClord As CalnoRixData
     Dim DeclarationType As String
     Dim strMessageType As String
     varCount = 0
@@ -318,40 +318,40 @@ Public Class HeaderXML
     ' message type, so "IPTPMT" selects the IPT case.
     DeclarationType = ""
     strMessageType = ""
-    objClord = New CLordData
+    objClord = New CalnoRixData
     ' The two lookups run once, before the loop, and are shared by every code. With an empty
     ' collection no CustomsProcedureCodeInformation element is written.
     If objHeaderCustomsProcedureCodes.Count > 0 Then
       Select Case Mid(objHeader.MessageType, 1, 3)
         Case "IPT"
           strMessageType = objClord.GetDocTypeRef(Mid(objHeader.MessageType, 1, 3),
-                 CLordRegReader.getXMLDirectory & "MessageType.xml", Nothing, 4)
+                 CalnoRixRegReader.getXMLDirectory & "MessageType.xml", Nothing, 4)
           DeclarationType = objClord.GetDocTypeRef(objHeader.DeclarationType,
-                CLordRegReader.getXMLDirectory & "IPTDeclarationType.xml", Nothing, 2)
+                CalnoRixRegReader.getXMLDirectory & "IPTDeclarationType.xml", Nothing, 2)
         Case "INP"
           strMessageType = objClord.GetDocTypeRef(Mid(objHeader.MessageType, 1, 3),
-                CLordRegReader.getXMLDirectory & "MessageType.xml", Nothing, 4)
+                CalnoRixRegReader.getXMLDirectory & "MessageType.xml", Nothing, 4)
           DeclarationType = objClord.GetDocTypeRef(objHeader.DeclarationType,
-                CLordRegReader.getXMLDirectory & "INPDeclarationType.xml", Nothing, 2)
+                CalnoRixRegReader.getXMLDirectory & "INPDeclarationType.xml", Nothing, 2)
         Case "TNP"
           strMessageType = objClord.GetDocTypeRef(Mid(objHeader.MessageType, 1, 3),
-                CLordRegReader.getXMLDirectory & "MessageType.xml", Nothing, 4)
+                CalnoRixRegReader.getXMLDirectory & "MessageType.xml", Nothing, 4)
           DeclarationType = objClord.GetDocTypeRef(objHeader.DeclarationType,
-                CLordRegReader.getXMLDirectory & "TNPDeclarationType.xml", Nothing, 2)
+                CalnoRixRegReader.getXMLDirectory & "TNPDeclarationType.xml", Nothing, 2)
         Case "OUT"
           ' With the certificate-of-origin indicator set, the message-type reference is read with
           ' 5 instead of 4 as the last argument. The declaration-type lookup is the same either
           ' way.
           If objHeader.WithCOIndicator Then
             strMessageType = objClord.GetDocTypeRef(Mid(objHeader.MessageType, 1, 3),
-                   CLordRegReader.getXMLDirectory & "MessageType.xml", Nothing, 5)
+                   CalnoRixRegReader.getXMLDirectory & "MessageType.xml", Nothing, 5)
 
           Else
             strMessageType = objClord.GetDocTypeRef(Mid(objHeader.MessageType, 1, 3),
-                   CLordRegReader.getXMLDirectory & "MessageType.xml", Nothing, 4)
+                   CalnoRixRegReader.getXMLDirectory & "MessageType.xml", Nothing, 4)
           End If
           DeclarationType = objClord.GetDocTypeRef(objHeader.DeclarationType,
-                CLordRegReader.getXMLDirectory & "OUTDeclarationType.xml", Nothing, 2)
+                CalnoRixRegReader.getXMLDirectory & "OUTDeclarationType.xml", Nothing, 2)
       End Select
 
 
@@ -1154,10 +1154,10 @@ Public Class HeaderXML
     strOutput.Append("<cbc:CRNumber>" & objHeader.CRNumber & "</cbc:CRNumber>")
 
     'Get Company Name
-    strMessageType = CLordRegReader.getDatabaseType
+    strMessageType = CalnoRixRegReader.getDatabaseType
     Select Case strMessageType
       Case "SQLEXPRESS"
-        Dim strConn = CLordRegReader.getConnString(strMessageType, "")
+        Dim strConn = CalnoRixRegReader.getConnString(strMessageType, "")
         sqlConn = New SqlClient.SqlConnection(strConn)
         sqlCommand = New SqlClient.SqlCommand
         sqlConn.Open()
@@ -1169,7 +1169,7 @@ Public Class HeaderXML
         ' text.
         sqlCommand.Parameters.AddWithValue("@CRNumber", If(objHeader.CRNumber, ""))
       Case "SQLite"
-        Dim strConn = CLordRegReader.getConnString(strMessageType, "")
+        Dim strConn = CalnoRixRegReader.getConnString(strMessageType, "")
         sqliteConn = New SQLite.SQLiteConnection(strConn)
         sqliteCommand = New SQLite.SQLiteCommand
         sqliteConn.Open()
@@ -1256,7 +1256,7 @@ Public Class HeaderXML
     If objHeaderCustomsProcedureCodes.Count > 0 Then
       Dim sMessageType As String = ""
       Dim sDeclaringType As String = ""
-      Dim clord As CLordData = New CLordData
+      Dim clord As CalnoRixData = New CalnoRixData
 
       strOutput.Append("<cac:CustomsProcedureCodeInformation>")
       strOutput.Append("<cac:CustomsProcedureCodes>")
@@ -1271,7 +1271,7 @@ Public Class HeaderXML
           ' taken with Substring(3, 4), from CustomsProcedureCodeDesc.xml. Codes of any other
           ' length are written as they are. Example: "ABC1234" is looked up as "1234".
           If Len(Trim(strTemp)) = 7 Then
-            strTemp = clord.GetDescription(strTemp.Substring(3, 4), CLordRegReader.getXMLDirectory & "CustomsProcedureCodeDesc.xml", Nothing, 1)
+            strTemp = clord.GetDescription(strTemp.Substring(3, 4), CalnoRixRegReader.getXMLDirectory & "CustomsProcedureCodeDesc.xml", Nothing, 1)
           End If
           strTemp = strTemp.Replace("""", "&quot;")
           strTemp = strTemp.Replace("'", "&apos;")
@@ -1288,7 +1288,7 @@ Public Class HeaderXML
             varCount = varCount + 1
 
             sMessageType = objHeaderCustomsProcedureCode.AdditionalProcedureCode
-            sDeclaringType = clord.GetDescription(sMessageType, CLordRegReader.getXMLDirectory & "CustomsProcedureCodeDesc.xml", Nothing, 1)
+            sDeclaringType = clord.GetDescription(sMessageType, CalnoRixRegReader.getXMLDirectory & "CustomsProcedureCodeDesc.xml", Nothing, 1)
             strOutput.Append("<cbc:CustomsProcedureCode" & CStr(varCount) & ">" & Trim(sDeclaringType) & "</cbc:CustomsProcedureCode" & CStr(varCount) & ">")
           End If
         End If
@@ -1809,12 +1809,12 @@ Public Class HeaderXML
 
 
     'Get Company Name
-    strMessageType = CLordRegReader.getDatabaseType
+    strMessageType = CalnoRixRegReader.getDatabaseType
     ' Only SQLEXPRESS and SQLite open a connection. For any other value, none of the queries below
     ' run.
     Select Case strMessageType
       Case "SQLEXPRESS"
-        Dim strConn = CLordRegReader.getConnString(strMessageType, "")
+        Dim strConn = CalnoRixRegReader.getConnString(strMessageType, "")
         sqlConn = New SqlClient.SqlConnection(strConn)
         sqlCommand = New SqlClient.SqlCommand
         sqlConn.Open()
@@ -1823,7 +1823,7 @@ Public Class HeaderXML
         ' An empty string replaces a Nothing CR number, so the parameter always has a value.
         sqlCommand.Parameters.AddWithValue("@CRNumber", If(objHeader.CRNumber, ""))
       Case "SQLite"
-        Dim strConn = CLordRegReader.getConnString(strMessageType, "")
+        Dim strConn = CalnoRixRegReader.getConnString(strMessageType, "")
         sqliteConn = New SQLite.SQLiteConnection(strConn)
         sqliteCommand = New SQLite.SQLiteCommand
         sqliteConn.Open()

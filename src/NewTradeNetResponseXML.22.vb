@@ -1,6 +1,6 @@
 Imports System.Xml
-Imports CLord.Reports
-Imports CLord.Utilities
+Imports CalnoRix.Reports
+Imports CalnoRix.Utilities
 
 Imports TradEConnectShared
 
@@ -124,10 +124,10 @@ Partial Public Class NewTradeNetResponseXML
         'If not exist will insert a newone
         objApprovalMsg.LoadRecord()
         ' Date.MinValue here means no DateSubmitted element was read, since the variable is
-        ' assigned nowhere else; it is stored as CLordConstant.MinDate instead. DateReceived gets
+        ' assigned nowhere else; it is stored as CalnoRixConstant.MinDate instead. DateReceived gets
         ' no such substitution below.
         If dteDateSubmitted = Date.MinValue Then
-            objApprovalMsg.DateSubmitted = CLordConstant.MinDate
+            objApprovalMsg.DateSubmitted = CalnoRixConstant.MinDate
         Else
             objApprovalMsg.DateSubmitted = dteDateSubmitted
         End If
@@ -261,7 +261,7 @@ Partial Public Class NewTradeNetResponseXML
         'If not exist will insert a newone
         objRejectionMsg.LoadRecord()
         If dteDateSubmitted = Date.MinValue Then
-            objRejectionMsg.DateSubmitted = CLordConstant.MinDate
+            objRejectionMsg.DateSubmitted = CalnoRixConstant.MinDate
         Else
             objRejectionMsg.DateSubmitted = dteDateSubmitted
         End If
@@ -384,7 +384,7 @@ Partial Public Class NewTradeNetResponseXML
         'If not exist will insert a newone
         objErrorMsg.LoadRecord()
         If dteDateSubmitted = Date.MinValue Then
-            objErrorMsg.DateSubmitted = CLordConstant.MinDate
+            objErrorMsg.DateSubmitted = CalnoRixConstant.MinDate
         Else
             objErrorMsg.DateSubmitted = dteDateSubmitted
         End If

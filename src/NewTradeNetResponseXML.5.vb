@@ -2333,7 +2333,7 @@ Partial Public Class NewTradeNetResponseXML
 
         objTradeNetHeaderMessage.Update()
 
-        Dim reports As New CLord.Reports.Reports
+        Dim reports As New CalnoRix.Reports.Reports
         ' The audit text joins the job number and message type with a slash. For job number "J1"
         ' it reads "Receive Document References : J1/INPPMT".
         reports.Write_Audit_Trail(strCRNumber, strUserID, "Communication - In-Tray", "Receive Document References : " & strJobNumber & "/" & "INPPMT")

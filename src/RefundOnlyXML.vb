@@ -418,9 +418,9 @@ Public Class RefundOnlyXML
 
             ' When the reference file is missing, ReasonDesc is left out altogether.
             ' ReasonForRefund is then written empty, even if Reason1 to Reason4 hold text.
-            If System.IO.File.Exists(CLord.Utilities.CLordRegReader.getXMLDirectory & "ReasonForRefund.xml") Then
-                Dim objData As New CLord.Utilities.CLordData
-                Dim strResult As String = objData.GetDescription(strSearchReason, CLord.Utilities.CLordRegReader.getXMLDirectory & "ReasonForRefund.xml", Nothing, 1)
+            If System.IO.File.Exists(CalnoRix.Utilities.CalnoRixRegReader.getXMLDirectory & "ReasonForRefund.xml") Then
+                Dim objData As New CalnoRix.Utilities.CalnoRixData
+                Dim strResult As String = objData.GetDescription(strSearchReason, CalnoRix.Utilities.CalnoRixRegReader.getXMLDirectory & "ReasonForRefund.xml", Nothing, 1)
                 ' An empty lookup result still writes an empty ReasonDesc, so the element is
                 ' present whenever the file exists.
                 If strResult.Length = 0 Then
