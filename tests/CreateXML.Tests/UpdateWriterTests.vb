@@ -1,0 +1,54 @@
+Imports System.Xml.Linq
+Imports TradEPermit.UC
+
+''' <summary>
+''' UpdateXML and AmendmentXML on an update stored with its refund and amendment.
+''' </summary>
+Public Class UpdateWriterTests
+    ''' <summary>An update of job J1 with a refund, an amendment and its reasons.</summary>
+    Private Shared Function storedUpdate() As Update
+        TestDatabase.Create()
+        Dim objUpdate As New Update("J1", "CR1", "U1", False) With {.UpdateIndicatorCode = "PRG", .UpdatePermitNumber = "P1"}
+        objUpdate.Refund.ReasonCode = "01"
+        objUpdate.Amendment.NumberOfAmendedFields = 2
+        objUpdate.Amendment.AmendmentReasonsS.Add(New AmendmentReasons With {.SequenceNumber = 1, .Reason = "Wrong value"})
+        objUpdate.Amendment.ExtensionReasonsS.Add(New AmendmentReasons With {.SequenceNumber = 1, .Reason = "Late ship"})
+        objUpdate.Amendment.SCUpdateInformations.Add(New UpdatePermitSCInformation With {.SequenceNumber = 1, .UpdateSummaryCode1 = "S1", .UpdateType = "T"})
+        objUpdate.Update()
+        Return New Update("J1", "CR1", "U1", True)
+    End Function
+
+    <Fact>
+    Public Sub UpdateWritesStoredUpdate()
+        Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.UpdateXML.WriteUpdate(storedUpdate()))
+
+        Assert.Equal("PRG", PartWriterTests.Texts(xeRoot, "UpdateIndicatorCode")(0))
+        Assert.Equal("01", PartWriterTests.Texts(xeRoot, "ReasonCode")(0))
+        Assert.Equal("2", PartWriterTests.Texts(xeRoot, "NumberOfAmended")(0))
+        Assert.Equal(New String() {"Late ship"}, PartWriterTests.Texts(xeRoot, "ExtensionReason"))
+        Assert.Equal(New String() {"Wrong value"}, PartWriterTests.Texts(xeRoot, "AmendmentReason"))
+        Assert.Equal(New String() {"S1"}, PartWriterTests.Texts(xeRoot, "UpdateSummaryCode"))
+    End Sub
+
+    <Fact>
+    Public Sub AmendmentReportWritesStoredAmendment()
+        Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.AmendmentXML.WriteReportXML(storedUpdate().Amendment))
+
+        Assert.Equal("2", PartWriterTests.Texts(xeRoot, "NumberOfAmended")(0))
+        Assert.Equal(New String() {"Late ship"}, PartWriterTests.Texts(xeRoot, "ExtensionReason"))
+        Assert.Equal(New String() {"Wrong value"}, PartWriterTests.Texts(xeRoot, "AmendmentReason"))
+        Assert.Equal("T", PartWriterTests.Texts(xeRoot, "UpdateType")(0))
+    End Sub
+
+    ''' <summary>
+    ''' The indicator code alone opens the Update element, whatever code the update carries.
+    ''' </summary>
+    <Fact>
+    Public Sub IndicatorCodeAloneOpensUpdate()
+        Assert.Equal("", CreateXML.UpdateXML.WriteUpdate(New Update()))
+        For Each strCode As String In New String() {"CNL", "FRF", "PRG", "PRS"}
+            Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.UpdateXML.WriteUpdate(New Update With {.UpdateIndicatorCode = strCode}))
+            Assert.Equal(New String() {strCode}, PartWriterTests.Texts(xeRoot, "UpdateIndicatorCode"))
+        Next
+    End Sub
+End Class
