@@ -6,6 +6,6 @@ Namespace Global.CalnoRix.Utilities
         ''' <summary>
         ''' The date that stands for "no date".
         ''' </summary>
-        Public Shared ReadOnly MinDate As Date = New Date(1900, 1, 1)
+        Public Shared ReadOnly Property MinDate As Date = New Date(1900, 1, 1)
     End Class
 End Namespace
