@@ -1,0 +1,95 @@
+Imports CalnoRix.Utilities
+
+Namespace Global.TradEPermit.UC
+    ''' <summary>
+    ''' One message sent to or received from TradeNet: a row of ttec_ted_tradenet_message, keyed by
+    ''' job number, CR number, user ID and message type.
+    ''' </summary>
+    Public Class TradeNetMessage
+        Private Const TableName As String = "ttec_ted_tradenet_message"
+
+        ''' <summary>The job number of the declaration.</summary>
+        Public Property JobNumber As String = ""
+        ''' <summary>The company's CR number.</summary>
+        Public Property CRNumber As String = ""
+        ''' <summary>The user who owns the job.</summary>
+        Public Property UserID As String = ""
+        ''' <summary>The message type, e.g. OUTDEC, OUTPMT, STATUS, ERRORM, FEEMSG.</summary>
+        Public Property MessageType As String = ""
+        ''' <summary>The message status; "R" once the reply is received.</summary>
+        Public Property MessageStatus As String = ""
+        ''' <summary>The document status of a STATUS reply: "A" approved, "R" rejected.</summary>
+        Public Property DocumentStatus As String = ""
+        ''' <summary>When the message was made; MinDate when unset.</summary>
+        Public Property DateCreated As Date = CalnoRixConstant.MinDate
+        ''' <summary>When the message was submitted; MinDate when unset.</summary>
+        Public Property DateSubmitted As Date = CalnoRixConstant.MinDate
+        ''' <summary>When the reply was received; MinDate when unset.</summary>
+        Public Property DateReceived As Date = CalnoRixConstant.MinDate
+        ''' <summary>True when the received permit may be printed.</summary>
+        Public Property PermitPrintIndicator As Boolean
+        ''' <summary>The interchange number the reply was received under.</summary>
+        Public Property ReceivedInterchangeNumber As String = ""
+
+        ''' <summary>An empty message.</summary>
+        Public Sub New()
+        End Sub
+
+        ''' <summary>
+        ''' The message of a job with no type yet; blnLoad True loads the row with these keys now.
+        ''' </summary>
+        Public Sub New(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String, ByVal blnLoad As Boolean)
+            Me.New(strJobNumber, strCRNumber, strUserID, "", blnLoad)
+        End Sub
+
+        ''' <summary>
+        ''' The message of a job of the given type; blnLoad True loads the row with these keys now.
+        ''' </summary>
+        Public Sub New(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String, ByVal strMessageType As String, ByVal blnLoad As Boolean)
+            JobNumber = strJobNumber
+            CRNumber = strCRNumber
+            UserID = strUserID
+            MessageType = strMessageType
+            If blnLoad Then LoadRecord()
+        End Sub
+
+        ''' <summary>
+        ''' Loads the row of the job number, CR number, user ID and message type held now; returns
+        ''' False, the message unchanged, when there is none.
+        ''' </summary>
+        Public Function LoadRecord() As Boolean
+            Return DataAccess.Load(Me, TableName, "JobNumber", "CRNumber", "UserID", "MessageType")
+        End Function
+
+        ''' <summary>
+        ''' Stores the message: the row with its job number, CR number, user ID and message type is
+        ''' replaced, or added when there is none.
+        ''' </summary>
+        Public Sub Update()
+            DataAccess.Save(Me, TableName, "JobNumber", "CRNumber", "UserID", "MessageType")
+        End Sub
+
+        ''' <summary>
+        ''' Stores the message under the message type it holds now, as Update does (the name the
+        ''' update-permit replies call).
+        ''' </summary>
+        Public Sub Update_MessageType()
+            Update()
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' A batch of TradeNet messages: those to send, or those a reply file gave.
+    ''' </summary>
+    Public Class TradeNetMessages
+        Inherits List(Of TradeNetMessage)
+
+        ''' <summary>
+        ''' An empty batch, or with blnLoad True the messages of the CR number and user in the
+        ''' order they were made.
+        ''' </summary>
+        Public Sub New(ByVal strCRNumber As String, ByVal strUserID As String, ByVal blnLoad As Boolean)
+            If blnLoad Then AddRange(DataAccess.LoadAll(Of TradeNetMessage)("ttec_ted_tradenet_message", "Date_Created", "CR_Number", strCRNumber, "User_ID", strUserID))
+        End Sub
+    End Class
+End Namespace
