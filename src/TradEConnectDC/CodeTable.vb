@@ -1,0 +1,33 @@
+Imports TradEPermit.UC
+
+Namespace Global.TradEConnectDC
+    ''' <summary>
+    ''' Reads and writes the records of the master code tables as structures, through DataAccess
+    ''' (a structure's members are properties named after the table's columns).
+    ''' </summary>
+    Friend NotInheritable Class CodeTable
+
+        ''' <summary>
+        ''' The first row with the given column values (name and value pairs) as a structure; a
+        ''' structure with every member unset (strings Nothing) when there is none.
+        ''' </summary>
+        Friend Shared Function Load(Of T As New)(ByVal strTable As String, ByVal ParamArray objPairs() As Object) As T
+            Dim objRecord As Object = New T
+            Dim strWhere As String = ""
+            For intIndex As Integer = 0 To objPairs.Length - 2 Step 2
+                strWhere = strWhere & IIf(strWhere = "", " WHERE ", " AND ").ToString() & CStr(objPairs(intIndex)) & " = @" & CStr(objPairs(intIndex))
+            Next
+            Dim dtRecord As DataTable = DataAccess.Query("SELECT * FROM " & strTable & strWhere, objPairs)
+            If dtRecord.Rows.Count > 0 Then DataAccess.Fill(objRecord, dtRecord.Rows(0))
+            Return DirectCast(objRecord, T)
+        End Function
+
+        ''' <summary>
+        ''' Replaces the rows with the given column values (name and value pairs) by the record.
+        ''' </summary>
+        Friend Shared Sub Replace(ByVal objRecord As Object, ByVal strTable As String, ByVal ParamArray objPairs() As Object)
+            DataAccess.Delete(strTable, objPairs)
+            DataAccess.Insert(objRecord, strTable)
+        End Sub
+    End Class
+End Namespace
