@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports TradEPermit.UC
 
 Namespace Global.TradEConnectDC
@@ -9,16 +10,23 @@ Namespace Global.TradEConnectDC
 
         ''' <summary>
         ''' The first row with the given column values (name and value pairs) as a structure; a
-        ''' structure with every member unset (strings Nothing) when there is none.
+        ''' structure with every member unset (strings Nothing) when there is none. A NULL column
+        ''' leaves its member unset. The structure is set through a ValueType box, because Visual
+        ''' Basic copies a boxed structure whenever it passes on an Object (as DataAccess.Fill does).
         ''' </summary>
-        Friend Shared Function Load(Of T As New)(ByVal strTable As String, ByVal ParamArray objPairs() As Object) As T
-            Dim objRecord As Object = New T
+        Friend Shared Function Load(Of T As Structure)(ByVal strTable As String, ByVal ParamArray objPairs() As Object) As T
+            Dim objRecord As ValueType = New T
             Dim strWhere As String = ""
             For intIndex As Integer = 0 To objPairs.Length - 2 Step 2
                 strWhere = strWhere & IIf(strWhere = "", " WHERE ", " AND ").ToString() & CStr(objPairs(intIndex)) & " = @" & CStr(objPairs(intIndex))
             Next
             Dim dtRecord As DataTable = DataAccess.Query("SELECT * FROM " & strTable & strWhere, objPairs)
-            If dtRecord.Rows.Count > 0 Then DataAccess.Fill(objRecord, dtRecord.Rows(0))
+            If dtRecord.Rows.Count > 0 Then
+                For Each objProperty As PropertyInfo In GetType(T).GetProperties()
+                    Dim objValue As Object = dtRecord.Rows(0)(DataAccess.ColumnName(objProperty.Name))
+                    If objValue IsNot DBNull.Value Then objProperty.SetValue(objRecord, Convert.ChangeType(objValue, objProperty.PropertyType, Globalization.CultureInfo.InvariantCulture), Nothing)
+                Next
+            End If
             Return DirectCast(objRecord, T)
         End Function
 
