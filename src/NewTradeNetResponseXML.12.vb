@@ -36,8 +36,6 @@ Partial Public Class NewTradeNetResponseXML
     ByVal xmlBase2 As XmlNodeList) As TradEPermit.UC.TradeNetMessage
         Dim iTemp As Integer = 0
 
-        MessageBox.Show("at saveFeeMessage begin....")
-
         objFeeMessage.TradeNetMessage.JobNumber = strJobNumber
         objFeeMessage.TradeNetMessage.CRNumber = strCRNumber
         objFeeMessage.TradeNetMessage.UserID = strUserID

@@ -273,7 +273,7 @@ Partial Public Class NewTradeNetResponseXML
         ' start runs up to input_len itself. For "abcdefghij" with iSize 5, this gives
         ' "abcde", "fghij" and then "". iSize must be positive.
         For start As Integer = 0 To input_len Step iSize
-            SplitBySize(index) = Mid(strInput, start + 1, iSize)
+            SplitBySize.SetValue(Mid(strInput, start + 1, iSize), index)
             index += 1
         Next start
     End Function
