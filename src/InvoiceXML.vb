@@ -1,0 +1,77 @@
+Imports TradEPermit.UC
+Imports System.Text
+
+''' <summary>
+''' Writes the invoices of a declaration as the cac:Invoice elements the inward response readers
+''' read back.
+''' </summary>
+Public Class InvoiceXML
+
+    ''' <summary>
+    ''' One cac:Invoice per invoice that holds a value, blank values left out; "" when there is
+    ''' none. The code is checked like the siblings'; the invoice elements carry no prefix. Amounts
+    ''' have two decimals and always carry their currencyID.
+    ''' </summary>
+    Public Shared Function WriteInvoice(ByVal objInvoices As Invoices, ByVal strCode As String) As String
+        XMLText.CheckCode(strCode)
+        Dim strBuilder As New StringBuilder
+        For Each objInvoice As Invoice In objInvoices
+            strBuilder.Append(XMLText.Wrap("cac:Invoice", XMLText.Element("cbc:InvoiceNumber", objInvoice.InvoiceNumber) &
+                XMLText.DateElement("cbc:InvoiceDate", objInvoice.InvoiceDate) &
+                XMLText.Wrap("cac:SupplierManufacturerParty", XMLText.Element("cbc:CodeValue", objInvoice.SupplierManufacturerCode) &
+                             XMLText.Element("cbc:Name", objInvoice.SupplierManufacturerName1) & XMLText.Element("cbc:Name", objInvoice.SupplierManufacturerName2)) &
+                XMLText.Element("cbc:UnitPriceTermValue", objInvoice.UnitPriceTermType) &
+                writeCharge("cac:TotalInvoiceValue", objInvoice.TotalInvoiceAmount, objInvoice.TotalInvoiceCurrencyCode, objInvoice.TotalInvoiceExchangeRate, 0) &
+                writeCharge("cac:FreightCharge", objInvoice.FreightChargeAmount, objInvoice.FreightChargeCurrencyCode, objInvoice.FreightChargeExchangeRate, objInvoice.FreightChargePercent) &
+                writeCharge("cac:InsuranceCharge", objInvoice.InsuranceChargeAmount, objInvoice.InsuranceChargeCurrencyCode, objInvoice.InsuranceChargeExchangeRate, objInvoice.InsuranceChargePercent) &
+                writeCharge("cac:OtherTaxableCharge", objInvoice.OtherTaxableChargeAmount, objInvoice.OtherTaxableChargeCurrencyCode, objInvoice.OtherTaxableChargeExchangeRate, objInvoice.OtherTaxableChargePercent)))
+        Next
+        Return strBuilder.ToString
+    End Function
+
+    ''' <summary>
+    ''' An amount with its currency, exchange rate and percentage, or "" when all are zero.
+    ''' </summary>
+    Private Shared Function writeCharge(ByVal strName As String, ByVal dblAmount As Double, ByVal strCurrencyCode As String, ByVal dblExchangeRate As Double, ByVal dblPercent As Double) As String
+        Return XMLText.Wrap(strName, XMLText.NumberElement("cbc:Amount", dblAmount, "############0.00", "currencyID", strCurrencyCode) &
+                            XMLText.NumberElement("cbc:ExchangeRate", dblExchangeRate, "0.######") &
+                            XMLText.NumberElement("cbc:ChargePercent", dblPercent, "0.##"))
+    End Function
+
+    ''' <summary>
+    ''' Report form: one cac:Invoice per invoice with every field always written, amounts as
+    ''' "0.00" when zero; an empty list still gives one invoice of empty fields, so the report
+    ''' always has a row to show.
+    ''' </summary>
+    Public Shared Function WriteInvoiceReport(ByVal objInvoices As Invoices) As String
+        Dim strBuilder As New StringBuilder
+        Dim lstInvoices As New List(Of Invoice)(objInvoices)
+        If lstInvoices.Count = 0 Then lstInvoices.Add(New Invoice)
+        For Each objInvoice As Invoice In lstInvoices
+            strBuilder.Append("<cac:Invoice>")
+            strBuilder.Append(XMLText.ReportElement("cbc:InvoiceNumber", objInvoice.InvoiceNumber))
+            strBuilder.Append(XMLText.ReportElement("cbc:InvoiceDate", objInvoice.InvoiceDate))
+            strBuilder.Append(XMLText.ReportElement("cbc:SupplierManufacturerCode", objInvoice.SupplierManufacturerCode))
+            strBuilder.Append(XMLText.ReportElement("cbc:SupplierManufacturerName1", objInvoice.SupplierManufacturerName1))
+            strBuilder.Append(XMLText.ReportElement("cbc:SupplierManufacturerName2", objInvoice.SupplierManufacturerName2))
+            strBuilder.Append(XMLText.ReportElement("cbc:UnitPriceTermValue", objInvoice.UnitPriceTermType))
+            strBuilder.Append(XMLText.ReportElement("cbc:TotalInvoiceAmount", objInvoice.TotalInvoiceAmount))
+            strBuilder.Append(XMLText.ReportElement("cbc:TotalInvoiceCurrencyCode", objInvoice.TotalInvoiceCurrencyCode))
+            strBuilder.Append(XMLText.ReportElement("cbc:TotalInvoiceExchangeRate", objInvoice.TotalInvoiceExchangeRate))
+            strBuilder.Append(XMLText.ReportElement("cbc:FreightChargeAmount", objInvoice.FreightChargeAmount))
+            strBuilder.Append(XMLText.ReportElement("cbc:FreightChargeCurrencyCode", objInvoice.FreightChargeCurrencyCode))
+            strBuilder.Append(XMLText.ReportElement("cbc:FreightChargeExchangeRate", objInvoice.FreightChargeExchangeRate))
+            strBuilder.Append(XMLText.ReportElement("cbc:FreightChargePercent", objInvoice.FreightChargePercent))
+            strBuilder.Append(XMLText.ReportElement("cbc:InsuranceChargeAmount", objInvoice.InsuranceChargeAmount))
+            strBuilder.Append(XMLText.ReportElement("cbc:InsuranceChargeCurrencyCode", objInvoice.InsuranceChargeCurrencyCode))
+            strBuilder.Append(XMLText.ReportElement("cbc:InsuranceChargeExchangeRate", objInvoice.InsuranceChargeExchangeRate))
+            strBuilder.Append(XMLText.ReportElement("cbc:InsuranceChargePercent", objInvoice.InsuranceChargePercent))
+            strBuilder.Append(XMLText.ReportElement("cbc:OtherTaxableChargeAmount", objInvoice.OtherTaxableChargeAmount))
+            strBuilder.Append(XMLText.ReportElement("cbc:OtherTaxableChargeCurrencyCode", objInvoice.OtherTaxableChargeCurrencyCode))
+            strBuilder.Append(XMLText.ReportElement("cbc:OtherTaxableChargeExchangeRate", objInvoice.OtherTaxableChargeExchangeRate))
+            strBuilder.Append(XMLText.ReportElement("cbc:OtherTaxableChargePercent", objInvoice.OtherTaxableChargePercent))
+            strBuilder.Append("</cac:Invoice>")
+        Next
+        Return strBuilder.ToString
+    End Function
+End Class
