@@ -1,0 +1,96 @@
+Imports System.Xml.Linq
+Imports TradEPermit.UC
+
+''' <summary>
+''' The declarations and their updates: stored through their save calls, loaded by LoadRecord,
+''' written by their writers; and the writers' party and release location rules.
+''' </summary>
+Public Class DeclarationTests
+    ''' <summary>
+    ''' Fills a declaration of job J1 (importer, inward transport, invoice, one item with GST,
+    ''' summary), with the release location given, and saves it.
+    ''' </summary>
+    Private Shared Sub store(ByVal objDeclaration As Declaration, ByVal strReleaseCategory As String, ByVal strReleaseCode As String)
+        objDeclaration.Header.DeclarationType = "BKT"
+        objDeclaration.Header.MessageReference = "REF1"
+        objDeclaration.Parties.Add(New Party With {.Type = "IM", .PartyName1 = "IMPORTER & CO"})
+        objDeclaration.Transports.Add(New Transport With {.Direction = "IN", .TransportModeCode = "1", .VesselName = "SEA STAR", .MAWBOUCROBLNumber = "OBL1"})
+        objDeclaration.Invoices.Add(New Invoice With {.SequenceNumber = 1, .InvoiceNumber = "INV1", .SupplierManufacturerName1 = "MAKER"})
+        objDeclaration.Items.Add(New Item With {.SequenceNumber = 1, .HSCode = "84713000", .GoodsServicesTaxPercent = 7, .GoodsServicesTaxAmount = 7, .InHAWBHUCRHBLNumber = "HBL1"})
+        objDeclaration.Cargo.ReleaseLocationCategory = strReleaseCategory
+        objDeclaration.Cargo.ReleaseLocationCode = strReleaseCode
+        objDeclaration.Summary.NumberOfItems = 1
+        objDeclaration.Update()
+    End Sub
+
+    <Fact>
+    Public Sub InPaymentStoredLoadedAndWritten()
+        TestDatabase.Create()
+        store(New InPayment("J1", "CR1", "U1", "IPTDEC"), "", "")
+        Dim objInPayment As New InPayment("J1", "CR1", "U1", "IPTDEC")
+        objInPayment.LoadRecord("J1", "CR1", "U1", "IPTDEC")
+
+        Assert.Equal("J1", objInPayment.HeaderJobNumber)
+        Assert.Equal("IPTDEC", objInPayment.HeaderMessageType)
+        Assert.Equal("IMPORTER & CO", objInPayment.HeaderImporterName)
+        Assert.Equal("SEA STAR", objInPayment.HeaderInVesselName)
+        Assert.Equal("OBL1", objInPayment.HeaderInMAWBOUCROBLNumber)
+        Assert.Equal("HBL1", objInPayment.HeaderInHAWBHUCRHBLNumber)
+        Assert.Equal("MAKER", objInPayment.HeaderSupplierManufacturerName)
+        Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.InPaymentXML.WriteInPayment(objInPayment))
+        Assert.Equal("REF1", PartWriterTests.Texts(xeRoot, "MessageReference")(0))
+        Assert.Equal(1, PartWriterTests.Texts(xeRoot, "ImporterParty").Length)
+        Assert.Equal("SEA STAR", PartWriterTests.Texts(xeRoot, "TransportIdentifier")(0))
+        Assert.Equal("INV1", PartWriterTests.Texts(xeRoot, "InvoiceNumber")(0))
+        Assert.Equal("84713000", PartWriterTests.Texts(xeRoot, "ItemHarmonizedSystemCode")(0))
+        Assert.Equal("1", PartWriterTests.Texts(xeRoot, "NumberOfItems")(0))
+    End Sub
+
+    <Fact>
+    Public Sub InNonPaymentStoredLoadedAndWritten()
+        TestDatabase.Create()
+        store(New InNonPayment("J1", "CR1", "U1", "INPDEC"), "", "")
+        Dim objInNonPayment As New InNonPayment("J1", "CR1", "U1", "INPDEC")
+        objInNonPayment.LoadRecord("J1", "CR1", "U1", "INPDEC")
+
+        Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.InNonPaymentXML.WriteInNonPayment(objInNonPayment))
+        Assert.Equal("InNonPayment", xeRoot.Elements().First().Name.LocalName)
+        Assert.Equal("BKT", PartWriterTests.Texts(xeRoot, "DeclarationType")(0))
+        Assert.Equal(1, PartWriterTests.Texts(xeRoot, "ImporterParty").Length)
+        Assert.Equal("84713000", PartWriterTests.Texts(xeRoot, "ItemHarmonizedSystemCode")(0))
+    End Sub
+
+    <Fact>
+    Public Sub TranshipmentMovementStoredLoadedAndWritten()
+        TestDatabase.Create()
+        store(New TranshipmentMovement("J1", "CR1", "U1", "TNPDEC"), "", "")
+        Dim objMovement As New TranshipmentMovement("J1", "CR1", "U1", "TNPDEC")
+        objMovement.LoadRecord("J1", "CR1", "U1", "TNPDEC")
+
+        Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.TranshipmentMovementXML.WriteTranshipmentMovement(objMovement))
+        Assert.Equal("REF1", PartWriterTests.Texts(xeRoot, "MessageReference")(0))
+        Assert.Equal("SEA STAR", PartWriterTests.Texts(xeRoot, "TransportIdentifier")(0))
+        Assert.Equal("84713000", PartWriterTests.Texts(xeRoot, "ItemHarmonizedSystemCode")(0))
+    End Sub
+
+    ''' <summary>
+    ''' The party part is written only past 23 characters (an empty Party element is 23), and a
+    ''' TFC category or an FP code in the cargo's locations leaves the items' tariff out.
+    ''' </summary>
+    <Fact>
+    Public Sub PartyAndReleaseLocationRules()
+        TestDatabase.Create()
+        Dim objEmpty As New InPayment("J0", "CR1", "U1", "IPTDEC")
+        Assert.Empty(PartWriterTests.Texts(PartWriterTests.Parse(CreateXML.InPaymentXML.WriteInPayment(objEmpty)), "Party"))
+
+        For Each strLocation As String() In New String()() {New String() {"", "", "1"}, New String() {"TFC", "", "0"}, New String() {"", "FP01", "0"}}
+            store(New InPayment("J1", "CR1", "U1", "IPTDEC"), strLocation(0), strLocation(1))
+            Dim objInPayment As New InPayment("J1", "CR1", "U1", "IPTDEC")
+            objInPayment.LoadRecord("J1", "CR1", "U1", "IPTDEC")
+            Dim objInNonPayment As New InNonPayment("J1", "CR1", "U1", "IPTDEC")
+            objInNonPayment.LoadRecord("J1", "CR1", "U1", "IPTDEC")
+            Assert.Equal(CInt(strLocation(2)), PartWriterTests.Texts(PartWriterTests.Parse(CreateXML.InPaymentXML.WriteInPayment(objInPayment)), "Tariff").Length)
+            Assert.Equal(CInt(strLocation(2)), PartWriterTests.Texts(PartWriterTests.Parse(CreateXML.InNonPaymentXML.WriteInNonPayment(objInNonPayment)), "Tariff").Length)
+        Next
+    End Sub
+End Class
