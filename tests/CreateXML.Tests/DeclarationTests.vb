@@ -93,4 +93,58 @@ Public Class DeclarationTests
             Assert.Equal(CInt(strLocation(2)), PartWriterTests.Texts(PartWriterTests.Parse(CreateXML.InNonPaymentXML.WriteInNonPayment(objInNonPayment)), "Tariff").Length)
         Next
     End Sub
+
+    ''' <summary>
+    ''' Stores job J1's declaration under the update's message type, its update part (PRG of
+    ''' permit P1) and its message (status "S").
+    ''' </summary>
+    Private Shared Sub storeUpdate(ByVal objDeclaration As Declaration, ByVal strMessageType As String)
+        TestDatabase.Create()
+        store(objDeclaration, "", "")
+        Dim objUpdate As New Update("J1", "CR1", "U1", False) With {.UpdateIndicatorCode = "PRG", .UpdatePermitNumber = "P1", .TaskID = "T1"}
+        objUpdate.Update()
+        Dim objMessage As New TradeNetMessage("J1", "CR1", "U1", strMessageType, False) With {.MessageStatus = "S"}
+        objMessage.Update()
+    End Sub
+
+    <Fact>
+    Public Sub InPaymentUpdateStoredLoadedAndWritten()
+        storeUpdate(New InPayment("J1", "CR1", "U1", "IPTUPD"), "IPTUPD")
+        Dim objUpdate As New InPaymentUpdate("J1", "CR1", "U1", "IPTUPD", "")
+        objUpdate.LoadRecord("J1", "CR1", "U1", "IPTUPD")
+
+        Assert.Equal("PRG", objUpdate.InPaymentUpdate.UpdateIndicatorCode)
+        Assert.Equal("P1", objUpdate.HeaderPermitNumber)
+        Assert.Equal("S", objUpdate.TradeNetMessageStatus)
+        Assert.Equal("MAKER", objUpdate.InPayment.HeaderSupplierManufacturerName)
+        Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.ArchieveInPaymentUpdateXML.WriteArchieveInPaymentUpdate(objUpdate))
+        Assert.Equal("PRG", PartWriterTests.Texts(xeRoot, "UpdateIndicatorCode")(0))
+        Assert.Equal("REF1", PartWriterTests.Texts(xeRoot, "MessageReference")(0))
+        Assert.Equal("84713000", PartWriterTests.Texts(xeRoot, "ItemHarmonizedSystemCode")(0))
+    End Sub
+
+    <Fact>
+    Public Sub InNonPaymentUpdateStoredLoadedAndWritten()
+        storeUpdate(New InNonPayment("J1", "CR1", "U1", "INPUPD"), "INPUPD")
+        Dim objUpdate As New InNonPaymentUpdate("J1", "CR1", "U1", "INPUPD")
+        objUpdate.LoadRecord("J1", "CR1", "U1", "INPUPD")
+
+        Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.ArchieveInNonPaymentUpdateXML.WriteArchieveInNonPaymentUpdate(objUpdate))
+        Assert.Equal("P1", PartWriterTests.Texts(xeRoot, "UpdatePermitNumber")(0))
+        Assert.Equal("IMPORTER & CO", objUpdate.HeaderImporterName)
+        Assert.Equal("INV1", PartWriterTests.Texts(xeRoot, "InvoiceNumber")(0))
+    End Sub
+
+    <Fact>
+    Public Sub TranshipmentMovementUpdateStoredLoadedAndWritten()
+        storeUpdate(New TranshipmentMovement("J1", "CR1", "U1", "TNPUPD"), "TNPUPD")
+        Dim objUpdate As New TranshipmentMovementUpdate("J1", "CR1", "U1", "TNPUPD")
+        objUpdate.LoadRecord("J1", "CR1", "U1", "TNPUPD")
+
+        Assert.Equal("T1", objUpdate.TranshipmentMovementUpdate.TaskID)
+        Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.ArchieveTranshipmentMovementUpdateXML.WriteArchieveTranshipmentMovementUpdate(objUpdate))
+        Assert.Equal("PRG", PartWriterTests.Texts(xeRoot, "UpdateIndicatorCode")(0))
+        Assert.Equal("BKT", PartWriterTests.Texts(xeRoot, "DeclarationType")(0))
+        Assert.Equal("SEA STAR", PartWriterTests.Texts(xeRoot, "TransportIdentifier")(0))
+    End Sub
 End Class
