@@ -75,7 +75,8 @@ Public Class DeclarationTests
 
     ''' <summary>
     ''' The party part is written only past 23 characters (an empty Party element is 23), and a
-    ''' TFC category or an FP code in the cargo's locations leaves the items' tariff out.
+    ''' TFC category or an FP code in the cargo's locations leaves the items' tariff out (004, 005,
+    ''' OutwardXML).
     ''' </summary>
     <Fact>
     Public Sub PartyAndReleaseLocationRules()
@@ -91,6 +92,9 @@ Public Class DeclarationTests
             objInNonPayment.LoadRecord("J1", "CR1", "U1", "IPTDEC")
             Assert.Equal(CInt(strLocation(2)), PartWriterTests.Texts(PartWriterTests.Parse(CreateXML.InPaymentXML.WriteInPayment(objInPayment)), "Tariff").Length)
             Assert.Equal(CInt(strLocation(2)), PartWriterTests.Texts(PartWriterTests.Parse(CreateXML.InNonPaymentXML.WriteInNonPayment(objInNonPayment)), "Tariff").Length)
+            Dim objOutward As New Outward("J1", "CR1", "U1", "IPTDEC")
+            objOutward.LoadRecord("J1", "CR1", "U1", "IPTDEC")
+            Assert.Equal(CInt(strLocation(2)), PartWriterTests.Texts(PartWriterTests.Parse(CreateXML.OutwardXML.WriteOutward(objOutward)), "Tariff").Length)
         Next
     End Sub
 
@@ -146,5 +150,85 @@ Public Class DeclarationTests
         Assert.Equal("PRG", PartWriterTests.Texts(xeRoot, "UpdateIndicatorCode")(0))
         Assert.Equal("BKT", PartWriterTests.Texts(xeRoot, "DeclarationType")(0))
         Assert.Equal("SEA STAR", PartWriterTests.Texts(xeRoot, "TransportIdentifier")(0))
+    End Sub
+
+    <Fact>
+    Public Sub OutwardStoredLoadedAndWritten()
+        TestDatabase.Create()
+        Dim objStored As New Outward("J1", "CR1", "U1", "OUTDEC")
+        objStored.Certificate.ApplicationProductType = "PT1"
+        objStored.Transports.Add(New Transport With {.Direction = "OU", .TransportModeCode = "1", .VesselName = "OUT STAR", .DischargePort = "USNYC"})
+        store(objStored, "", "")
+        Dim objOutward As New Outward("J1", "CR1", "U1", "OUTDEC")
+        objOutward.LoadRecord("J1", "CR1", "U1", "OUTDEC")
+
+        Assert.Equal("OUT STAR", objOutward.HeaderOutVesselName)
+        Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.OutwardXML.WriteOutward(objOutward))
+        Assert.Equal("PT1", PartWriterTests.Texts(xeRoot, "ApplicationProductType")(0))
+        Assert.Equal("USNYC", PartWriterTests.Texts(xeRoot, "DischargePort")(0))
+        Assert.Equal("84713000", PartWriterTests.Texts(xeRoot, "ItemHarmonizedSystemCode")(0))
+    End Sub
+
+    <Fact>
+    Public Sub CertificateOfOriginStoredLoadedAndWritten()
+        TestDatabase.Create()
+        Dim objStored As New CertificateOfOrigin("J1", "CR1", "U1", "COODEC")
+        objStored.Certificate.GSPDonorCountry = "JP"
+        store(objStored, "", "")
+        Dim objCertificateOfOrigin As New CertificateOfOrigin("J1", "CR1", "U1", "COODEC")
+        objCertificateOfOrigin.LoadRecord("J1", "CR1", "U1", "COODEC")
+
+        Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.CertificateOfOriginXML.WriteCertificateOfOrigin(objCertificateOfOrigin))
+        Assert.Equal("JP", PartWriterTests.Texts(xeRoot, "GSPDonorCountry")(0))
+        Assert.Equal("84713000", PartWriterTests.Texts(xeRoot, "ItemHarmonizedSystemCode")(0))
+    End Sub
+
+    ''' <summary>
+    ''' A permit saves the approved declaration into the job's rows with its permit (an update
+    ''' permit also its update part); loaded back, it gives the reports' Header values.
+    ''' </summary>
+    <Fact>
+    Public Sub PermitsSavedWholeAndLoaded()
+        TestDatabase.Create()
+        Dim objReceived As New InPaymentUpdatePermit("J1", "CR1", "U1")
+        objReceived.InPayment.Header.MessageType = "IPTUPT"
+        objReceived.InPayment.Parties.Add(New Party With {.JobNumber = "J1", .CRNumber = "CR1", .UserID = "U1", .Type = "IM", .PartyName2 = "LINE 2"})
+        objReceived.InPayment.Summary.TotalGoodsServicesTaxAmount = 12.5
+        objReceived.Permit = New Permit With {.PermitNumber = "PN1", .PermitApprovalDate = New Date(2024, 3, 5)}
+        objReceived.UpdateInPayment = New Update("J1", "CR1", "U1", False) With {.UpdateIndicatorCode = "PRS"}
+        objReceived.Update_MessageType()
+
+        Dim objPermit As New InPaymentUpdatePermit("J1", "CR1", "U1")
+        objPermit.LoadRecord("J1", "CR1", "U1")
+        Assert.Equal("PRS", objPermit.UpdateInPayment.UpdateIndicatorCode)
+        Assert.Equal("PN1", objPermit.HeaderPermitNumber)
+        Assert.Equal("05/03/2024", objPermit.HeaderApprovalDate)
+        Assert.Equal("12.50", objPermit.HeaderTotalGST)
+        Assert.Equal("LINE 2", objPermit.HeaderImporterPartyName2)
+        Dim objInPaymentPermit As New InPaymentPermit("J1", "CR1", "U1", "IPTUPT")
+        objInPaymentPermit.LoadRecord("J1", "CR1", "U1", "IPTUPT")
+        Assert.Equal("PN1", objInPaymentPermit.Permit.PermitNumber)
+        Assert.Equal(1, PartWriterTests.Texts(PartWriterTests.Parse(CreateXML.InPaymentXML.WriteInPayment(objInPaymentPermit.InPayment)), "ImporterParty").Length)
+    End Sub
+
+    ''' <summary>
+    ''' The approval of a certificate of origin keeps its number in the declaration's header,
+    ''' where CertificateXML's report finds it.
+    ''' </summary>
+    <Fact>
+    Public Sub CertificateOfOriginApprovalSavedAndReported()
+        TestDatabase.Create()
+        Dim objApproval As New CertificateOfOriginApproval("J1", "CR1", "U1", "")
+        objApproval.CertificateOfOrigin.Header.MessageType = "COODCI"
+        objApproval.Header.CertificateNumber = "C123"
+        objApproval.Header.SCApprovalConditions.Add(New PermitApprovalCondition("J1", "CR1", "U1") With {.SequenceNumber = 1, .ConditionCode = "X1"})
+        objApproval.Update_MessageType()
+
+        Dim objLoaded As New CertificateOfOriginApproval("J1", "CR1", "U1", "COO", "COODCI")
+        objLoaded.LoadRecord("J1", "CR1", "U1", "COODCI")
+        Assert.Equal("C123", objLoaded.HeaderPermitNumber)
+        Assert.Equal("X1", objLoaded.Header.SCApprovalConditions(0).ConditionCode)
+        Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.CertificateXML.WriteCertificateXMLReport(objLoaded.Header))
+        Assert.Equal("C123", PartWriterTests.Texts(xeRoot, "CertificateNumber")(0))
     End Sub
 End Class
