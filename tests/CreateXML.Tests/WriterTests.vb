@@ -36,7 +36,7 @@ Public Class WriterTests
         TestDatabase.Create()
         Dim objTransports As New Transports
         objTransports.Add(New Transport With {.JobNumber = "J1", .CRNumber = "CR1", .UserID = "U1", .Direction = "IN", .TransportModeCode = "1", .VesselName = "SEA & SKY", .ArrivalDate = New Date(2024, 3, 5), .LoadingPort = "MYPKG"})
-        objTransports.Save()
+        objTransports.Save("J1", "CR1", "U1")
         Dim objLoaded As New Transports
         objLoaded.LoadRecord("J1", "CR1", "U1")
 
@@ -67,7 +67,7 @@ Public Class WriterTests
         Dim objInvoices As New Invoices
         objInvoices.Add(New Invoice With {.JobNumber = "J1", .CRNumber = "CR1", .UserID = "U1", .SequenceNumber = 1, .InvoiceNumber = "INV<1>", .InvoiceDate = New Date(2024, 1, 2),
                                           .SupplierManufacturerName1 = "ACME", .TotalInvoiceAmount = 1234.5, .TotalInvoiceCurrencyCode = "USD", .FreightChargePercent = 2})
-        objInvoices.Save()
+        objInvoices.Save("J1", "CR1", "U1")
         Dim objLoaded As New Invoices
         objLoaded.LoadRecord("J1", "CR1", "U1")
 
@@ -94,7 +94,7 @@ Public Class WriterTests
         objItem.ItemCertificate.OriginCriterion1 = "PE"
         objItem.ItemCertificate.ItemDescriptions.Add(New ItemCertificateDescription With {.SequenceNumber = 1, .DescriptionType = "CDS", .Description1 = "L1"})
         objItems.Add(objItem)
-        objItems.Save()
+        objItems.Save("J1", "CR1", "U1")
         Dim objLoaded As New Items
         objLoaded.LoadRecord("J1", "CR1", "U1")
 

@@ -6,12 +6,15 @@ Namespace Global.TradEPermit.UC
     ''' CR number and user ID and its sequence number.
     ''' </summary>
     Public Class Invoice
-        ''' <summary>The job number of the declaration.</summary>
-        Public Property JobNumber As String = ""
-        ''' <summary>The CR number of the declaration.</summary>
-        Public Property CRNumber As String = ""
-        ''' <summary>The user ID of the declaration.</summary>
-        Public Property UserID As String = ""
+        Inherits DeclarationPart
+
+        ''' <summary>The table of the part.</summary>
+        Protected Overrides ReadOnly Property TableName As String
+            Get
+                Return "ttec_ted_invoice"
+            End Get
+        End Property
+
         ''' <summary>The invoice's place among the declaration's invoices, from 1.</summary>
         Public Property SequenceNumber As Integer
         ''' <summary>The invoice number.</summary>
@@ -62,33 +65,13 @@ Namespace Global.TradEPermit.UC
     ''' The invoices of a declaration, in the order of their sequence numbers.
     ''' </summary>
     Public Class Invoices
-        Inherits List(Of Invoice)
+        Inherits PartList(Of Invoice)
 
-        Private Const strTable As String = "ttec_ted_invoice"
-        Private strKeys() As String = {"", "", ""}
-
-        ''' <summary>
-        ''' Loads the invoices of a declaration, replacing the list's entries.
-        ''' </summary>
-        Public Sub LoadRecord(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String)
-            strKeys = New String() {strJobNumber, strCRNumber, strUserID}
-            Clear()
-            AddRange(DataAccess.LoadAll(Of Invoice)(strTable, "Sequence_Number", "Job_Number", strJobNumber, "CR_Number", strCRNumber, "User_ID", strUserID))
-        End Sub
-
-        ''' <summary>
-        ''' Replaces the declaration's stored invoices by the list's entries. The declaration is the
-        ''' one given to LoadRecord, else the one of the first entry.
-        ''' </summary>
-        Public Sub Save()
-            If strKeys(0) = "" AndAlso Count > 0 Then strKeys = New String() {Item(0).JobNumber, Item(0).CRNumber, Item(0).UserID}
-            DataAccess.Delete(strTable, "Job_Number", strKeys(0), "CR_Number", strKeys(1), "User_ID", strKeys(2))
-            For Each objInvoice As Invoice In Me
-                objInvoice.JobNumber = strKeys(0)
-                objInvoice.CRNumber = strKeys(1)
-                objInvoice.UserID = strKeys(2)
-                DataAccess.Insert(objInvoice, strTable)
-            Next
-        End Sub
+        ''' <summary>The table of the rows.</summary>
+        Protected Overrides ReadOnly Property TableName As String
+            Get
+                Return "ttec_ted_invoice"
+            End Get
+        End Property
     End Class
 End Namespace

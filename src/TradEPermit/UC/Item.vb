@@ -151,14 +151,12 @@ Namespace Global.TradEPermit.UC
         Private Const strMarksTable As String = "ttec_ted_item_marks_and_numbers"
         Private Const strCertificateTable As String = "ttec_ted_item_certificate"
         Private Const strCertificateDescriptionTable As String = "ttec_ted_item_certificate_description"
-        Private strKeys() As String = {"", "", ""}
 
         ''' <summary>
         ''' Loads the items of a declaration with their parts, replacing the list's entries. Parts
         ''' whose item number has no item are left out.
         ''' </summary>
         Public Sub LoadRecord(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String)
-            strKeys = New String() {strJobNumber, strCRNumber, strUserID}
             Dim objKeys() As Object = {"Job_Number", strJobNumber, "CR_Number", strCRNumber, "User_ID", strUserID}
             Clear()
             AddRange(DataAccess.LoadAll(Of Item)(strItemTable, "Sequence_Number", objKeys))
@@ -195,35 +193,34 @@ Namespace Global.TradEPermit.UC
         End Function
 
         ''' <summary>
-        ''' Replaces the declaration's stored items and parts by the list's entries. The declaration
-        ''' is the one given to LoadRecord, else the one of the first entry. Each part is stored
-        ''' under its item's position + 1, and each additional identification under its product's
-        ''' sequence number.
+        ''' Replaces the declaration's stored items and parts by the list's entries, each keyed by
+        ''' the declaration. Each part is stored under its item's position + 1, and each additional
+        ''' identification under its product's sequence number.
         ''' </summary>
-        Public Sub Save()
-            If strKeys(0) = "" AndAlso Count > 0 Then strKeys = New String() {Item(0).JobNumber, Item(0).CRNumber, Item(0).UserID}
+        Public Sub Save(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String)
+            Dim strKeys() As String = {strJobNumber, strCRNumber, strUserID}
             For Each strTable As String In New String() {strItemTable, strDescriptionTable, strProductTable, strAdditionalTable, strMarksTable, strCertificateTable, strCertificateDescriptionTable}
                 DataAccess.Delete(strTable, "Job_Number", strKeys(0), "CR_Number", strKeys(1), "User_ID", strKeys(2))
             Next
             For intIndex As Integer = 0 To Count - 1
                 Dim objItem As Item = Item(intIndex)
-                insertPart(objItem, strItemTable, 0)
+                insertPart(objItem, strItemTable, 0, strKeys)
                 For Each objDescription As ItemDescription In objItem.ItemDescriptions
-                    insertPart(objDescription, strDescriptionTable, intIndex + 1)
+                    insertPart(objDescription, strDescriptionTable, intIndex + 1, strKeys)
                 Next
                 For Each objProduct As ItemCASCProduct In objItem.ItemCASCProducts
-                    insertPart(objProduct, strProductTable, intIndex + 1)
+                    insertPart(objProduct, strProductTable, intIndex + 1, strKeys)
                     For Each objAdditional As ItemCASCProductAdditional In objProduct.ItemCASCProductAdditionals
                         objAdditional.SequenceNumber = objProduct.SequenceNumber
-                        insertPart(objAdditional, strAdditionalTable, intIndex + 1)
+                        insertPart(objAdditional, strAdditionalTable, intIndex + 1, strKeys)
                     Next
                 Next
                 For Each objMarks As ItemMarksAndNumbers In objItem.ItemMarksAndNumbers
-                    insertPart(objMarks, strMarksTable, intIndex + 1)
+                    insertPart(objMarks, strMarksTable, intIndex + 1, strKeys)
                 Next
-                insertPart(objItem.ItemCertificate, strCertificateTable, intIndex + 1)
+                insertPart(objItem.ItemCertificate, strCertificateTable, intIndex + 1, strKeys)
                 For Each objDescription As ItemCertificateDescription In objItem.ItemCertificate.ItemDescriptions
-                    insertPart(objDescription, strCertificateDescriptionTable, intIndex + 1)
+                    insertPart(objDescription, strCertificateDescriptionTable, intIndex + 1, strKeys)
                 Next
             Next
         End Sub
@@ -231,7 +228,7 @@ Namespace Global.TradEPermit.UC
         ''' <summary>
         ''' Inserts an item or a part under the declaration's keys and, for a part, the item number.
         ''' </summary>
-        Private Sub insertPart(ByVal objPart As Object, ByVal strTable As String, ByVal intItemNumber As Integer)
+        Private Sub insertPart(ByVal objPart As Object, ByVal strTable As String, ByVal intItemNumber As Integer, ByVal strKeys() As String)
             objPart.JobNumber = strKeys(0)
             objPart.CRNumber = strKeys(1)
             objPart.UserID = strKeys(2)

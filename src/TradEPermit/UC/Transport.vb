@@ -7,12 +7,15 @@ Namespace Global.TradEPermit.UC
     ''' user ID.
     ''' </summary>
     Public Class Transport
-        ''' <summary>The job number of the declaration.</summary>
-        Public Property JobNumber As String = ""
-        ''' <summary>The CR number of the declaration.</summary>
-        Public Property CRNumber As String = ""
-        ''' <summary>The user ID of the declaration.</summary>
-        Public Property UserID As String = ""
+        Inherits DeclarationPart
+
+        ''' <summary>The table of the part.</summary>
+        Protected Overrides ReadOnly Property TableName As String
+            Get
+                Return "ttec_ted_transport"
+            End Get
+        End Property
+
         ''' <summary>"IN" for the inward transport, "OU" for the outward one.</summary>
         Public Property Direction As String = ""
         ''' <summary>The mode of transport.</summary>
@@ -57,33 +60,20 @@ Namespace Global.TradEPermit.UC
     ''' The transports of a declaration, inward before outward.
     ''' </summary>
     Public Class Transports
-        Inherits List(Of Transport)
+        Inherits PartList(Of Transport)
 
-        Private Const strTable As String = "ttec_ted_transport"
-        Private strKeys() As String = {"", "", ""}
+        ''' <summary>The table of the rows.</summary>
+        Protected Overrides ReadOnly Property TableName As String
+            Get
+                Return "ttec_ted_transport"
+            End Get
+        End Property
 
-        ''' <summary>
-        ''' Loads the transports of a declaration, replacing the list's entries.
-        ''' </summary>
-        Public Sub LoadRecord(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String)
-            strKeys = New String() {strJobNumber, strCRNumber, strUserID}
-            Clear()
-            AddRange(DataAccess.LoadAll(Of Transport)(strTable, "Direction", "Job_Number", strJobNumber, "CR_Number", strCRNumber, "User_ID", strUserID))
-        End Sub
-
-        ''' <summary>
-        ''' Replaces the declaration's stored transports by the list's entries. The declaration is the
-        ''' one given to LoadRecord, else the one of the first entry.
-        ''' </summary>
-        Public Sub Save()
-            If strKeys(0) = "" AndAlso Count > 0 Then strKeys = New String() {Item(0).JobNumber, Item(0).CRNumber, Item(0).UserID}
-            DataAccess.Delete(strTable, "Job_Number", strKeys(0), "CR_Number", strKeys(1), "User_ID", strKeys(2))
-            For Each objTransport As Transport In Me
-                objTransport.JobNumber = strKeys(0)
-                objTransport.CRNumber = strKeys(1)
-                objTransport.UserID = strKeys(2)
-                DataAccess.Insert(objTransport, strTable)
-            Next
-        End Sub
+        ''' <summary>The inward transport first, then the outward one.</summary>
+        Protected Overrides ReadOnly Property OrderBy As String
+            Get
+                Return "Direction"
+            End Get
+        End Property
     End Class
 End Namespace
