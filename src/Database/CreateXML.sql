@@ -364,3 +364,22 @@ CREATE TABLE ttec_ted_fee_message_detail (
     Fee_Remarks_1 TEXT,
     Fee_Remarks_2 TEXT
 );
+
+-- The status type and permit number of a STATUS reply, under STATUSA or STATUSR (StatusHeader).
+CREATE TABLE ttec_ted_status_header (
+    Job_Number TEXT,
+    CR_Number TEXT,
+    User_ID TEXT,
+    Message_Type TEXT,
+    Status_Type TEXT,
+    Permit_Number TEXT
+);
+
+-- The licences a fee notification names (FeeMessage.Licence).
+CREATE TABLE ttec_ted_fee_message_licence (
+    Job_Number TEXT,
+    CR_Number TEXT,
+    User_ID TEXT,
+    Sequence_Number INTEGER,
+    ID_Number TEXT
+);

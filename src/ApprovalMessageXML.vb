@@ -1,0 +1,45 @@
+Imports TradEPermit.UC
+Imports System.Text
+
+Public Class ApprovalMessageXML
+
+    ''' <summary>
+    ''' Returns a fragment for the approval report: the ApprovalMessage element (header and status
+    ''' header) followed by one sibling ApprovalMessageDetail element per approval condition, or
+    ''' one empty detail when there is none.
+    ''' </summary>
+    Public Shared Function WriteReportXML(ByVal objApprovalMessage As TradEPermit.UC.ApprovalMessage) As String
+        Dim output As New StringBuilder
+        output.Append("<ApprovalMessage>")
+        output.Append("<MessageReference>" & escapeText(objApprovalMessage.Header.MessageReference) & "</MessageReference>")
+        output.Append("<UCRID>" & escapeText(objApprovalMessage.Header.UCRID) & "</UCRID>")
+        output.Append("<UCRDate>" & escapeText(objApprovalMessage.Header.UCRDate) & "</UCRDate>")
+        output.Append("<UCRSequence>" & escapeText(objApprovalMessage.Header.UCRSequence) & "</UCRSequence>")
+        output.Append("<CommonAccessReference>" & escapeText(objApprovalMessage.Header.MessageType) & "</CommonAccessReference>")
+        output.Append("<StatusType>" & escapeText(objApprovalMessage.StatusHeader.StatusType) & "</StatusType>")
+        output.Append("<PermitNumber>" & escapeText(objApprovalMessage.StatusHeader.PermitNumber) & "</PermitNumber>")
+        output.Append("</ApprovalMessage>")
+
+        For Each objCondition As StatusMessage In objApprovalMessage.StatusMessages
+            output.Append("<ApprovalMessageDetail>")
+            output.Append("<ConditionCode>" & escapeText(objCondition.ConditionCode) & "</ConditionCode>")
+            output.Append("<MessageDescription1>" & escapeText(objCondition.MessageDescription1) & "</MessageDescription1>")
+            output.Append("<MessageDescription2>" & escapeText(objCondition.MessageDescription2) & "</MessageDescription2>")
+            output.Append("</ApprovalMessageDetail>")
+        Next
+
+        If objApprovalMessage.StatusMessages.Count < 1 Then
+            output.Append("<ApprovalMessageDetail><ConditionCode></ConditionCode><MessageDescription1></MessageDescription1><MessageDescription2></MessageDescription2></ApprovalMessageDetail>")
+        End If
+
+        Return output.ToString
+    End Function
+
+    ''' <summary>
+    ''' Escapes the five XML special characters.
+    ''' </summary>
+    Private Shared Function escapeText(ByVal strText As String) As String
+        Return System.Security.SecurityElement.Escape(strText)
+    End Function
+
+End Class
