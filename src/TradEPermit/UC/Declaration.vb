@@ -66,15 +66,9 @@ Namespace Global.TradEPermit.UC
             Cargo.LoadRecord()
             Summary.LoadRecord()
             Certificate.LoadRecord()
-            HeaderRemarks.LoadRecord(strJobNumber, strCRNumber, strUserID)
-            HeaderCustomsProcedureCodes.LoadRecord(strJobNumber, strCRNumber, strUserID)
-            CargoTransportEquipments.LoadRecord(strJobNumber, strCRNumber, strUserID)
-            Transports.LoadRecord(strJobNumber, strCRNumber, strUserID)
-            Parties.LoadRecord(strJobNumber, strCRNumber, strUserID)
-            Licences.LoadRecord(strJobNumber, strCRNumber, strUserID)
-            SupportingDocRefs.LoadRecord(strJobNumber, strCRNumber, strUserID)
-            Invoices.LoadRecord(strJobNumber, strCRNumber, strUserID)
-            Items.LoadRecord(strJobNumber, strCRNumber, strUserID)
+            For Each objList As Object In New Object() {HeaderRemarks, HeaderCustomsProcedureCodes, CargoTransportEquipments, Transports, Parties, Licences, SupportingDocRefs, Invoices, Items}
+                objList.LoadRecord(strJobNumber, strCRNumber, strUserID)
+            Next
         End Sub
 
         ''' <summary>
@@ -106,22 +100,9 @@ Namespace Global.TradEPermit.UC
                 objPart.UserID = strUserID
                 objPart.Update()
             Next
-            HeaderRemarks.Save(strJobNumber, strCRNumber, strUserID)
-            HeaderCustomsProcedureCodes.Save(strJobNumber, strCRNumber, strUserID)
-            CargoTransportEquipments.Save(strJobNumber, strCRNumber, strUserID)
-            Parties.Save(strJobNumber, strCRNumber, strUserID)
-            Licences.Save(strJobNumber, strCRNumber, strUserID)
-            SupportingDocRefs.Save(strJobNumber, strCRNumber, strUserID)
-            For Each objList As IEnumerable In New IEnumerable() {Transports, Invoices, Items}
-                For Each objEntry As Object In objList
-                    objEntry.JobNumber = strJobNumber
-                    objEntry.CRNumber = strCRNumber
-                    objEntry.UserID = strUserID
-                Next
+            For Each objList As Object In New Object() {HeaderRemarks, HeaderCustomsProcedureCodes, CargoTransportEquipments, Transports, Parties, Licences, SupportingDocRefs, Invoices, Items}
+                objList.Save(strJobNumber, strCRNumber, strUserID)
             Next
-            Transports.Save()
-            Invoices.Save()
-            Items.Save()
         End Sub
     End Class
 End Namespace
