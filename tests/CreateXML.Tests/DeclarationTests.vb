@@ -231,4 +231,28 @@ Public Class DeclarationTests
         Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.CertificateXML.WriteCertificateXMLReport(objLoaded.Header))
         Assert.Equal("C123", PartWriterTests.Texts(xeRoot, "CertificateNumber")(0))
     End Sub
+
+    ''' <summary>
+    ''' The declaration file routes an update on its indicator code: a cancellation (CNL) sends the
+    ''' cancellation part, FRF, PRG and PRS of a payment update the refund-only part, any other
+    ''' code the whole declaration.
+    ''' </summary>
+    <Fact>
+    Public Sub UpdatesRouteOnIndicatorCode()
+        Dim strFolder As String = TestDatabase.Create()
+        Dim strRoutes()() As String = {New String() {"IPTUPD", "CNL", "Cancellation"}, New String() {"IPTUPD", "PRG", "RefundOnly"}, New String() {"IPTUPD", "AMD", "Declaration"},
+            New String() {"INPUPD", "CNL", "Cancellation"}, New String() {"INPUPD", "PRG", "Declaration"}, New String() {"OUTUPD", "CNL", "Cancellation"},
+            New String() {"OUTUPD", "AMD", "Declaration"}, New String() {"TNPUPD", "CNL", "Cancellation"}, New String() {"TNPUPD", "AMD", "Declaration"}}
+        For Each strRoute As String() In strRoutes
+            store(New InPayment("J1", "CR1", "U1", strRoute(0)), "", "")
+            Dim objUpdate As New Update("J1", "CR1", "U1", False) With {.UpdateIndicatorCode = strRoute(1)}
+            objUpdate.Update()
+            CreateXML.NewTradeNetDeclarationXML.WriteNewTradeNetDeclarationWithAttachment("1", "S1", "R1", 1, New TradeNetMessage("J1", "CR1", "U1", strRoute(0), False), strFolder.TrimEnd("/"c), "C1")
+            Dim xeRoot As XElement = XElement.Load(strFolder & "J1.xml")
+            Assert.Equal(strRoute(1), PartWriterTests.Texts(xeRoot, "UpdateIndicatorCode")(0))
+            For Each strPart As String In New String() {"Cancellation", "RefundOnly", "Declaration"}
+                Assert.Equal(strPart = strRoute(2), PartWriterTests.Texts(xeRoot, strPart).Length > 0)
+            Next
+        Next
+    End Sub
 End Class
