@@ -212,7 +212,7 @@ Public Class DeclarationTests
     End Sub
 
     ''' <summary>
-    ''' The approval of a certificate of origin keeps its number in the declaration's header,
+    ''' The approval of a certificate of origin keeps its number in its permit row (its Header),
     ''' where CertificateXML's report finds it.
     ''' </summary>
     <Fact>
@@ -228,7 +228,7 @@ Public Class DeclarationTests
         objLoaded.LoadRecord("J1", "CR1", "U1", "COODCI")
         Assert.Equal("C123", objLoaded.HeaderPermitNumber)
         Assert.Equal("X1", objLoaded.Header.SCApprovalConditions(0).ConditionCode)
-        Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.CertificateXML.WriteCertificateXMLReport(objLoaded.Header))
+        Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.CertificateXML.WriteCertificateXMLReport(objLoaded.CertificateOfOrigin.Header))
         Assert.Equal("C123", PartWriterTests.Texts(xeRoot, "CertificateNumber")(0))
     End Sub
 

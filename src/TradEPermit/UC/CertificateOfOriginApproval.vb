@@ -1,7 +1,8 @@
 Namespace Global.TradEPermit.UC
     ''' <summary>
-    ''' The approval of a certificate of origin (COODCI): the declaration approved, whose header
-    ''' carries the certificate number, the approval date and the SC approval conditions.
+    ''' The approval of a certificate of origin (COODCI): the declaration approved and the permit
+    ''' row, called its Header, that carries the certificate number, the approval date and the SC
+    ''' approval conditions.
     ''' </summary>
     Public Class CertificateOfOriginApproval
         Inherits DeclarationPermit(Of CertificateOfOrigin)
@@ -28,43 +29,19 @@ Namespace Global.TradEPermit.UC
             End Get
         End Property
 
-        ''' <summary>The header of the declaration approved, which the approval fills.</summary>
-        Public ReadOnly Property Header As Header
+        ''' <summary>The approval's permit row: certificate number, approval date, SC conditions.</summary>
+        Public ReadOnly Property Header As Permit
             Get
-                Return mobjDeclaration.Header
+                Return Permit
             End Get
         End Property
 
-        ''' <summary>The certificate number of the header.</summary>
-        Public Overrides ReadOnly Property HeaderCertificateNumber As String
-            Get
-                Return Header.CertificateNumber
-            End Get
-        End Property
-
-        ''' <summary>The certificate number of the header, the number of the approval.</summary>
+        ''' <summary>The certificate number, the number the approval grants.</summary>
         Public Overrides ReadOnly Property HeaderPermitNumber As String
             Get
-                Return Header.CertificateNumber
+                Return Permit.CertificateNumber
             End Get
         End Property
-
-        ''' <summary>The approval date of the header.</summary>
-        Protected Overrides ReadOnly Property ApprovalDate As Date
-            Get
-                Return Header.PermitApprovalDate
-            End Get
-        End Property
-
-        ''' <summary>Loads the header's SC approval conditions.</summary>
-        Protected Overrides Sub LoadParts(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String)
-            Header.SCApprovalConditions.LoadRecord(strJobNumber, strCRNumber, strUserID, "SCA")
-        End Sub
-
-        ''' <summary>Saves the header's SC approval conditions.</summary>
-        Protected Overrides Sub SaveParts()
-            Header.SCApprovalConditions.Update(Header.JobNumber, Header.CRNumber, Header.UserID, "SCA")
-        End Sub
     End Class
 
     ''' <summary>

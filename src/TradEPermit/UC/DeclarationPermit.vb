@@ -37,22 +37,16 @@ Namespace Global.TradEPermit.UC
             End Get
         End Property
 
-        ''' <summary>The approval date the reports show.</summary>
-        Protected Overridable ReadOnly Property ApprovalDate As Date
-            Get
-                Return Permit.PermitApprovalDate
-            End Get
-        End Property
 
         ''' <summary>The permit's approval date, dd/MM/yyyy; empty when unset.</summary>
         Public ReadOnly Property HeaderApprovalDate As String
             Get
-                Return DateText(ApprovalDate)
+                Return DateText(Permit.PermitApprovalDate)
             End Get
         End Property
 
         ''' <summary>The permit's certificate number.</summary>
-        Public Overridable ReadOnly Property HeaderCertificateNumber As String
+        Public ReadOnly Property HeaderCertificateNumber As String
             Get
                 Return Permit.CertificateNumber
             End Get
@@ -335,7 +329,7 @@ Namespace Global.TradEPermit.UC
         End Sub
 
         ''' <summary>Loads the parts beside the declaration: the permit and any update part.</summary>
-        Protected Overridable Sub LoadParts(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String)
+        Private Sub LoadParts(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String)
             Permit.JobNumber = strJobNumber
             Permit.CRNumber = strCRNumber
             Permit.UserID = strUserID
@@ -356,7 +350,7 @@ Namespace Global.TradEPermit.UC
         End Sub
 
         ''' <summary>Saves the permit and any update part under the job's keys.</summary>
-        Protected Overridable Sub SaveParts()
+        Private Sub SaveParts()
             Permit.JobNumber = mobjDeclaration.Header.JobNumber
             Permit.CRNumber = mobjDeclaration.Header.CRNumber
             Permit.UserID = mobjDeclaration.Header.UserID

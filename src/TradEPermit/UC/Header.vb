@@ -57,8 +57,6 @@ Namespace Global.TradEPermit.UC
         Public Property SubmissionDatetime As Date = CalnoRixConstant.MinDate
         ''' <summary>True when the declaration comes with a certificate of origin.</summary>
         Public Property WithCOIndicator As Boolean
-        ''' <summary>The SC approval conditions of a certificate of origin approval (not a column).</summary>
-        Public Property SCApprovalConditions As New PermitApprovalConditions
 
         ''' <summary>The table of the part.</summary>
         Protected Overrides ReadOnly Property TableName As String

@@ -5,6 +5,11 @@ Namespace Global.TradEPermit.UC
     Public Class InNonPaymentPermit
         Inherits DeclarationPermit(Of InNonPayment)
 
+        ''' <summary>An empty permit under INPPMT, to be loaded.</summary>
+        Public Sub New()
+            Me.New("", "", "", "INPPMT")
+        End Sub
+
         ''' <summary>An empty permit of the job under INPPMT.</summary>
         Public Sub New(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String)
             Me.New(strJobNumber, strCRNumber, strUserID, "INPPMT")

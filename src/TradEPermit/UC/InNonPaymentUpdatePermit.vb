@@ -5,6 +5,11 @@ Namespace Global.TradEPermit.UC
     Public Class InNonPaymentUpdatePermit
         Inherits DeclarationPermit(Of InNonPayment)
 
+        ''' <summary>An empty permit under INPUPT, to be loaded.</summary>
+        Public Sub New()
+            Me.New("", "", "", "INPUPT")
+        End Sub
+
         ''' <summary>An empty permit of the job under INPUPT.</summary>
         Public Sub New(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String)
             Me.New(strJobNumber, strCRNumber, strUserID, "INPUPT")

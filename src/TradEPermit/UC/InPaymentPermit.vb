@@ -5,6 +5,11 @@ Namespace Global.TradEPermit.UC
     Public Class InPaymentPermit
         Inherits DeclarationPermit(Of InPayment)
 
+        ''' <summary>An empty permit under IPTPMT, to be loaded.</summary>
+        Public Sub New()
+            Me.New("", "", "", "IPTPMT")
+        End Sub
+
         ''' <summary>An empty permit of the job under IPTPMT.</summary>
         Public Sub New(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String)
             Me.New(strJobNumber, strCRNumber, strUserID, "IPTPMT")

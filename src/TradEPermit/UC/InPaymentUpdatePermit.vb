@@ -5,6 +5,11 @@ Namespace Global.TradEPermit.UC
     Public Class InPaymentUpdatePermit
         Inherits DeclarationPermit(Of InPayment)
 
+        ''' <summary>An empty permit under IPTUPT, to be loaded.</summary>
+        Public Sub New()
+            Me.New("", "", "", "IPTUPT")
+        End Sub
+
         ''' <summary>An empty permit of the job under IPTUPT.</summary>
         Public Sub New(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String)
             Me.New(strJobNumber, strCRNumber, strUserID, "IPTUPT")
@@ -24,6 +29,13 @@ Namespace Global.TradEPermit.UC
             Set(ByVal value As Update)
                 mobjUpdate = value
             End Set
+        End Property
+
+        ''' <summary>The indicator code of the update part.</summary>
+        Public ReadOnly Property UpdateUpdateIndicator As String
+            Get
+                Return mobjUpdate.UpdateIndicatorCode
+            End Get
         End Property
 
         ''' <summary>The approved declaration.</summary>

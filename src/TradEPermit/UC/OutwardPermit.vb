@@ -5,6 +5,11 @@ Namespace Global.TradEPermit.UC
     Public Class OutwardPermit
         Inherits DeclarationPermit(Of Outward)
 
+        ''' <summary>An empty permit under OUTPMT, to be loaded.</summary>
+        Public Sub New()
+            Me.New("", "", "", "OUTPMT")
+        End Sub
+
         ''' <summary>An empty permit of the job under OUTPMT.</summary>
         Public Sub New(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String)
             Me.New(strJobNumber, strCRNumber, strUserID, "OUTPMT")

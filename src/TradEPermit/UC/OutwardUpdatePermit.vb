@@ -5,6 +5,11 @@ Namespace Global.TradEPermit.UC
     Public Class OutwardUpdatePermit
         Inherits DeclarationPermit(Of Outward)
 
+        ''' <summary>An empty permit under OUTUPT, to be loaded.</summary>
+        Public Sub New()
+            Me.New("", "", "", "OUTUPT")
+        End Sub
+
         ''' <summary>An empty permit of the job under OUTUPT.</summary>
         Public Sub New(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String)
             Me.New(strJobNumber, strCRNumber, strUserID, "OUTUPT")

@@ -5,6 +5,11 @@ Namespace Global.TradEPermit.UC
     Public Class TranshipmentMovementPermit
         Inherits DeclarationPermit(Of TranshipmentMovement)
 
+        ''' <summary>An empty permit under TNPPMT, to be loaded.</summary>
+        Public Sub New()
+            Me.New("", "", "", "TNPPMT")
+        End Sub
+
         ''' <summary>An empty permit of the job under TNPPMT.</summary>
         Public Sub New(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String)
             Me.New(strJobNumber, strCRNumber, strUserID, "TNPPMT")

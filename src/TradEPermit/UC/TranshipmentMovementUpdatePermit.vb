@@ -5,6 +5,11 @@ Namespace Global.TradEPermit.UC
     Public Class TranshipmentMovementUpdatePermit
         Inherits DeclarationPermit(Of TranshipmentMovement)
 
+        ''' <summary>An empty permit under TNPUPT, to be loaded.</summary>
+        Public Sub New()
+            Me.New("", "", "", "TNPUPT")
+        End Sub
+
         ''' <summary>An empty permit of the job under TNPUPT.</summary>
         Public Sub New(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String)
             Me.New(strJobNumber, strCRNumber, strUserID, "TNPUPT")
