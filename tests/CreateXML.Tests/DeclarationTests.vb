@@ -255,4 +255,27 @@ Public Class DeclarationTests
             Next
         Next
     End Sub
+
+    ''' <summary>
+    ''' A received inward payment permit is saved whole by its reader: the approved declaration
+    ''' into the job's rows (the job is the reference date and sequence), and its permit.
+    ''' </summary>
+    <Fact>
+    Public Sub InPaymentPermitResponseSavedWhole()
+        Dim strFolder As String = TestDatabase.Create()
+        Dim objSent As New TradeNetMessage("202403050001", "CR1", "U1", "IPTPMT", False) With {.MessageStatus = "S"}
+        objSent.Update()
+        IO.File.WriteAllText(strFolder & "recv.xml", "<TradenetResponse xmlns:cbc=""urn:cbc"" xmlns:cac=""urn:cac"" xmlns:ipt=""urn:ipt""><cbc:RecipientID>R1</cbc:RecipientID>" &
+            "<OutboundMessage><ipt:InPaymentPermit><ipt:Declaration><ipt:Header><cbc:CommonAccessReference>IPTPMT</cbc:CommonAccessReference>" &
+            "<cac:UniqueReferenceNumber><cbc:ID>CR1</cbc:ID><cbc:Date>20240305</cbc:Date><cbc:SequenceNumeric>1</cbc:SequenceNumeric></cac:UniqueReferenceNumber></ipt:Header>" &
+            "<ipt:Party><cac:ImporterParty><cac:PartyName><cbc:Name>IMPORTER</cbc:Name></cac:PartyName></cac:ImporterParty></ipt:Party></ipt:Declaration>" &
+            "<cac:Permit><cbc:PermitNumber>PN1</cbc:PermitNumber></cac:Permit></ipt:InPaymentPermit></OutboundMessage></TradenetResponse>")
+        CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
+
+        Dim objPermit As New InPaymentPermit("202403050001", "CR1", "U1", "IPTPMT")
+        objPermit.LoadRecord("202403050001", "CR1", "U1", "IPTPMT")
+        Assert.Equal("PN1", objPermit.HeaderPermitNumber)
+        Assert.Equal("IMPORTER", objPermit.HeaderImporterName)
+        Assert.Equal("R", objPermit.TradeNetMessageStatus)
+    End Sub
 End Class
