@@ -37,7 +37,6 @@ Namespace Global.TradEPermit.UC
             End Get
         End Property
 
-
         ''' <summary>The permit's approval date, dd/MM/yyyy; empty when unset.</summary>
         Public ReadOnly Property HeaderApprovalDate As String
             Get
@@ -307,7 +306,7 @@ Namespace Global.TradEPermit.UC
         End Property
 
         ''' <summary>A date as dd/MM/yyyy; empty for MinDate.</summary>
-        Protected Shared Function DateText(ByVal dteValue As Date) As String
+        Private Shared Function DateText(ByVal dteValue As Date) As String
             If dteValue = CalnoRixConstant.MinDate Then Return ""
             Return dteValue.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
         End Function
