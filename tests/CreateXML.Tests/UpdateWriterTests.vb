@@ -51,4 +51,32 @@ Public Class UpdateWriterTests
             Assert.Equal(New String() {strCode}, PartWriterTests.Texts(xeRoot, "UpdateIndicatorCode"))
         Next
     End Sub
+    ''' <summary>
+    ''' CancellationXML writes a stored header and its declarant, with no header block for a party
+    ''' alone, and its report writes each code beside the text the lookup files give it.
+    ''' </summary>
+    <Fact>
+    Public Sub CancellationWritesStoredHeaderAndLookedUpCodes()
+        TestDatabase.Create()
+        Dim objStored As New Header("J1", "CR1", "U1", False) With {.MessageType = "IPTUPD", .UCRID = "U<1>", .CancellationReasonCode = "01"}
+        objStored.Update()
+        Dim objParties As New Parties
+        objParties.Add(New Party With {.Type = "DT", .Name1 = "Tan", .TelephoneNumber = "6123"})
+        objParties.Save("J1", "CR1", "U1")
+        objParties.LoadRecord("J1", "CR1", "U1")
+        Dim objHeader As New Header("J1", "CR1", "U1", False) With {.MessageType = "IPTUPD"}
+        objHeader.LoadRecord()
+
+        Dim xeRoot As XElement = PartWriterTests.Parse(CreateXML.CancellationXML.WriteCancellation(objHeader, objParties.GetItem("J1CR1U1DT")))
+        Assert.Equal("U<1>", PartWriterTests.Texts(xeRoot, "ID")(0))
+        Assert.Equal("01", PartWriterTests.Texts(xeRoot, "CancellationReasonCode")(0))
+        Assert.Equal(New String() {"Tan"}, PartWriterTests.Texts(xeRoot, "Name"))
+        xeRoot = PartWriterTests.Parse(CreateXML.CancellationXML.WriteCancellation(New Header, objParties(0)))
+        Assert.Empty(PartWriterTests.Texts(xeRoot, "DeclarationIndicator"))
+        Assert.Equal("6123", PartWriterTests.Texts(xeRoot, "Telephone")(0))
+
+        xeRoot = PartWriterTests.Parse(CreateXML.CancellationXML.WriteCancellationReport("CNL", "P1", "P2", "01"))
+        Assert.Equal("Cancellation", PartWriterTests.Texts(xeRoot, "UpdateCondition")(0))
+        Assert.Equal("Duplicate declaration", PartWriterTests.Texts(xeRoot, "CancellationReason")(0))
+    End Sub
 End Class
