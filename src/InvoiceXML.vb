@@ -13,14 +13,14 @@ Public Class InvoiceXML
     ''' have two decimals and always carry their currencyID.
     ''' </summary>
     Public Shared Function WriteInvoice(ByVal objInvoices As Invoices, ByVal strCode As String) As String
-        XMLText.CheckCode(strCode)
+        WriterText.CheckCode(strCode)
         Dim strBuilder As New StringBuilder
         For Each objInvoice As Invoice In objInvoices
-            strBuilder.Append(XMLText.Wrap("cac:Invoice", XMLText.Element("cbc:InvoiceNumber", objInvoice.InvoiceNumber) &
-                XMLText.DateElement("cbc:InvoiceDate", objInvoice.InvoiceDate) &
-                XMLText.Wrap("cac:SupplierManufacturerParty", XMLText.Element("cbc:CodeValue", objInvoice.SupplierManufacturerCode) &
-                             XMLText.Element("cbc:Name", objInvoice.SupplierManufacturerName1) & XMLText.Element("cbc:Name", objInvoice.SupplierManufacturerName2)) &
-                XMLText.Element("cbc:UnitPriceTermValue", objInvoice.UnitPriceTermType) &
+            strBuilder.Append(WriterText.Wrap("cac:Invoice", WriterText.Element("cbc:InvoiceNumber", objInvoice.InvoiceNumber) &
+                WriterText.DateElement("cbc:InvoiceDate", objInvoice.InvoiceDate) &
+                WriterText.Wrap("cac:SupplierManufacturerParty", WriterText.Element("cbc:CodeValue", objInvoice.SupplierManufacturerCode) &
+                             WriterText.Element("cbc:Name", objInvoice.SupplierManufacturerName1) & WriterText.Element("cbc:Name", objInvoice.SupplierManufacturerName2)) &
+                WriterText.Element("cbc:UnitPriceTermValue", objInvoice.UnitPriceTermType) &
                 writeCharge("cac:TotalInvoiceValue", objInvoice.TotalInvoiceAmount, objInvoice.TotalInvoiceCurrencyCode, objInvoice.TotalInvoiceExchangeRate, 0) &
                 writeCharge("cac:FreightCharge", objInvoice.FreightChargeAmount, objInvoice.FreightChargeCurrencyCode, objInvoice.FreightChargeExchangeRate, objInvoice.FreightChargePercent) &
                 writeCharge("cac:InsuranceCharge", objInvoice.InsuranceChargeAmount, objInvoice.InsuranceChargeCurrencyCode, objInvoice.InsuranceChargeExchangeRate, objInvoice.InsuranceChargePercent) &
@@ -33,9 +33,9 @@ Public Class InvoiceXML
     ''' An amount with its currency, exchange rate and percentage, or "" when all are zero.
     ''' </summary>
     Private Shared Function writeCharge(ByVal strName As String, ByVal dblAmount As Double, ByVal strCurrencyCode As String, ByVal dblExchangeRate As Double, ByVal dblPercent As Double) As String
-        Return XMLText.Wrap(strName, XMLText.NumberElement("cbc:Amount", dblAmount, "############0.00", "currencyID", strCurrencyCode) &
-                            XMLText.NumberElement("cbc:ExchangeRate", dblExchangeRate, "0.######") &
-                            XMLText.NumberElement("cbc:ChargePercent", dblPercent, "0.##"))
+        Return WriterText.Wrap(strName, WriterText.NumberElement("cbc:Amount", dblAmount, "############0.00", "currencyID", strCurrencyCode) &
+                            WriterText.NumberElement("cbc:ExchangeRate", dblExchangeRate, "0.######") &
+                            WriterText.NumberElement("cbc:ChargePercent", dblPercent, "0.##"))
     End Function
 
     ''' <summary>
@@ -49,27 +49,27 @@ Public Class InvoiceXML
         If lstInvoices.Count = 0 Then lstInvoices.Add(New Invoice)
         For Each objInvoice As Invoice In lstInvoices
             strBuilder.Append("<cac:Invoice>")
-            strBuilder.Append(XMLText.ReportElement("cbc:InvoiceNumber", objInvoice.InvoiceNumber))
-            strBuilder.Append(XMLText.ReportElement("cbc:InvoiceDate", objInvoice.InvoiceDate))
-            strBuilder.Append(XMLText.ReportElement("cbc:SupplierManufacturerCode", objInvoice.SupplierManufacturerCode))
-            strBuilder.Append(XMLText.ReportElement("cbc:SupplierManufacturerName1", objInvoice.SupplierManufacturerName1))
-            strBuilder.Append(XMLText.ReportElement("cbc:SupplierManufacturerName2", objInvoice.SupplierManufacturerName2))
-            strBuilder.Append(XMLText.ReportElement("cbc:UnitPriceTermValue", objInvoice.UnitPriceTermType))
-            strBuilder.Append(XMLText.ReportElement("cbc:TotalInvoiceAmount", objInvoice.TotalInvoiceAmount))
-            strBuilder.Append(XMLText.ReportElement("cbc:TotalInvoiceCurrencyCode", objInvoice.TotalInvoiceCurrencyCode))
-            strBuilder.Append(XMLText.ReportElement("cbc:TotalInvoiceExchangeRate", Format(objInvoice.TotalInvoiceExchangeRate, "0.######")))
-            strBuilder.Append(XMLText.ReportElement("cbc:FreightChargeAmount", objInvoice.FreightChargeAmount))
-            strBuilder.Append(XMLText.ReportElement("cbc:FreightChargeCurrencyCode", objInvoice.FreightChargeCurrencyCode))
-            strBuilder.Append(XMLText.ReportElement("cbc:FreightChargeExchangeRate", Format(objInvoice.FreightChargeExchangeRate, "0.######")))
-            strBuilder.Append(XMLText.ReportElement("cbc:FreightChargePercent", objInvoice.FreightChargePercent))
-            strBuilder.Append(XMLText.ReportElement("cbc:InsuranceChargeAmount", objInvoice.InsuranceChargeAmount))
-            strBuilder.Append(XMLText.ReportElement("cbc:InsuranceChargeCurrencyCode", objInvoice.InsuranceChargeCurrencyCode))
-            strBuilder.Append(XMLText.ReportElement("cbc:InsuranceChargeExchangeRate", Format(objInvoice.InsuranceChargeExchangeRate, "0.######")))
-            strBuilder.Append(XMLText.ReportElement("cbc:InsuranceChargePercent", objInvoice.InsuranceChargePercent))
-            strBuilder.Append(XMLText.ReportElement("cbc:OtherTaxableChargeAmount", objInvoice.OtherTaxableChargeAmount))
-            strBuilder.Append(XMLText.ReportElement("cbc:OtherTaxableChargeCurrencyCode", objInvoice.OtherTaxableChargeCurrencyCode))
-            strBuilder.Append(XMLText.ReportElement("cbc:OtherTaxableChargeExchangeRate", Format(objInvoice.OtherTaxableChargeExchangeRate, "0.######")))
-            strBuilder.Append(XMLText.ReportElement("cbc:OtherTaxableChargePercent", objInvoice.OtherTaxableChargePercent))
+            strBuilder.Append(WriterText.ReportElement("cbc:InvoiceNumber", objInvoice.InvoiceNumber))
+            strBuilder.Append(WriterText.ReportElement("cbc:InvoiceDate", objInvoice.InvoiceDate))
+            strBuilder.Append(WriterText.ReportElement("cbc:SupplierManufacturerCode", objInvoice.SupplierManufacturerCode))
+            strBuilder.Append(WriterText.ReportElement("cbc:SupplierManufacturerName1", objInvoice.SupplierManufacturerName1))
+            strBuilder.Append(WriterText.ReportElement("cbc:SupplierManufacturerName2", objInvoice.SupplierManufacturerName2))
+            strBuilder.Append(WriterText.ReportElement("cbc:UnitPriceTermValue", objInvoice.UnitPriceTermType))
+            strBuilder.Append(WriterText.ReportElement("cbc:TotalInvoiceAmount", objInvoice.TotalInvoiceAmount))
+            strBuilder.Append(WriterText.ReportElement("cbc:TotalInvoiceCurrencyCode", objInvoice.TotalInvoiceCurrencyCode))
+            strBuilder.Append(WriterText.ReportElement("cbc:TotalInvoiceExchangeRate", Format(objInvoice.TotalInvoiceExchangeRate, "0.######")))
+            strBuilder.Append(WriterText.ReportElement("cbc:FreightChargeAmount", objInvoice.FreightChargeAmount))
+            strBuilder.Append(WriterText.ReportElement("cbc:FreightChargeCurrencyCode", objInvoice.FreightChargeCurrencyCode))
+            strBuilder.Append(WriterText.ReportElement("cbc:FreightChargeExchangeRate", Format(objInvoice.FreightChargeExchangeRate, "0.######")))
+            strBuilder.Append(WriterText.ReportElement("cbc:FreightChargePercent", objInvoice.FreightChargePercent))
+            strBuilder.Append(WriterText.ReportElement("cbc:InsuranceChargeAmount", objInvoice.InsuranceChargeAmount))
+            strBuilder.Append(WriterText.ReportElement("cbc:InsuranceChargeCurrencyCode", objInvoice.InsuranceChargeCurrencyCode))
+            strBuilder.Append(WriterText.ReportElement("cbc:InsuranceChargeExchangeRate", Format(objInvoice.InsuranceChargeExchangeRate, "0.######")))
+            strBuilder.Append(WriterText.ReportElement("cbc:InsuranceChargePercent", objInvoice.InsuranceChargePercent))
+            strBuilder.Append(WriterText.ReportElement("cbc:OtherTaxableChargeAmount", objInvoice.OtherTaxableChargeAmount))
+            strBuilder.Append(WriterText.ReportElement("cbc:OtherTaxableChargeCurrencyCode", objInvoice.OtherTaxableChargeCurrencyCode))
+            strBuilder.Append(WriterText.ReportElement("cbc:OtherTaxableChargeExchangeRate", Format(objInvoice.OtherTaxableChargeExchangeRate, "0.######")))
+            strBuilder.Append(WriterText.ReportElement("cbc:OtherTaxableChargePercent", objInvoice.OtherTaxableChargePercent))
             strBuilder.Append("</cac:Invoice>")
         Next
         Return strBuilder.ToString

@@ -18,87 +18,87 @@ Public Class ItemXML
     ''' items carry no cac:Tariff and no cac:TariffRefund.
     ''' </summary>
     Public Shared Function WriteItem(ByVal objItems As Items, ByVal strCode As String, ByVal strReleaseLocationCode As String, ByVal strReleaseLocationCategory As String) As String
-        strCode = XMLText.CheckCode(strCode)
+        strCode = WriterText.CheckCode(strCode)
         Dim blnDutyFree As Boolean = Len(Trim(strReleaseLocationCode)) > 0 Or Len(Trim(strReleaseLocationCategory)) > 0
         Dim blnImport As Boolean = strCode = "ipt" Or strCode = "inp"
         Dim strBuilder As New StringBuilder
         For Each objItem As Item In objItems
             strBuilder.Append("<" & strCode & ":Item>")
             If objItem.SequenceNumber > 0 Then strBuilder.Append("<cbc:ItemSequenceNumeric>" & objItem.SequenceNumber & "</cbc:ItemSequenceNumeric>")
-            strBuilder.Append(XMLText.Element("cbc:ItemHarmonizedSystemCode", objItem.HSCode))
+            strBuilder.Append(WriterText.Element("cbc:ItemHarmonizedSystemCode", objItem.HSCode))
             If strCode = "coo" Then
                 strBuilder.Append(quantity("cbc:HarmonizedSystemQuantity", objItem.ItemQuantity, objItem.ItemUOM))
-                strBuilder.Append(XMLText.Element("cbc:OriginCountry", objItem.CountryOrigin))
-                strBuilder.Append(XMLText.NumberElement("cbc:ItemCIFFOBValue", objItem.CIFFOBAmount, "############0.00"))
+                strBuilder.Append(WriterText.Element("cbc:OriginCountry", objItem.CountryOrigin))
+                strBuilder.Append(WriterText.NumberElement("cbc:ItemCIFFOBValue", objItem.CIFFOBAmount, "############0.00"))
                 strBuilder.Append(writeMarks(objItem))
             Else
                 ' The readers cut a description into 50-character slices; joined again they give it back.
                 For Each objDescription As ItemDescription In objItem.ItemDescriptions
-                    strBuilder.Append(XMLText.Element("cbc:GoodsDescription", objDescription.Description1 & objDescription.Description2 & objDescription.Description3 &
+                    strBuilder.Append(WriterText.Element("cbc:GoodsDescription", objDescription.Description1 & objDescription.Description2 & objDescription.Description3 &
                         objDescription.Description4 & objDescription.Description5 & objDescription.Description6 & objDescription.Description7 &
                         objDescription.Description8 & objDescription.Description9 & objDescription.Description10 & objDescription.Description11))
                 Next
-                strBuilder.Append(XMLText.Wrap("cac:ItemQuantity", quantity("cbc:HarmonizedSystemQuantity", objItem.ItemQuantity, objItem.ItemUOM) &
+                strBuilder.Append(WriterText.Wrap("cac:ItemQuantity", quantity("cbc:HarmonizedSystemQuantity", objItem.ItemQuantity, objItem.ItemUOM) &
                     quantity("cbc:TotalDutiableQuantity", objItem.TotalDutiableQuantity, objItem.TotalDutiableUOM) &
                     quantity("cbc:DutiableQuantity", objItem.DutiableQuantity, objItem.DutiableUOM) &
-                    XMLText.NumberElement("cbc:AlcoholPercent", objItem.AlcoholPercentQuantity, "0.##")))
-                strBuilder.Append(XMLText.Element("cbc:OriginCountry", objItem.CountryOrigin))
+                    WriterText.NumberElement("cbc:AlcoholPercent", objItem.AlcoholPercentQuantity, "0.##")))
+                strBuilder.Append(WriterText.Element("cbc:OriginCountry", objItem.CountryOrigin))
                 Dim strPrices As String = ""
                 Dim strOptionalCharge As String = ""
                 If strCode <> "out" Then
-                    strPrices = XMLText.NumberElement("cbc:LastSellingPriceValue", objItem.LastSellingPriceAmount, "############0.00") &
+                    strPrices = WriterText.NumberElement("cbc:LastSellingPriceValue", objItem.LastSellingPriceAmount, "############0.00") &
                         charge("cac:UnitPriceValue", objItem.UnitPriceAmount, objItem.UnitPriceCurrencyCode, objItem.UnitPriceExchangeRate)
                     strOptionalCharge = charge("cac:OptionalItemCharge", objItem.OptionalItemChargeAmount, objItem.OptionalItemChargeCurrencyCode, objItem.OptionalItemChargeExchangeRate)
                 End If
-                strBuilder.Append(XMLText.Wrap("cac:TransactionValue", XMLText.NumberElement("cbc:ItemCIFFOBValue", objItem.CIFFOBAmount, "############0.00") & strPrices))
+                strBuilder.Append(WriterText.Wrap("cac:TransactionValue", WriterText.NumberElement("cbc:ItemCIFFOBValue", objItem.CIFFOBAmount, "############0.00") & strPrices))
                 strBuilder.Append(strOptionalCharge)
                 For Each objProduct As ItemCASCProduct In objItem.ItemCASCProducts
-                    Dim strProduct As String = XMLText.Element("cbc:CASCProductCode", objProduct.CASCProductCode) &
+                    Dim strProduct As String = WriterText.Element("cbc:CASCProductCode", objProduct.CASCProductCode) &
                         quantity("cbc:CASCProductQuantity", objProduct.CASCProductQuantity, objProduct.CASCProductUOM)
                     For Each objAdditional As ItemCASCProductAdditional In objProduct.ItemCASCProductAdditionals
-                        strProduct = strProduct & XMLText.Wrap("cac:AdditionalCASCIdentification", XMLText.Element("cbc:CASCCodeOne", objAdditional.CASCCodeOne) &
-                            XMLText.Element("cbc:CASCCodeTwo", objAdditional.CASCCodeTwo) & XMLText.Element("cbc:CASCCodeThree", objAdditional.CASCCodeThree)) &
-                            XMLText.Wrap("cac:EndUseDescription", XMLText.Element("cbc:EndUseLine", objAdditional.EndUseDescription1))
+                        strProduct = strProduct & WriterText.Wrap("cac:AdditionalCASCIdentification", WriterText.Element("cbc:CASCCodeOne", objAdditional.CASCCodeOne) &
+                            WriterText.Element("cbc:CASCCodeTwo", objAdditional.CASCCodeTwo) & WriterText.Element("cbc:CASCCodeThree", objAdditional.CASCCodeThree)) &
+                            WriterText.Wrap("cac:EndUseDescription", WriterText.Element("cbc:EndUseLine", objAdditional.EndUseDescription1))
                     Next
-                    strBuilder.Append(XMLText.Wrap("cac:CASCProduct", strProduct))
+                    strBuilder.Append(WriterText.Wrap("cac:CASCProduct", strProduct))
                 Next
-                strBuilder.Append(XMLText.Element("cbc:BrandName", objItem.BrandName))
-                strBuilder.Append(XMLText.Element("cbc:ModelDescription", objItem.ModelDescription))
+                strBuilder.Append(WriterText.Element("cbc:BrandName", objItem.BrandName))
+                strBuilder.Append(WriterText.Element("cbc:ModelDescription", objItem.ModelDescription))
                 If Trim(objItem.DangerousGoodsIndicator) = "Y" Then strBuilder.Append("<cbc:DangerousGoodsIndicator>true</cbc:DangerousGoodsIndicator>")
-                strBuilder.Append(XMLText.Wrap("cac:PackingDescription", quantity("cbc:OuterPackQuantity", objItem.OuterPackQuantity, objItem.OuterPackUOM) &
+                strBuilder.Append(WriterText.Wrap("cac:PackingDescription", quantity("cbc:OuterPackQuantity", objItem.OuterPackQuantity, objItem.OuterPackUOM) &
                     quantity("cbc:InPackQuantity", objItem.InPackQuantity, objItem.InPackUOM) & quantity("cbc:InnerPackQuantity", objItem.InnerPackQuantity, objItem.InnerPackUOM) &
                     quantity("cbc:InmostPackQuantity", objItem.InmostPackQuantity, objItem.InmostPackUOM)))
                 strBuilder.Append(writeMarks(objItem))
-                strBuilder.Append(XMLText.Wrap("cac:LotIdentification", XMLText.Element("cbc:CurrentLotNumber", objItem.CurrentLotNumber) &
-                    XMLText.Element("cbc:PreviousLotNumber", objItem.PreviousLotNumber) & XMLText.Element("cbc:Marking", objItem.Marking)))
+                strBuilder.Append(WriterText.Wrap("cac:LotIdentification", WriterText.Element("cbc:CurrentLotNumber", objItem.CurrentLotNumber) &
+                    WriterText.Element("cbc:PreviousLotNumber", objItem.PreviousLotNumber) & WriterText.Element("cbc:Marking", objItem.Marking)))
                 If strCode = "tnp" Then
-                    strBuilder.Append(XMLText.Element("cbc:InMAWBOUCROBLNumber", objItem.InMAWBOUCROBLNumber))
-                    strBuilder.Append(XMLText.Element("cbc:OutMAWBOUCROBLNumber", objItem.OutMAWBOUCROBLNumber))
+                    strBuilder.Append(WriterText.Element("cbc:InMAWBOUCROBLNumber", objItem.InMAWBOUCROBLNumber))
+                    strBuilder.Append(WriterText.Element("cbc:OutMAWBOUCROBLNumber", objItem.OutMAWBOUCROBLNumber))
                 End If
-                strBuilder.Append(XMLText.Element("cbc:InHAWBHUCRHBLNumber", objItem.InHAWBHUCRHBLNumber))
-                strBuilder.Append(XMLText.Element("cbc:OutHAWBHUCRHBLNumber", objItem.OutHAWBHUCRHBLNumber))
+                strBuilder.Append(WriterText.Element("cbc:InHAWBHUCRHBLNumber", objItem.InHAWBHUCRHBLNumber))
+                strBuilder.Append(WriterText.Element("cbc:OutHAWBHUCRHBLNumber", objItem.OutHAWBHUCRHBLNumber))
             End If
             If strCode = "out" Or strCode = "coo" Then strBuilder.Append(writeCertificate(objItem.ItemCertificate))
             If blnImport Then
-                strBuilder.Append(XMLText.Element("cbc:ItemInvoiceNumber", objItem.ItemInvoiceNumber))
-                strBuilder.Append(XMLText.Wrap("cac:MotorVehicle", quantity("cbc:EngineCapacity", objItem.EngineCapacityValue, objItem.EngineCapacityCode) &
-                    XMLText.DateElement("cbc:OriginalRegistrationDate", objItem.OriginalRegistrationDate)))
+                strBuilder.Append(WriterText.Element("cbc:ItemInvoiceNumber", objItem.ItemInvoiceNumber))
+                strBuilder.Append(WriterText.Wrap("cac:MotorVehicle", quantity("cbc:EngineCapacity", objItem.EngineCapacityValue, objItem.EngineCapacityCode) &
+                    WriterText.DateElement("cbc:OriginalRegistrationDate", objItem.OriginalRegistrationDate)))
             End If
             If strCode = "tnp" Then strBuilder.Append(quantity("cbc:EngineCapacity", objItem.EngineCapacityValue, objItem.EngineCapacityCode))
             If (blnImport Or strCode = "out") And Not blnDutyFree Then
                 ' The ipt readers spell the preferential code right; the others read "Perferential".
                 Dim strOtherTax As String = ""
                 If blnImport Then strOtherTax = duty("cac:OtherTax", objItem.OtherTaxRateValue, objItem.OtherTaxRateUOM, objItem.OtherTaxAmount)
-                strBuilder.Append(XMLText.Wrap("cac:Tariff", XMLText.Element(IIf(strCode = "ipt", "cbc:PreferentialCode", "cbc:PerferentialCode").ToString, objItem.PreferentialCode) &
-                    XMLText.Wrap("cac:GoodsAndServicesTax", XMLText.NumberElement("cbc:GoodsAndServicesTaxPercent", objItem.GoodsServicesTaxPercent, "0") &
-                                 XMLText.NumberElement("cbc:GoodsAndServicesTaxAmount", objItem.GoodsServicesTaxAmount, "############0.00")) &
+                strBuilder.Append(WriterText.Wrap("cac:Tariff", WriterText.Element(IIf(strCode = "ipt", "cbc:PreferentialCode", "cbc:PerferentialCode").ToString, objItem.PreferentialCode) &
+                    WriterText.Wrap("cac:GoodsAndServicesTax", WriterText.NumberElement("cbc:GoodsAndServicesTaxPercent", objItem.GoodsServicesTaxPercent, "0") &
+                                 WriterText.NumberElement("cbc:GoodsAndServicesTaxAmount", objItem.GoodsServicesTaxAmount, "############0.00")) &
                     duty("cac:ExciseDuty", objItem.ExciseDutyRateValue, objItem.ExciseDutyRateUOM, objItem.ExciseDutyRateAmount) &
                     duty("cac:CustomsDuty", objItem.CustomsDutyRateValue, objItem.CustomsDutyRateUOM, objItem.CustomsDutyRateAmount) & strOtherTax))
                 If strCode = "ipt" Then
-                    strBuilder.Append(XMLText.Wrap("cac:TariffRefund", XMLText.NumberElement("cbc:GoodsAndServicesTaxRefundAmount", objItem.GoodsServicesTaxRefundAmount, "############0.00") &
-                        XMLText.NumberElement("cbc:ExciseDutyRefundAmount", objItem.ExciseDutyRefundAmount, "############0.00") &
-                        XMLText.NumberElement("cbc:CustomsDutyRefundAmount", objItem.CustomsDutyRefundAmount, "############0.00") &
-                        XMLText.NumberElement("cbc:OtherTaxRefundAmount", objItem.OtherTaxRefundAmount, "############0.00")))
+                    strBuilder.Append(WriterText.Wrap("cac:TariffRefund", WriterText.NumberElement("cbc:GoodsAndServicesTaxRefundAmount", objItem.GoodsServicesTaxRefundAmount, "############0.00") &
+                        WriterText.NumberElement("cbc:ExciseDutyRefundAmount", objItem.ExciseDutyRefundAmount, "############0.00") &
+                        WriterText.NumberElement("cbc:CustomsDutyRefundAmount", objItem.CustomsDutyRefundAmount, "############0.00") &
+                        WriterText.NumberElement("cbc:OtherTaxRefundAmount", objItem.OtherTaxRefundAmount, "############0.00")))
                 End If
             End If
             strBuilder.Append("</" & strCode & ":Item>")
@@ -111,23 +111,23 @@ Public Class ItemXML
     ''' without checking that it exists), or "" when not positive.
     ''' </summary>
     Private Shared Function quantity(ByVal strName As String, ByVal dblQuantity As Double, ByVal strUOM As String) As String
-        Return XMLText.NumberElement(strName, dblQuantity, "0.###", "unitCode", strUOM)
+        Return WriterText.NumberElement(strName, dblQuantity, "0.###", "unitCode", strUOM)
     End Function
 
     ''' <summary>
     ''' An amount with its currencyID and exchange rate, or "" when both are zero.
     ''' </summary>
     Private Shared Function charge(ByVal strName As String, ByVal dblAmount As Double, ByVal strCurrencyCode As String, ByVal dblExchangeRate As Double) As String
-        Return XMLText.Wrap(strName, XMLText.NumberElement("cbc:Amount", dblAmount, "############0.00", "currencyID", strCurrencyCode) &
-                            XMLText.NumberElement("cbc:ExchangeRate", dblExchangeRate, "0.######"))
+        Return WriterText.Wrap(strName, WriterText.NumberElement("cbc:Amount", dblAmount, "############0.00", "currencyID", strCurrencyCode) &
+                            WriterText.NumberElement("cbc:ExchangeRate", dblExchangeRate, "0.######"))
     End Function
 
     ''' <summary>
     ''' A duty's rate, rate unit and amount, or "" when all are blank.
     ''' </summary>
     Private Shared Function duty(ByVal strName As String, ByVal dblRate As Double, ByVal strRateUnit As String, ByVal dblAmount As Double) As String
-        Return XMLText.Wrap(strName, XMLText.NumberElement("cbc:DutyRate", dblRate, "0.####") & XMLText.Element("cbc:DutyRateUnit", strRateUnit) &
-                            XMLText.NumberElement("cbc:DutyAmount", dblAmount, "############0.00"))
+        Return WriterText.Wrap(strName, WriterText.NumberElement("cbc:DutyRate", dblRate, "0.####") & WriterText.Element("cbc:DutyRateUnit", strRateUnit) &
+                            WriterText.NumberElement("cbc:DutyAmount", dblAmount, "############0.00"))
     End Function
 
     ''' <summary>
@@ -136,7 +136,7 @@ Public Class ItemXML
     Private Shared Function writeMarks(ByVal objItem As Item) As String
         Dim strMarks As String = ""
         For Each objMarks As ItemMarksAndNumbers In objItem.ItemMarksAndNumbers
-            strMarks = strMarks & XMLText.Wrap("cac:ShippingMarksInformation", XMLText.Element("cbc:ShippingMarks", objMarks.MarksAndNumbers))
+            strMarks = strMarks & WriterText.Wrap("cac:ShippingMarksInformation", WriterText.Element("cbc:ShippingMarks", objMarks.MarksAndNumbers))
         Next
         Return strMarks
     End Function
@@ -148,21 +148,21 @@ Public Class ItemXML
     Private Shared Function writeCertificate(ByVal objCertificate As ItemCertificate) As String
         Dim strDescriptions As String = ""
         For Each objDescription As ItemCertificateDescription In objCertificate.ItemDescriptions
-            strDescriptions = strDescriptions & XMLText.Wrap("cac:ItemCertificateDescription", XMLText.Element("cbc:Line", objDescription.Description1) &
-                XMLText.Element("cbc:Line", objDescription.Description2) & XMLText.Element("cbc:Line", objDescription.Description3) &
-                XMLText.Element("cbc:Line", objDescription.Description4) & XMLText.Element("cbc:Line", objDescription.Description5))
+            strDescriptions = strDescriptions & WriterText.Wrap("cac:ItemCertificateDescription", WriterText.Element("cbc:Line", objDescription.Description1) &
+                WriterText.Element("cbc:Line", objDescription.Description2) & WriterText.Element("cbc:Line", objDescription.Description3) &
+                WriterText.Element("cbc:Line", objDescription.Description4) & WriterText.Element("cbc:Line", objDescription.Description5))
         Next
-        Return XMLText.Wrap("cac:ItemCertificate", quantity("cbc:ItemCertificateQuantity", objCertificate.ItemCertificateQuantity, objCertificate.ItemCertificateUOM) &
-            XMLText.NumberElement("cbc:ItemValue", objCertificate.ItemValue, "############0.00") & strDescriptions &
-            XMLText.DateElement("cbc:ManufacturerCostDate", objCertificate.ManufacturingCostDate) &
-            XMLText.Element("cbc:TextileCategoryCode", objCertificate.TextileCategoryCode) &
+        Return WriterText.Wrap("cac:ItemCertificate", quantity("cbc:ItemCertificateQuantity", objCertificate.ItemCertificateQuantity, objCertificate.ItemCertificateUOM) &
+            WriterText.NumberElement("cbc:ItemValue", objCertificate.ItemValue, "############0.00") & strDescriptions &
+            WriterText.DateElement("cbc:ManufacturerCostDate", objCertificate.ManufacturingCostDate) &
+            WriterText.Element("cbc:TextileCategoryCode", objCertificate.TextileCategoryCode) &
             quantity("cbc:TextileQuotaQuantity", objCertificate.TextileQuotaQuantity, objCertificate.TextileQuotaUOM) &
-            XMLText.Element("cbc:ItemInvoiceNumber", objCertificate.ItemInvoiceNumber) &
-            XMLText.DateElement("cbc:ItemInvoiceDate", objCertificate.ItemInvoiceDate) &
-            XMLText.Element("cbc:OriginCriterion", objCertificate.OriginCriterion1) & XMLText.Element("cbc:OriginCriterion", objCertificate.OriginCriterion2) &
-            XMLText.Element("cbc:OriginCriterion", objCertificate.OriginCriterion3) &
-            XMLText.Element("cbc:HarmonizedSystemCode", objCertificate.CertificateHSCode) &
-            XMLText.NumberElement("cbc:ContentPercent", objCertificate.ContentPercent, "0"))
+            WriterText.Element("cbc:ItemInvoiceNumber", objCertificate.ItemInvoiceNumber) &
+            WriterText.DateElement("cbc:ItemInvoiceDate", objCertificate.ItemInvoiceDate) &
+            WriterText.Element("cbc:OriginCriterion", objCertificate.OriginCriterion1) & WriterText.Element("cbc:OriginCriterion", objCertificate.OriginCriterion2) &
+            WriterText.Element("cbc:OriginCriterion", objCertificate.OriginCriterion3) &
+            WriterText.Element("cbc:HarmonizedSystemCode", objCertificate.CertificateHSCode) &
+            WriterText.NumberElement("cbc:ContentPercent", objCertificate.ContentPercent, "0"))
     End Function
 
     ''' <summary>
@@ -194,9 +194,9 @@ Public Class ItemXML
                 strMarks = Trim(strMarks & " " & objMarks.MarksAndNumbers)
             Next
             strBuilder.Append("<cac:Item>")
-            strBuilder.Append(XMLText.ReportElement("cbc:ItemSequenceNumeric", IIf(objItem.SequenceNumber > 0, objItem.SequenceNumber, "")))
-            strBuilder.Append(XMLText.ReportElement("cbc:ItemHarmonizedSystemCode", objItem.HSCode))
-            strBuilder.Append(XMLText.ReportElement("cbc:GoodsDescription", strDescription))
+            strBuilder.Append(WriterText.ReportElement("cbc:ItemSequenceNumeric", IIf(objItem.SequenceNumber > 0, objItem.SequenceNumber, "")))
+            strBuilder.Append(WriterText.ReportElement("cbc:ItemHarmonizedSystemCode", objItem.HSCode))
+            strBuilder.Append(WriterText.ReportElement("cbc:GoodsDescription", strDescription))
             Dim objFields() As Object = {"HarmonizedSystemQuantity", Format(objItem.ItemQuantity, "0.###"), "ItemUOM", objItem.ItemUOM,
                 "TotalDutiableQuantity", Format(objItem.TotalDutiableQuantity, "0.###"), "TotalDutiableUOM", objItem.TotalDutiableUOM,
                 "DutiableQuantity", Format(objItem.DutiableQuantity, "0.###"), "DutiableUOM", objItem.DutiableUOM, "AlcoholPercent", Format(objItem.AlcoholPercentQuantity, "0.##"),
@@ -209,19 +209,19 @@ Public Class ItemXML
                 "InHAWBHUCRHBLNumber", objItem.InHAWBHUCRHBLNumber, "OutHAWBHUCRHBLNumber", objItem.OutHAWBHUCRHBLNumber, "ItemInvoiceNumber", objItem.ItemInvoiceNumber,
                 "PreferentialCode", objItem.PreferentialCode}
             For intIndex As Integer = 0 To objFields.Length - 2 Step 2
-                strBuilder.Append(XMLText.ReportElement("cbc:" & objFields(intIndex).ToString, objFields(intIndex + 1)))
+                strBuilder.Append(WriterText.ReportElement("cbc:" & objFields(intIndex).ToString, objFields(intIndex + 1)))
             Next
             Dim objDuties() As Object = {"GoodsAndServicesTaxPercent", objItem.GoodsServicesTaxPercent, "GoodsAndServicesTaxAmount", objItem.GoodsServicesTaxAmount,
                 "ExciseDutyRate", Format(objItem.ExciseDutyRateValue, "0.####"), "ExciseDutyRateUnit", objItem.ExciseDutyRateUOM, "ExciseDutyAmount", objItem.ExciseDutyRateAmount,
                 "CustomsDutyRate", Format(objItem.CustomsDutyRateValue, "0.####"), "CustomsDutyRateUnit", objItem.CustomsDutyRateUOM, "CustomsDutyAmount", objItem.CustomsDutyRateAmount,
                 "OtherTaxRate", Format(objItem.OtherTaxRateValue, "0.####"), "OtherTaxRateUnit", objItem.OtherTaxRateUOM, "OtherTaxAmount", objItem.OtherTaxAmount}
             For intIndex As Integer = 0 To objDuties.Length - 2 Step 2
-                strBuilder.Append(XMLText.ReportElement("cbc:" & objDuties(intIndex).ToString, IIf(blnDutyFree, "", objDuties(intIndex + 1))))
+                strBuilder.Append(WriterText.ReportElement("cbc:" & objDuties(intIndex).ToString, IIf(blnDutyFree, "", objDuties(intIndex + 1))))
             Next
             For Each objProduct As ItemCASCProduct In objItem.ItemCASCProducts
-                strBuilder.Append("<cac:CASCProduct>" & XMLText.ReportElement("cbc:CASCProductCode", objProduct.CASCProductCode) &
-                    XMLText.ReportElement("cbc:CASCProductQuantity", Format(objProduct.CASCProductQuantity, "0.###")) &
-                    XMLText.ReportElement("cbc:CASCProductUOM", objProduct.CASCProductUOM) & "</cac:CASCProduct>")
+                strBuilder.Append("<cac:CASCProduct>" & WriterText.ReportElement("cbc:CASCProductCode", objProduct.CASCProductCode) &
+                    WriterText.ReportElement("cbc:CASCProductQuantity", Format(objProduct.CASCProductQuantity, "0.###")) &
+                    WriterText.ReportElement("cbc:CASCProductUOM", objProduct.CASCProductUOM) & "</cac:CASCProduct>")
             Next
             strBuilder.Append("</cac:Item>")
         Next

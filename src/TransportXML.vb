@@ -12,14 +12,14 @@ Public Class TransportXML
     ''' Opens the section: "&lt;ipt:Transport&gt;" for "ipt". The code is checked like the siblings'.
     ''' </summary>
     Public Shared Function WriteTransportHeader(ByVal strCode As String) As String
-        Return "<" & XMLText.CheckCode(strCode) & ":Transport>"
+        Return "<" & WriterText.CheckCode(strCode) & ":Transport>"
     End Function
 
     ''' <summary>
     ''' Closes the section opened by WriteTransportHeader.
     ''' </summary>
     Public Shared Function WriteTransportFooter(ByVal strCode As String) As String
-        Return "</" & XMLText.CheckCode(strCode) & ":Transport>"
+        Return "</" & WriterText.CheckCode(strCode) & ":Transport>"
     End Function
 
     ''' <summary>
@@ -28,7 +28,7 @@ Public Class TransportXML
     ''' origin (coo) carries no inward transport, so it always gets "".
     ''' </summary>
     Public Shared Function WriteInTransport(ByVal objTransports As Transports, ByVal strCode As String) As String
-        strCode = XMLText.CheckCode(strCode)
+        strCode = WriterText.CheckCode(strCode)
         If strCode = "coo" Then Return ""
         Return writeTransports(objTransports, "IN", strCode)
     End Function
@@ -39,7 +39,7 @@ Public Class TransportXML
     ''' carries the vessel location, and coo no additional vessel information.
     ''' </summary>
     Public Shared Function WriteOutTransport(ByVal objTransports As Transports, ByVal strCode As String) As String
-        strCode = XMLText.CheckCode(strCode)
+        strCode = WriterText.CheckCode(strCode)
         If strCode = "ipt" Then Return ""
         Return writeTransports(objTransports, "OU", strCode)
     End Function
@@ -67,33 +67,33 @@ Public Class TransportXML
         Dim strBuilder As New StringBuilder
         For Each objTransport As Transport In objTransports
             If Trim(objTransport.Direction).ToUpper = strDirection Then
-                Dim strMeans As String = XMLText.Wrap("cac:TransportMode", XMLText.Element("cbc:ModeCode", objTransport.TransportModeCode) &
-                                                      XMLText.Element("cbc:ConveyanceReferenceNumber", objTransport.TransportID) &
-                                                      XMLText.Element("cbc:TransportIdentifier", objTransport.VesselName)) &
-                                         XMLText.Element("cbc:MAWBOUCROBLNumber", objTransport.MAWBOUCROBLNumber)
+                Dim strMeans As String = WriterText.Wrap("cac:TransportMode", WriterText.Element("cbc:ModeCode", objTransport.TransportModeCode) &
+                                                      WriterText.Element("cbc:ConveyanceReferenceNumber", objTransport.TransportID) &
+                                                      WriterText.Element("cbc:TransportIdentifier", objTransport.VesselName)) &
+                                         WriterText.Element("cbc:MAWBOUCROBLNumber", objTransport.MAWBOUCROBLNumber)
                 If strDirection = "IN" Then
-                    strBuilder.Append(XMLText.Wrap("cac:InwardTransport", XMLText.Wrap("cac:TransportMeans", strMeans) &
-                                                   XMLText.DateElement("cbc:ArrivalDate", objTransport.ArrivalDate) &
-                                                   XMLText.Element("cbc:LoadingPort", objTransport.LoadingPort)))
+                    strBuilder.Append(WriterText.Wrap("cac:InwardTransport", WriterText.Wrap("cac:TransportMeans", strMeans) &
+                                                   WriterText.DateElement("cbc:ArrivalDate", objTransport.ArrivalDate) &
+                                                   WriterText.Element("cbc:LoadingPort", objTransport.LoadingPort)))
                 Else
                     If strCode = "inp" Then
-                        strMeans = strMeans & XMLText.Wrap("cac:VesselLocation", XMLText.Element("cbc:LocationCode", objTransport.VesselLocationCode) &
-                                                           XMLText.Element("cbc:LocationName", objTransport.VesselLocationName))
+                        strMeans = strMeans & WriterText.Wrap("cac:VesselLocation", WriterText.Element("cbc:LocationCode", objTransport.VesselLocationCode) &
+                                                           WriterText.Element("cbc:LocationName", objTransport.VesselLocationName))
                     End If
                     Dim strVessel As String = ""
                     If strCode <> "coo" Then
-                        strVessel = XMLText.Wrap("cac:AdditionalVesselInformation", XMLText.Element("cbc:VesselType", objTransport.VesselType) &
-                                                 XMLText.NumberElement("cbc:NetRegisterTonnage", objTransport.NetRegisterTonnage, "0.###") &
-                                                 XMLText.Element("cbc:VesselNationality", objTransport.VesselNationality) &
-                                                 XMLText.Wrap("cac:TowingVessel", XMLText.Element("cbc:VesselID", objTransport.TowingVesselID) &
-                                                              XMLText.Element("cbc:VesselName", objTransport.TowingVesselName)) &
-                                                 XMLText.Element("cbc:LoadingNextPort", objTransport.LoadingNextPort) &
-                                                 XMLText.Element("cbc:LoadingFinalPort", objTransport.LoadingFinalPort))
+                        strVessel = WriterText.Wrap("cac:AdditionalVesselInformation", WriterText.Element("cbc:VesselType", objTransport.VesselType) &
+                                                 WriterText.NumberElement("cbc:NetRegisterTonnage", objTransport.NetRegisterTonnage, "0.###") &
+                                                 WriterText.Element("cbc:VesselNationality", objTransport.VesselNationality) &
+                                                 WriterText.Wrap("cac:TowingVessel", WriterText.Element("cbc:VesselID", objTransport.TowingVesselID) &
+                                                              WriterText.Element("cbc:VesselName", objTransport.TowingVesselName)) &
+                                                 WriterText.Element("cbc:LoadingNextPort", objTransport.LoadingNextPort) &
+                                                 WriterText.Element("cbc:LoadingFinalPort", objTransport.LoadingFinalPort))
                     End If
-                    strBuilder.Append(XMLText.Wrap("cac:OutwardTransport", XMLText.Wrap("cac:TransportMeans", strMeans) & strVessel &
-                                                   XMLText.DateElement("cbc:DepartureDate", objTransport.DepartureDate) &
-                                                   XMLText.Element("cbc:DischargePort", objTransport.DischargePort) &
-                                                   XMLText.Element("cbc:FinalDestinationCountry", objTransport.FinalDestinationCountry)))
+                    strBuilder.Append(WriterText.Wrap("cac:OutwardTransport", WriterText.Wrap("cac:TransportMeans", strMeans) & strVessel &
+                                                   WriterText.DateElement("cbc:DepartureDate", objTransport.DepartureDate) &
+                                                   WriterText.Element("cbc:DischargePort", objTransport.DischargePort) &
+                                                   WriterText.Element("cbc:FinalDestinationCountry", objTransport.FinalDestinationCountry)))
                 End If
             End If
         Next
@@ -118,22 +118,22 @@ Public Class TransportXML
         If objOutward Is Nothing Then objOutward = New Transport
         strBuilder.Append("<Transport><cac:InwardTransport>")
         strBuilder.Append(writeReportMeans(objInward))
-        strBuilder.Append(XMLText.ReportElement("cbc:ArrivalDate", objInward.ArrivalDate))
-        strBuilder.Append(XMLText.ReportElement("cbc:LoadingPort", objInward.LoadingPort))
+        strBuilder.Append(WriterText.ReportElement("cbc:ArrivalDate", objInward.ArrivalDate))
+        strBuilder.Append(WriterText.ReportElement("cbc:LoadingPort", objInward.LoadingPort))
         strBuilder.Append("</cac:InwardTransport><cac:OutwardTransport>")
         strBuilder.Append(writeReportMeans(objOutward))
-        strBuilder.Append(XMLText.ReportElement("cbc:LocationCode", objOutward.VesselLocationCode))
-        strBuilder.Append(XMLText.ReportElement("cbc:LocationName", objOutward.VesselLocationName))
-        strBuilder.Append(XMLText.ReportElement("cbc:VesselType", objOutward.VesselType))
-        strBuilder.Append(XMLText.ReportElement("cbc:NetRegisterTonnage", IIf(objOutward.NetRegisterTonnage > 0, Format(objOutward.NetRegisterTonnage, "0.###"), "")))
-        strBuilder.Append(XMLText.ReportElement("cbc:VesselNationality", objOutward.VesselNationality))
-        strBuilder.Append(XMLText.ReportElement("cbc:VesselID", objOutward.TowingVesselID))
-        strBuilder.Append(XMLText.ReportElement("cbc:VesselName", objOutward.TowingVesselName))
-        strBuilder.Append(XMLText.ReportElement("cbc:LoadingNextPort", objOutward.LoadingNextPort))
-        strBuilder.Append(XMLText.ReportElement("cbc:LoadingFinalPort", objOutward.LoadingFinalPort))
-        strBuilder.Append(XMLText.ReportElement("cbc:DepartureDate", objOutward.DepartureDate))
-        strBuilder.Append(XMLText.ReportElement("cbc:DischargePort", objOutward.DischargePort))
-        strBuilder.Append(XMLText.ReportElement("cbc:FinalDestinationCountry", objOutward.FinalDestinationCountry))
+        strBuilder.Append(WriterText.ReportElement("cbc:LocationCode", objOutward.VesselLocationCode))
+        strBuilder.Append(WriterText.ReportElement("cbc:LocationName", objOutward.VesselLocationName))
+        strBuilder.Append(WriterText.ReportElement("cbc:VesselType", objOutward.VesselType))
+        strBuilder.Append(WriterText.ReportElement("cbc:NetRegisterTonnage", IIf(objOutward.NetRegisterTonnage > 0, Format(objOutward.NetRegisterTonnage, "0.###"), "")))
+        strBuilder.Append(WriterText.ReportElement("cbc:VesselNationality", objOutward.VesselNationality))
+        strBuilder.Append(WriterText.ReportElement("cbc:VesselID", objOutward.TowingVesselID))
+        strBuilder.Append(WriterText.ReportElement("cbc:VesselName", objOutward.TowingVesselName))
+        strBuilder.Append(WriterText.ReportElement("cbc:LoadingNextPort", objOutward.LoadingNextPort))
+        strBuilder.Append(WriterText.ReportElement("cbc:LoadingFinalPort", objOutward.LoadingFinalPort))
+        strBuilder.Append(WriterText.ReportElement("cbc:DepartureDate", objOutward.DepartureDate))
+        strBuilder.Append(WriterText.ReportElement("cbc:DischargePort", objOutward.DischargePort))
+        strBuilder.Append(WriterText.ReportElement("cbc:FinalDestinationCountry", objOutward.FinalDestinationCountry))
         strBuilder.Append("</cac:OutwardTransport></Transport>")
         Return strBuilder.ToString
     End Function
@@ -142,9 +142,9 @@ Public Class TransportXML
     ''' Report form of the mode, voyage, vessel and MAWB/OUCR/OBL number of a transport.
     ''' </summary>
     Private Shared Function writeReportMeans(ByVal objTransport As Transport) As String
-        Return XMLText.ReportElement("cbc:ModeCode", objTransport.TransportModeCode) &
-               XMLText.ReportElement("cbc:ConveyanceReferenceNumber", objTransport.TransportID) &
-               XMLText.ReportElement("cbc:TransportIdentifier", objTransport.VesselName) &
-               XMLText.ReportElement("cbc:MAWBOUCROBLNumber", objTransport.MAWBOUCROBLNumber)
+        Return WriterText.ReportElement("cbc:ModeCode", objTransport.TransportModeCode) &
+               WriterText.ReportElement("cbc:ConveyanceReferenceNumber", objTransport.TransportID) &
+               WriterText.ReportElement("cbc:TransportIdentifier", objTransport.VesselName) &
+               WriterText.ReportElement("cbc:MAWBOUCROBLNumber", objTransport.MAWBOUCROBLNumber)
     End Function
 End Class

@@ -4,7 +4,7 @@ Imports CalnoRix.Utilities
 ''' The small text pieces the transport, invoice and item writers share: escaping of the five XML
 ''' characters as their sibling writers do it, and elements written only when they hold a value.
 ''' </summary>
-Friend NotInheritable Class XMLText
+Friend NotInheritable Class WriterText
 
     ''' <summary>
     ''' Checks the declaration's prefix like the sibling writers: ipt, inp, out, tnp or coo in any
