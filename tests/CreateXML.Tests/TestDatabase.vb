@@ -18,6 +18,11 @@ Public Class TestDatabase
             objKey.SetValue("DatabaseType", strDatabaseType)
             objKey.SetValue("DatabaseDirectory", strFolder)
             objKey.SetValue("XMLDirectory", Path.Combine(Windows.Forms.Application.StartupPath, "XML"))
+            ' A free port for the SQL Server stand-in, so that test runs side by side do not meet.
+            Dim objListener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            objListener.Start()
+            objKey.SetValue("SqlServerPort", CStr(CType(objListener.LocalEndpoint, Net.IPEndPoint).Port))
+            objListener.Stop()
         End Using
         Using objConnection As New System.Data.SQLite.SQLiteConnection("Data Source=" & strFolder & "CreateXML.db")
             objConnection.Open()
