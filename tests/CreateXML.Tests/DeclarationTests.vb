@@ -10,7 +10,7 @@ Public Class DeclarationTests
     ''' Fills a declaration of job J1 (importer, inward transport, invoice, one item with GST,
     ''' summary), with the release location given, and saves it.
     ''' </summary>
-    Private Shared Sub store(ByVal objDeclaration As Declaration, ByVal strReleaseCategory As String, ByVal strReleaseCode As String)
+    Friend Shared Sub store(ByVal objDeclaration As Declaration, ByVal strReleaseCategory As String, ByVal strReleaseCode As String)
         objDeclaration.Header.DeclarationType = "BKT"
         objDeclaration.Header.MessageReference = "REF1"
         objDeclaration.Parties.Add(New Party With {.Type = "IM", .PartyName1 = "IMPORTER & CO"})
