@@ -125,4 +125,61 @@ Public Class JobTests
             "A9|99|InNonPaymentUpdatePermit|PA9,CA9|1", "AA|99|OutwardUpdatePermit|PAA,CAA|1", "AB|99|TranshipmentUpdatePermit|PAB,CAB|1", "E1|99|ErrorMessage|E01|0",
             "S1|99|ApprovalMessage|PS1|0", "S2|99|RejectionMessage|PS2|0", "S3|99", "F1|99|FeeMessage|PF1|0"}, lstFiles.ToArray())
     End Sub
+
+    ''' <summary>The section names of the message element of a report data file, in order.</summary>
+    Private Shared Function sections(ByVal strFile As String) As String
+        Dim lstNames As New List(Of String)
+        For Each xeSection As XElement In XElement.Load(strFile).Elements().First().Elements()
+            lstNames.Add(xeSection.Name.LocalName)
+        Next
+        Return String.Join(" ", lstNames)
+    End Function
+
+    ''' <summary>
+    ''' The declaration report data files of a stored declaration, its permit and update loaded
+    ''' back, in the database directory under their names ("Default" the usual one), each with its
+    ''' sections in the stated order; the header's declaration type described from the lookup file
+    ''' in the program's folder, the cancellation overload adding the update codes.
+    ''' </summary>
+    <Fact>
+    Public Sub DeclarationReportDataFiles()
+        Dim strFolder As String = TestDatabase.Create()
+        Dim objStored As New InPayment("J1", "CR1", "U1", "IPTDEC")
+        DeclarationTests.store(objStored, "", "")
+        objStored.Header.DeclarationType = "GST"
+        objStored.Update()
+        Dim objStoredPermit As New Permit("J1", "CR1", "U1") With {.PermitNumber = "P1"}
+        objStoredPermit.Update()
+        Dim objStoredUpdate As New Update("J1", "CR1", "U1", False) With {.UpdateIndicatorCode = "PRG"}
+        objStoredUpdate.Amendment.NumberOfAmendedFields = 2
+        objStoredUpdate.Update()
+        Dim objD As New InPayment("J1", "CR1", "U1", "IPTDEC")
+        objD.LoadRecord("J1", "CR1", "U1", "IPTDEC")
+        Dim objPermit As New Permit("J1", "CR1", "U1")
+        objPermit.LoadRecord()
+        Dim objUpdate As New Update("J1", "CR1", "U1", True)
+
+        CreateXML.NewTradeNetDeclarationXML.WriteNewTradeNetDeclarationReport(objD.Header, objD.HeaderRemarks, objD.HeaderCustomsProcedureCodes, objD.Certificate, objD.Cargo, objD.CargoTransportEquipments,
+            objD.Transports, objD.Parties, objD.Licences, objD.SupportingDocRefs, objD.Invoices, objD.Items, objD.Summary, objPermit, "Default")
+        Dim strDeclaration As String = "Header HeaderRemarks Certificate Cargo TransportEquipment Transport Party Licences SupportingDocumentReference Invoice Item Summary Permit CAApprovalConditions REApprovalConditions SCApprovalConditions"
+        Assert.Equal(strDeclaration & " Cancellation", sections(strFolder & "Data.xml"))
+        Dim xeRoot As XElement = XElement.Load(strFolder & "Data.xml")
+        Assert.Equal("GST payment|84713000|P1", PartWriterTests.Texts(xeRoot, "DeclarationType")(0) & "|" & PartWriterTests.Texts(xeRoot, "ItemHarmonizedSystemCode")(0) & "|" & PartWriterTests.Texts(xeRoot, "PermitNumber")(0))
+        CreateXML.NewTradeNetDeclarationXML.WriteNewTradeNetDeclarationReport(objD.Header, objD.HeaderRemarks, objD.HeaderCustomsProcedureCodes, objD.Certificate, objD.Cargo, objD.CargoTransportEquipments,
+            objD.Transports, objD.Parties, objD.Licences, objD.SupportingDocRefs, objD.Invoices, objD.Items, objD.Summary, objPermit, "CNL", "P1", "P2")
+        Assert.Equal("CNL", PartWriterTests.Texts(XElement.Load(strFolder & "Data.xml"), "UpdateConditionCode")(0))
+
+        CreateXML.NewTradeNetDeclarationXML.WriteNewTradeNetDeclarationUpdateReport(objD.Header, objD.HeaderRemarks, objD.HeaderCustomsProcedureCodes, objD.Certificate, objD.Cargo, objD.CargoTransportEquipments,
+            objD.Transports, objD.Parties, objD.Licences, objD.SupportingDocRefs, objD.Invoices, objD.Items, objD.Summary, objPermit, objUpdate.Amendment, "Default")
+        Assert.Equal(strDeclaration & " Amendment Cancellation", sections(strFolder & "AmendmentData.xml"))
+        Assert.Equal("2", PartWriterTests.Texts(XElement.Load(strFolder & "AmendmentData.xml"), "NumberOfAmended")(0))
+        CreateXML.NewTradeNetDeclarationXML.WriteNewTradeNetRefundReport(objD.Header, objUpdate, objD.Parties, objD.Summary, objPermit, "Default")
+        Assert.Equal("Header HeaderRemarks RefundInformation Party Summary Permit CAApprovalConditions REApprovalConditions SCApprovalConditions", sections(strFolder & "RefundData.xml"))
+        CreateXML.NewTradeNetDeclarationXML.WriteCertificateOfOriginReport(objD.Header, objD.HeaderRemarks, objD.HeaderCustomsProcedureCodes, objD.Certificate, objD.Cargo, objD.CargoTransportEquipments,
+            objD.Transports, objD.Parties, objD.Licences, objD.SupportingDocRefs, objD.Invoices, objD.Items, objD.Summary, objPermit)
+        Assert.Equal("Header HeaderRemarks Certificate Transport Party Item Permit CAApprovalConditions REApprovalConditions SCApprovalConditions", sections(strFolder & "CertificateOfOriginData.xml"))
+        CreateXML.NewTradeNetDeclarationXML.WriteMessageStatusReport(objD.Header, objD.HeaderRemarks, objD.Certificate, objD.Cargo, objD.CargoTransportEquipments,
+            objD.Transports, objD.Parties, objD.Licences, objD.SupportingDocRefs, objD.Invoices, objD.Items, objD.Summary, objPermit, "Status.xml")
+        Assert.Equal("", sections(strFolder & "Status.xml"))
+    End Sub
 End Class
