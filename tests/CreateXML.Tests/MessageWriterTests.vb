@@ -244,4 +244,161 @@ Public Class MessageWriterTests
         Assert.Equal(".50", xmlDetail.Element(cbc + "FeeAmount").Value)
         Assert.Equal("r2", xmlDetail.Element(cac + "FeeRemarks").Element(cbc + "FreeText").Value)
     End Sub
+
+    ''' <summary>
+    ''' The message report data files: each message report in the database directory, under the
+    ''' name given or its usual name ("Default", or the overload with no name), in its own root.
+    ''' </summary>
+    <Fact>
+    Public Sub MessageReportDataFiles()
+        CreateXML.NewTradeNetDeclarationXML.WriteErrorMessageReport(storedError(), "Default")
+        Assert.Equal("E1", XElement.Load(CalnoRixRegReader.getDatabaseDirectory() & "ErrorMessageData.xml").Element("ErrorMessageDetail").Element("ErrorCode").Value)
+        CreateXML.NewTradeNetDeclarationXML.WriteErrorMessageReport(storedError())
+        Assert.Equal("ErrorMessageReportXML", XElement.Load(CalnoRixRegReader.getDatabaseDirectory() & "ErrorMessageData.xml").Name.LocalName)
+        CreateXML.NewTradeNetDeclarationXML.WriteRejectionMessageReport(storedRejection(), "Rejected.xml")
+        Assert.Equal("REJ", XElement.Load(CalnoRixRegReader.getDatabaseDirectory() & "Rejected.xml").Element("RejectionMessage").Element("StatusType").Value)
+        CreateXML.NewTradeNetDeclarationXML.WriteRejectionMessageReport(storedRejection())
+        Assert.Equal("RejectionMessageReportXML", XElement.Load(CalnoRixRegReader.getDatabaseDirectory() & "RejectionMessageData.xml").Name.LocalName)
+        CreateXML.NewTradeNetDeclarationXML.WriteApprovalMessageReport(storedApproval(), "Default")
+        Assert.Equal("APR", XElement.Load(CalnoRixRegReader.getDatabaseDirectory() & "ApprovalMessageData.xml").Element("ApprovalMessage").Element("StatusType").Value)
+        CreateXML.NewTradeNetDeclarationXML.WriteApprovalMessageReport(storedApproval())
+        Assert.Equal("ApprovalMessageReportXML", XElement.Load(CalnoRixRegReader.getDatabaseDirectory() & "ApprovalMessageData.xml").Name.LocalName)
+        CreateXML.NewTradeNetDeclarationXML.WriteFeeMessageReport(storedFee())
+        Assert.Equal("SGD", XElement.Load(CalnoRixRegReader.getDatabaseDirectory() & "FeeMessageData.xml").Element("FeeMessage").Element("FeeCurrency").Value)
+    End Sub
+
+    ''' <summary>
+    ''' MessageXML's approval report: the header, one ApprovalCondition of two FreeText per
+    ''' condition, descriptions escaped; with no conditions one empty ApprovalCondition.
+    ''' </summary>
+    <Fact>
+    Public Sub MessageXMLApprovalReport()
+        Dim objApproval As ApprovalMessage = storedApproval()
+        Dim xmlReport As XElement = parse(CreateXML.MessageXML.WriteApprovalMessageReport(objApproval)).Element("ApprovalMessage")
+        Assert.Equal("M&1|U1|7|STATUS|APR|P1", xmlReport.Element(cbc + "MessageReference").Value & "|" & xmlReport.Element(cac + "UniqueReferenceNumber").Element(cbc + "ID").Value & "|" &
+            xmlReport.Element(cac + "UniqueReferenceNumber").Element(cbc + "SequenceNumeric").Value & "|" & xmlReport.Element(cbc + "CommonAccessReference").Value & "|" &
+            xmlReport.Element(cbc + "StatusType").Value & "|" & xmlReport.Element(cbc + "PermitNumber").Value)
+        Assert.Equal(New String() {"a<b", "second", "", ""}, PartWriterTests.Texts(xmlReport, "FreeText"))
+        Assert.Equal(2, xmlReport.Elements(cac + "ApprovalCondition").Count())
+
+        objApproval.StatusMessages.Clear()
+        Assert.Equal(New String() {"", ""}, PartWriterTests.Texts(parse(CreateXML.MessageXML.WriteApprovalMessageReport(objApproval)).Element("ApprovalMessage").Element(cac + "ApprovalCondition"), "FreeText"))
+    End Sub
+
+    ''' <summary>
+    ''' MessageXML's rejection report: one RejectionDetail per line with its code, both
+    ''' descriptions in order and the sequence; with no lines one empty RejectionDetail.
+    ''' </summary>
+    <Fact>
+    Public Sub MessageXMLRejectionReport()
+        Dim objRejection As RejectionMessage = storedRejection()
+        Dim xmlReport As XElement = parse(CreateXML.MessageXML.WriteRejectionMessageReport(objRejection)).Element("RejectionMessage")
+        Assert.Equal("REJ", xmlReport.Element(cbc + "StatusType").Value)
+        Assert.Equal(New String() {"R9", "d1", "d2", "3"}, xmlReport.Element(cac + "RejectionDetail").Elements().Select(Function(x) x.Value).ToArray())
+
+        objRejection.StatusMessage.Clear()
+        Assert.Equal(New String() {"", "", "", ""}, parse(CreateXML.MessageXML.WriteRejectionMessageReport(objRejection)).Element("RejectionMessage").Element(cac + "RejectionDetail").Elements().Select(Function(x) x.Value).ToArray())
+    End Sub
+
+    ''' <summary>
+    ''' MessageXML's error report: the reference block and message type only, one ErrorDetail per
+    ''' line (code, description, three traces); with no lines one empty ErrorDetail.
+    ''' </summary>
+    <Fact>
+    Public Sub MessageXMLErrorReport()
+        Dim objError As ErrorMessage = storedError()
+        Dim xmlReport As XElement = parse(CreateXML.MessageXML.WriteErrorMessageReport(objError)).Element("ErrorMessage")
+        Assert.Null(xmlReport.Element(cbc + "IssuingAuthorityID"))
+        Assert.Equal("ERRORM", xmlReport.Element(cbc + "CommonAccessReference").Value)
+        Assert.Equal(New String() {"E1", "bad", "", "", ""}, xmlReport.Element(cac + "ErrorDetail").Elements().Select(Function(x) x.Value).ToArray())
+        Assert.Equal(New String() {"E1", "E2"}, PartWriterTests.Texts(xmlReport, "ErrorCode"))
+
+        objError.StatusMessage.Clear()
+        Assert.Single(parse(CreateXML.MessageXML.WriteErrorMessageReport(objError)).Element("ErrorMessage").Elements(cac + "ErrorDetail"))
+    End Sub
+
+    ''' <summary>
+    ''' MessageXML's fee report: the permit's issue date and time and number, one ReferenceID per
+    ''' licence (its sequence number), the amount and currency, the remarks; a MinDate fee date and
+    ''' a zero amount are written empty.
+    ''' </summary>
+    <Fact>
+    Public Sub MessageXMLFeeReport()
+        Dim objFee As FeeMessage = storedFee()
+        Dim xmlReport As XElement = parse(CreateXML.MessageXML.WriteFeeMessageReport(objFee)).Element("FeeMessage")
+        Assert.NotEqual("", xmlReport.Element(cbc + "IssueDateTime").Value)
+        Assert.Equal("P1", xmlReport.Element(cbc + "PermitNumber").Value)
+        Assert.Equal(New String() {"1", "2"}, PartWriterTests.Texts(xmlReport, "ReferenceID"))
+        Assert.Equal("SGD|0.5", xmlReport.Descendants(cbc + "FeeAmount").First().Attribute("currencyID").Value & "|" & xmlReport.Descendants(cbc + "FeeAmount").First().Value)
+        Assert.Equal(CStr(New Date(2015, 3, 7)), xmlReport.Element(cbc + "FeeDate").Value)
+        Assert.Equal(New String() {"", "r2"}, PartWriterTests.Texts(xmlReport, "FreeText"))
+
+        objFee.FeeMessageDetail.FeeDate = CalnoRixConstant.MinDate
+        objFee.FeeMessageDetail.FeeAmount = 0
+        xmlReport = parse(CreateXML.MessageXML.WriteFeeMessageReport(objFee)).Element("FeeMessage")
+        Assert.Equal("||", xmlReport.Element(cbc + "FeeDate").Value & "|" & xmlReport.Descendants(cbc + "FeeAmount").First().Attribute("currencyID").Value & "|" & xmlReport.Descendants(cbc + "FeeAmount").First().Value)
+    End Sub
+
+    ''' <summary>
+    ''' MessageXML's exchange rates: the stored rates flattened into one ExchangeRate, five values
+    ''' each (the country code as CountryName), two FreeText per status message; unset dates, no
+    ''' messages and no rates written as empty elements.
+    ''' </summary>
+    <Fact>
+    Public Sub MessageXMLCustomsExchangeRate()
+        TestDatabase.Create()
+        Dim objStored As New TradEConnectUC.CurrencyExchangeRate With {.CurrencyCode = "GBP", .CurrencyDescription = "Pound", .CurrencyExchangeRate = 0.5, .UnitRate = 1, .CountryCode = "GB", .IssueDate = New Date(2024, 3, 1)}
+        objStored.Save()
+        objStored = New TradEConnectUC.CurrencyExchangeRate With {.CurrencyCode = "USD", .CurrencyDescription = "Dollar", .CurrencyExchangeRate = 1.25, .UnitRate = 1, .CountryCode = "US", .IssueDate = New Date(2024, 3, 1)}
+        objStored.Save()
+        Dim objRates As New TradEConnectUC.CurrencyExchangeRates
+        objRates.AddRange(DataAccess.LoadAll(Of TradEConnectUC.CurrencyExchangeRate)("ttec_currency_exchange_rate", "Currency_Code"))
+        Dim objHeader As New Header With {.MessageReference = "M1", .MessageType = "CUSRAT"}
+        Dim objMessages As New StatusMessages
+        objMessages.Add(New StatusMessage With {.MessageDescription1 = "d1", .MessageDescription2 = "d2"})
+
+        Dim xmlRate As XElement = parse(CreateXML.MessageXML.WriteCustomsExchangeRate(objRates(0), objRates, objHeader, objMessages)).Element("CustomsExchangeRate")
+        Assert.Equal("M1|CUSRAT", xmlRate.Element(cbc + "MessageReference").Value & "|" & xmlRate.Element(cbc + "CommonAccessReference").Value)
+        Assert.Equal(CStr(New Date(2024, 3, 1)), xmlRate.Element(cbc + "IssueDate").Value)
+        Assert.Equal(New String() {"", ""}, xmlRate.Element(cac + "EffectivePeriod").Elements().Select(Function(x) x.Value).ToArray())
+        Assert.Equal(New String() {"d1", "d2"}, PartWriterTests.Texts(xmlRate, "FreeText"))
+        Assert.Equal(New String() {"GBP", "Pound", "0.5", "1", "GB", "USD", "Dollar", "1.25", "1", "US"}, xmlRate.Element(cac + "ExchangeRate").Elements().Select(Function(x) x.Value).ToArray())
+
+        xmlRate = parse(CreateXML.MessageXML.WriteCustomsExchangeRate(New TradEConnectUC.CurrencyExchangeRate, New TradEConnectUC.CurrencyExchangeRates, objHeader, New StatusMessages)).Element("CustomsExchangeRate")
+        Assert.Equal("", xmlRate.Element(cbc + "IssueDate").Value)
+        Assert.Equal(New String() {"", ""}, PartWriterTests.Texts(xmlRate, "FreeText"))
+        Assert.Equal(New String() {"", "", "", "", ""}, xmlRate.Element(cac + "ExchangeRate").Elements().Select(Function(x) x.Value).ToArray())
+    End Sub
+
+    ''' <summary>
+    ''' The message status of a stored declaration: its header, the party as declarant and (IM)
+    ''' importer, the inward vessel, the permit number and the message status; a telephone alone
+    ''' gives an empty DeclarantParty.
+    ''' </summary>
+    <Fact>
+    Public Sub MessageStatusOfStoredDeclaration()
+        TestDatabase.Create()
+        Dim objStored As New InPayment("J1", "CR1", "U1", "IPTDEC")
+        objStored.Parties.Add(New Party With {.Type = "IM", .Name1 = "A&B", .ICNumber = "S1"})
+        DeclarationTests.store(objStored, "", "")
+        Dim objStoredPermit As New Permit("J1", "CR1", "U1") With {.PermitNumber = "P1"}
+        objStoredPermit.Update()
+        Dim objMessage As New TradeNetMessage("J1", "CR1", "U1", "IPTDEC", False) With {.MessageStatus = "S"}
+        objMessage.Update()
+        Dim objD As New InPayment("J1", "CR1", "U1", "IPTDEC")
+        objD.LoadRecord("J1", "CR1", "U1", "IPTDEC")
+        Dim objPermit As New Permit("J1", "CR1", "U1")
+        objPermit.LoadRecord()
+
+        Dim xmlStatus As XElement = parse(CreateXML.MessageStatusXML.WriteMessageStatus(objD.Header, objD.Parties(0), objD.Transports(0), objPermit, objD.TradeNetMessage)).Element(cac + "MessageStatus")
+        Assert.Equal(New String() {"J1", "IPTDEC", "BKT"}, xmlStatus.Element(cac + "MessageStatusHeader").Elements().Select(Function(x) x.Value).ToArray())
+        Assert.Equal("S1|A&B", xmlStatus.Element(cac + "DeclarantParty").Elements().First().Value & "|" & xmlStatus.Element(cac + "DeclarantParty").Elements().Last().Value)
+        Assert.Equal("A&B", xmlStatus.Element(cac + "ImporterParty").Value)
+        Assert.Equal("SEA STAR", xmlStatus.Element(cac + "Transport").Element(cac + "InwardTransport").Value)
+        Assert.Equal("P1", xmlStatus.Element(cac + "Permit").Value)
+        Assert.Equal("S", xmlStatus.Element(cac + "TradenetMessage").Element(cac + "MessageStatus").Value)
+
+        xmlStatus = parse(CreateXML.MessageStatusXML.WriteMessageStatus(objD.Header, New Party With {.TelephoneNumber = "123"}, New Transport, New Permit, New TradeNetMessage)).Element(cac + "MessageStatus")
+        Assert.Empty(xmlStatus.Element(cac + "DeclarantParty").Elements())
+    End Sub
 End Class
