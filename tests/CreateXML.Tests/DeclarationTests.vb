@@ -250,6 +250,7 @@ Public Class DeclarationTests
             CreateXML.NewTradeNetDeclarationXML.WriteNewTradeNetDeclarationWithAttachment("1", "S1", "R1", 1, New TradeNetMessage("J1", "CR1", "U1", strRoute(0), False), strFolder.TrimEnd("/"c), "C1")
             Dim xeRoot As XElement = XElement.Load(strFolder & "J1.xml")
             Assert.Equal(strRoute(1), PartWriterTests.Texts(xeRoot, "UpdateIndicatorCode")(0))
+            Assert.Single(xeRoot.Elements(xeRoot.Name.Namespace + "InboundMessage"))
             For Each strPart As String In New String() {"Cancellation", "RefundOnly", "Declaration"}
                 Assert.Equal(strPart = strRoute(2), PartWriterTests.Texts(xeRoot, strPart).Length > 0)
             Next

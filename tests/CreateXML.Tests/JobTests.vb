@@ -22,9 +22,9 @@ Public Class JobTests
     End Sub
 
     ''' <summary>
-    ''' The declaration file of a batch: send.xml in the folder, counting the batch, one
-    ''' InboundMessage per message in the order made, each written by its kind's writer, the
-    ''' updates routed on their indicator codes (CNL, FRF, PRS, other).
+    ''' The declaration file of a batch: send.xml in the folder (replacing the last one), counting
+    ''' the batch, one InboundMessage per message in the order made, each written by its kind's
+    ''' writer, the updates routed on their indicator codes (CNL, FRF, PRS, other).
     ''' </summary>
     <Fact>
     Public Sub DeclarationFileWritesEachMessageOfTheBatch()
@@ -40,6 +40,7 @@ Public Class JobTests
         storeMessage(New Outward("J9", "CR1", "U1", "OUTUPD"), "AMD", 9)
         storeMessage(New TranshipmentMovement("JA", "CR1", "U1", "TNPUPD"), "CNL", 10)
 
+        IO.File.WriteAllText(strFolder & "send.xml", "the last batch, not XML")
         CreateXML.NewTradeNetDeclarationXML.WriteNewTradeNetDeclaration("1", "S1", "R1", 0, New TradeNetMessages("CR1", "U1", True), strFolder.TrimEnd("/"c), "C1")
         Dim xeRoot As XElement = XElement.Load(strFolder & "send.xml")
         Assert.Equal("10", PartWriterTests.Texts(xeRoot, "TotalNumberOfDeclaration")(0))
@@ -167,7 +168,8 @@ Public Class JobTests
         Assert.Equal("GST payment|84713000|P1", PartWriterTests.Texts(xeRoot, "DeclarationType")(0) & "|" & PartWriterTests.Texts(xeRoot, "ItemHarmonizedSystemCode")(0) & "|" & PartWriterTests.Texts(xeRoot, "PermitNumber")(0))
         CreateXML.NewTradeNetDeclarationXML.WriteNewTradeNetDeclarationReport(objD.Header, objD.HeaderRemarks, objD.HeaderCustomsProcedureCodes, objD.Certificate, objD.Cargo, objD.CargoTransportEquipments,
             objD.Transports, objD.Parties, objD.Licences, objD.SupportingDocRefs, objD.Invoices, objD.Items, objD.Summary, objPermit, "CNL", "P1", "P2")
-        Assert.Equal("CNL", PartWriterTests.Texts(XElement.Load(strFolder & "Data.xml"), "UpdateConditionCode")(0))
+        xeRoot = XElement.Load(strFolder & "Data.xml")
+        Assert.Equal("CNL|Cancellation", PartWriterTests.Texts(xeRoot, "UpdateConditionCode")(0) & "|" & PartWriterTests.Texts(xeRoot, "UpdateCondition")(0))
 
         CreateXML.NewTradeNetDeclarationXML.WriteNewTradeNetDeclarationUpdateReport(objD.Header, objD.HeaderRemarks, objD.HeaderCustomsProcedureCodes, objD.Certificate, objD.Cargo, objD.CargoTransportEquipments,
             objD.Transports, objD.Parties, objD.Licences, objD.SupportingDocRefs, objD.Invoices, objD.Items, objD.Summary, objPermit, objUpdate.Amendment, "Default")
