@@ -10,7 +10,7 @@ Public Class DeclarationTests
     ''' Fills a declaration of job J1 (importer, inward transport, invoice, one item with GST,
     ''' summary), with the release location given, and saves it.
     ''' </summary>
-    Private Shared Sub store(ByVal objDeclaration As Declaration, ByVal strReleaseCategory As String, ByVal strReleaseCode As String)
+    Friend Shared Sub store(ByVal objDeclaration As Declaration, ByVal strReleaseCategory As String, ByVal strReleaseCode As String)
         objDeclaration.Header.DeclarationType = "BKT"
         objDeclaration.Header.MessageReference = "REF1"
         objDeclaration.Parties.Add(New Party With {.Type = "IM", .PartyName1 = "IMPORTER & CO"})
@@ -250,6 +250,7 @@ Public Class DeclarationTests
             CreateXML.NewTradeNetDeclarationXML.WriteNewTradeNetDeclarationWithAttachment("1", "S1", "R1", 1, New TradeNetMessage("J1", "CR1", "U1", strRoute(0), False), strFolder.TrimEnd("/"c), "C1")
             Dim xeRoot As XElement = XElement.Load(strFolder & "J1.xml")
             Assert.Equal(strRoute(1), PartWriterTests.Texts(xeRoot, "UpdateIndicatorCode")(0))
+            Assert.Single(xeRoot.Elements(xeRoot.Name.Namespace + "InboundMessage"))
             For Each strPart As String In New String() {"Cancellation", "RefundOnly", "Declaration"}
                 Assert.Equal(strPart = strRoute(2), PartWriterTests.Texts(xeRoot, strPart).Length > 0)
             Next
