@@ -88,4 +88,105 @@ Public Class PermitResponseTests
             Assert.Equal("PRG", objUpdate.UpdateIndicatorCode)
         End If
     End Sub
+
+    ''' <summary>
+    ''' A certificate of origin approval is saved by its reader: the declaration under COODCI
+    ''' with its exporter, the certificate number in its permit row, the message received.
+    ''' </summary>
+    <Fact>
+    Public Sub CertificateOfOriginApprovalResponseSaved()
+        Dim strFolder As String = TestDatabase.Create()
+        StoreSent("202403050001", "COODCI")
+        WriteResponses(strFolder, "<coo:CertificateOfOriginApproval><coo:OriginalApplication><coo:Header><cbc:CommonAccessReference>COODCI</cbc:CommonAccessReference>" &
+            "<cac:UniqueReferenceNumber><cbc:ID>CR1</cbc:ID><cbc:Date>20240305</cbc:Date><cbc:SequenceNumeric>1</cbc:SequenceNumeric></cac:UniqueReferenceNumber></coo:Header>" &
+            "<coo:Party><cac:ExporterParty><cac:PartyDetail><cac:PartyName><cbc:Name>EXPORTER</cbc:Name></cac:PartyName></cac:PartyDetail></cac:ExporterParty></coo:Party></coo:OriginalApplication>" &
+            "<coo:Approval><cbc:CertificateNumber>C123</cbc:CertificateNumber></coo:Approval></coo:CertificateOfOriginApproval>")
+        Assert.Equal(1, CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder).Count)
+
+        Dim objApproval As New CertificateOfOriginApproval("202403050001", "CR1", "U1", "COO", "COODCI")
+        objApproval.LoadRecord("202403050001", "CR1", "U1", "COODCI")
+        Assert.Equal("C123", objApproval.HeaderPermitNumber)
+        Assert.Equal("EXPORTER", objApproval.HeaderExporterName)
+        Assert.Equal("R", New TradeNetMessage("202403050001", "CR1", "U1", "COODCI", True).MessageStatus)
+    End Sub
+
+    ''' <summary>
+    ''' Only the permit the filtered table keeps for a job (the highest permit number) is saved;
+    ''' the job's other permit response is skipped, whichever comes first.
+    ''' </summary>
+    <Fact>
+    Public Sub PermitNotInFilteredTableSkipped()
+        Dim strFolder As String = TestDatabase.Create()
+        StoreSent("202403050001", "IPTPMT")
+        WriteResponses(strFolder, PermitMessage("ipt", "InPaymentPermit", "IPTPMT", 1, "PN2"), PermitMessage("ipt", "InPaymentPermit", "IPTPMT", 1, "PN1"))
+
+        Assert.Equal(1, CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder).Count)
+        Assert.Equal("PN2", loadPermit("202403050001", "IPTPMT").HeaderPermitNumber)
+    End Sub
+
+    ''' <summary>
+    ''' Text outside the responses and an element of no known kind in an OutboundMessage are
+    ''' passed over; the permit beside them is saved.
+    ''' </summary>
+    <Fact>
+    Public Sub StrayTextAndUnknownElementIgnored()
+        Dim strFolder As String = TestDatabase.Create()
+        StoreSent("202403050001", "OUTPMT")
+        WriteResponses(strFolder, "<cac:Unknown>X</cac:Unknown>" & PermitMessage("out", "OutwardPermit", "OUTPMT", 1, "PN1"))
+        IO.File.WriteAllText(strFolder & "recv.xml", "stray" & IO.File.ReadAllText(strFolder & "recv.xml") & "stray")
+
+        Assert.Equal(1, CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder).Count)
+        Assert.Equal("PN1", loadPermit("202403050001", "OUTPMT").HeaderPermitNumber)
+    End Sub
+
+    ''' <summary>
+    ''' The permit is saved under the user of the job's sent message (GetActualUserID, a query
+    ''' of its own per database type), and under the caller's user when the job has none.
+    ''' </summary>
+    <Theory>
+    <InlineData("SQLite")>
+    <InlineData("SQLEXPRESS")>
+    Public Sub PermitSavedUnderSenderOrCaller(ByVal strDatabaseType As String)
+        Dim strFolder As String = TestDatabase.Create(strDatabaseType)
+        Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
+            Dim objSent As New TradeNetMessage("202403050001", "CR1", "U9", "TNPPMT", False) With {.MessageStatus = "S"}
+            objSent.Update()
+            WriteResponses(strFolder, PermitMessage("tnp", "TranshipmentMovementPermit", "TNPPMT", 1, "PN1"), PermitMessage("tnp", "TranshipmentMovementPermit", "TNPPMT", 2, "PN2"))
+            Assert.Equal(2, CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder).Count)
+
+            Dim objPermit As New TranshipmentMovementPermit("202403050001", "CR1", "U9")
+            objPermit.LoadRecord("202403050001", "CR1", "U9")
+            Assert.Equal("PN1", objPermit.HeaderPermitNumber)
+            Assert.Equal("R", objPermit.TradeNetMessageStatus)
+            Assert.Equal("PN2", loadPermit("202403050002", "TNPPMT").HeaderPermitNumber)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Both filters give one row per job, job number first: the job's highest permit number
+    ''' (a certificate number for a certificate approval); a permit with no number gives none.
+    ''' </summary>
+    <Fact>
+    Public Sub FiltersKeepHighestPermitOfEachJob()
+        Dim lstResponses As New List(Of String)
+        For Each strMessage As String In New String() {PermitMessage("inp", "InNonPaymentPermit", "INPPMT", 1, "PN1"), PermitMessage("inp", "InNonPaymentUpdatePermit", "INPUPT", 1, "PN2"),
+                PermitMessage("out", "OutwardPermit", "OUTPMT", 3, ""), "<coo:CertificateOfOriginApproval><coo:OriginalApplication><coo:Header><cac:UniqueReferenceNumber><cbc:ID>CR1</cbc:ID><cbc:Date>20240305</cbc:Date>" &
+                "<cbc:SequenceNumeric>2</cbc:SequenceNumeric></cac:UniqueReferenceNumber></coo:Header></coo:OriginalApplication><coo:Approval><cbc:CertificateNumber>C1</cbc:CertificateNumber></coo:Approval></coo:CertificateOfOriginApproval>"}
+            lstResponses.Add("<TradenetResponse xmlns:cbc=""urn:cbc"" xmlns:cac=""urn:cac"" xmlns:inp=""urn:inp"" xmlns:out=""urn:out"" xmlns:coo=""urn:coo""><OutboundMessage>" & strMessage & "</OutboundMessage></TradenetResponse>")
+        Next
+        For intFilter As Integer = 0 To 1
+            Dim dtMsgTypes As New DataTable
+            For Each strColumn As String In New String() {"Job_Number", "CR_Number", "Permit_Number", "Message_Type"}
+                dtMsgTypes.Columns.Add(strColumn, GetType(String))
+            Next
+            If intFilter = 0 Then
+                dtMsgTypes = CreateXML.NewTradeNetResponseXML.CheckAndFilterOutboundMessage(dtMsgTypes, lstResponses)
+            Else
+                dtMsgTypes = CreateXML.NewTradeNetResponseXML.CheckAndFilterOutboundMessageOrg(dtMsgTypes, lstResponses)
+            End If
+            Assert.Equal(2, dtMsgTypes.Rows.Count)
+            Assert.Equal(New Object() {"202403050002", "CR1", "C1", ""}, dtMsgTypes.Rows(0).ItemArray)
+            Assert.Equal(New Object() {"202403050001", "CR1", "PN2", "INPUPT"}, dtMsgTypes.Rows(1).ItemArray)
+        Next
+    End Sub
 End Class

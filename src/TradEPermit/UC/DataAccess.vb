@@ -40,6 +40,10 @@ Namespace Global.TradEPermit.UC
                 objParameter.ParameterName = "@" & CStr(objPairs(intIndex))
                 If objPairs(intIndex + 1) Is Nothing Then
                     objParameter.Value = DBNull.Value
+                ElseIf TypeOf objParameter Is SqlParameter AndAlso TypeOf objPairs(intIndex + 1) Is Date AndAlso CDate(objPairs(intIndex + 1)) < SqlTypes.SqlDateTime.MinValue.Value Then
+                    ' SQL Server keeps no date before 1753 (an unset Date.MinValue): NULL, which
+                    ' Fill leaves at the property's unset value.
+                    objParameter.Value = DBNull.Value
                 Else
                     objParameter.Value = objPairs(intIndex + 1)
                 End If
