@@ -1320,7 +1320,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                 xmlBaseTag = xmlItem1.Name
                                                                 If Not xmlBaseTag = "#text" Then
                                                                     Select Case xmlBaseTag
-                                                                        Case "cbc:PerferentialCode"
+                                                                        Case "cbc:PreferentialCode"
                                                                             '35. Preferential Code
                                                                             objInPaymentPermit.InPayment.Items(intPermitItem).PreferentialCode() = xmlItem1.InnerText.Trim
 

@@ -19,15 +19,15 @@ Public Class PermitResponseTests
 
     ''' <summary>
     ''' A permit message of the kind (prefix, element name, message type) for job 20240305 and
-    ''' the sequence, CR1: its header, importer, permit number and, for an update permit, its
-    ''' update part (PRG).
+    ''' the sequence, CR1: its header, importer, any more declaration parts, permit number and,
+    ''' for an update permit, its update part (PRG).
     ''' </summary>
-    Friend Shared Function PermitMessage(ByVal strPrefix As String, ByVal strElement As String, ByVal strMessageType As String, ByVal intSequence As Integer, ByVal strPermitNumber As String) As String
+    Friend Shared Function PermitMessage(ByVal strPrefix As String, ByVal strElement As String, ByVal strMessageType As String, ByVal intSequence As Integer, ByVal strPermitNumber As String, Optional ByVal strMore As String = "") As String
         Dim strUpdate As String = ""
         If strMessageType.EndsWith("UPT") Then strUpdate = "<cac:Update><cbc:UpdateIndicatorCode>PRG</cbc:UpdateIndicatorCode></cac:Update>"
         Return "<" & strPrefix & ":" & strElement & ">" & strUpdate & "<" & strPrefix & ":Declaration><" & strPrefix & ":Header><cbc:CommonAccessReference>" & strMessageType & "</cbc:CommonAccessReference>" &
             "<cac:UniqueReferenceNumber><cbc:ID>CR1</cbc:ID><cbc:Date>20240305</cbc:Date><cbc:SequenceNumeric>" & intSequence & "</cbc:SequenceNumeric></cac:UniqueReferenceNumber></" & strPrefix & ":Header>" &
-            "<" & strPrefix & ":Party><cac:ImporterParty><cac:PartyName><cbc:Name>IMPORTER</cbc:Name></cac:PartyName></cac:ImporterParty></" & strPrefix & ":Party></" & strPrefix & ":Declaration>" &
+            "<" & strPrefix & ":Party><cac:ImporterParty><cac:PartyName><cbc:Name>IMPORTER</cbc:Name></cac:PartyName></cac:ImporterParty></" & strPrefix & ":Party>" & strMore & "</" & strPrefix & ":Declaration>" &
             "<cac:Permit><cbc:PermitNumber>" & strPermitNumber & "</cbc:PermitNumber></cac:Permit></" & strPrefix & ":" & strElement & ">"
     End Function
 
@@ -122,6 +122,23 @@ Public Class PermitResponseTests
 
         Assert.Equal(1, CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder).Count)
         Assert.Equal("PN2", loadPermit("202403050001", "IPTPMT").HeaderPermitNumber)
+    End Sub
+
+    ''' <summary>
+    ''' An inward payment permit's item keeps its tariff's preferential code, spelled as the ipt
+    ''' messages spell it (InPaymentXML writes it so).
+    ''' </summary>
+    <Fact>
+    Public Sub InPaymentPermitItemRead()
+        Dim strFolder As String = TestDatabase.Create()
+        StoreSent("202403050001", "IPTPMT")
+        WriteResponses(strFolder, PermitMessage("ipt", "InPaymentPermit", "IPTPMT", 1, "PN1", "<ipt:Item><cbc:ItemHarmonizedSystemCode>84713000</cbc:ItemHarmonizedSystemCode><cac:Tariff><cbc:PreferentialCode>PC1</cbc:PreferentialCode></cac:Tariff></ipt:Item>"))
+        CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
+
+        Dim objPermit As New InPaymentPermit("202403050001", "CR1", "U1")
+        objPermit.LoadRecord("202403050001", "CR1", "U1")
+        Assert.Equal("84713000", objPermit.InPayment.Items(0).HSCode)
+        Assert.Equal("PC1", objPermit.InPayment.Items(0).PreferentialCode)
     End Sub
 
     ''' <summary>
