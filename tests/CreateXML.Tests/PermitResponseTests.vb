@@ -142,6 +142,27 @@ Public Class PermitResponseTests
     End Sub
 
     ''' <summary>
+    ''' A permit clears the job's query status reply (STATUS of type CQR or AQR) from the in-tray
+    ''' and leaves a status of any other type.
+    ''' </summary>
+    <Fact>
+    Public Sub PermitClearsQueryStatus()
+        For Each strStatus As String() In New String()() {New String() {"CQR", ""}, New String() {"OTH", "OTH"}}
+            Dim strFolder As String = TestDatabase.Create()
+            StoreSent("202403050001", "INPPMT")
+            Dim objStatus As New RejectionMessage("202403050001", "CR1", "U1")
+            objStatus.StatusHeader.StatusType = strStatus(0)
+            objStatus.Update()
+            WriteResponses(strFolder, PermitMessage("inp", "InNonPaymentPermit", "INPPMT", 1, "PN1"))
+            CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
+
+            objStatus = New RejectionMessage("202403050001", "CR1", "U1")
+            objStatus.LoadRecord("202403050001", "CR1", "U1")
+            Assert.Equal(strStatus(1), objStatus.StatusHeader.StatusType)
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Text outside the responses and an element of no known kind in an OutboundMessage are
     ''' passed over; the permit beside them is saved.
     ''' </summary>
