@@ -1,0 +1,230 @@
+Imports TradEPermit.UC
+
+''' <summary>
+''' The permit responses read by saveOutboundMessage from recv.xml: each kind saved whole, the
+''' filtered table's rule, and both database types.
+''' </summary>
+Public Class PermitResponseTests
+    ''' <summary>
+    ''' Writes recv.xml in the folder: one TradenetResponse per message element given.
+    ''' </summary>
+    Friend Shared Sub WriteResponses(ByVal strFolder As String, ByVal ParamArray strMessages() As String)
+        Dim strContent As String = ""
+        For Each strMessage As String In strMessages
+            strContent &= "<TradenetResponse xmlns:cbc=""urn:cbc"" xmlns:cac=""urn:cac"" xmlns:ipt=""urn:ipt"" xmlns:inp=""urn:inp"" xmlns:out=""urn:out"" xmlns:tnp=""urn:tnp"" xmlns:coo=""urn:coo"">" &
+                "<cbc:RecipientID>R1</cbc:RecipientID><OutboundMessage>" & strMessage & "</OutboundMessage></TradenetResponse>" & vbCrLf
+        Next
+        IO.File.WriteAllText(strFolder & "recv.xml", strContent)
+    End Sub
+
+    ''' <summary>
+    ''' A permit message of the kind (prefix, element name, message type) for job 20240305 and
+    ''' the sequence, CR1: its header, importer, any more declaration parts, permit number and,
+    ''' for an update permit, its update part (PRG).
+    ''' </summary>
+    Friend Shared Function PermitMessage(ByVal strPrefix As String, ByVal strElement As String, ByVal strMessageType As String, ByVal intSequence As Integer, ByVal strPermitNumber As String, Optional ByVal strMore As String = "") As String
+        Dim strUpdate As String = ""
+        If strMessageType.EndsWith("UPT") Then strUpdate = "<cac:Update><cbc:UpdateIndicatorCode>PRG</cbc:UpdateIndicatorCode></cac:Update>"
+        Return "<" & strPrefix & ":" & strElement & ">" & strUpdate & "<" & strPrefix & ":Declaration><" & strPrefix & ":Header><cbc:CommonAccessReference>" & strMessageType & "</cbc:CommonAccessReference>" &
+            "<cac:UniqueReferenceNumber><cbc:ID>CR1</cbc:ID><cbc:Date>20240305</cbc:Date><cbc:SequenceNumeric>" & intSequence & "</cbc:SequenceNumeric></cac:UniqueReferenceNumber></" & strPrefix & ":Header>" &
+            "<" & strPrefix & ":Party><cac:ImporterParty><cac:PartyName><cbc:Name>IMPORTER</cbc:Name></cac:PartyName></cac:ImporterParty></" & strPrefix & ":Party>" & strMore & "</" & strPrefix & ":Declaration>" &
+            "<cac:Permit><cbc:PermitNumber>" & strPermitNumber & "</cbc:PermitNumber></cac:Permit></" & strPrefix & ":" & strElement & ">"
+    End Function
+
+    ''' <summary>
+    ''' Stores the job's sent message of the type (status "S"), as the sender leaves it.
+    ''' </summary>
+    Friend Shared Sub StoreSent(ByVal strJobNumber As String, ByVal strMessageType As String)
+        Dim objSent As New TradeNetMessage(strJobNumber, "CR1", "U1", strMessageType, False) With {.MessageStatus = "S"}
+        objSent.Update()
+    End Sub
+
+    ''' <summary>
+    ''' Loads the job's permit of the message type through its model class.
+    ''' </summary>
+    Private Shared Function loadPermit(ByVal strJobNumber As String, ByVal strMessageType As String) As DeclarationView
+        Dim objPermit As Object = Nothing
+        Select Case strMessageType
+            Case "IPTPMT" : objPermit = New InPaymentPermit(strJobNumber, "CR1", "U1")
+            Case "INPPMT" : objPermit = New InNonPaymentPermit(strJobNumber, "CR1", "U1")
+            Case "OUTPMT" : objPermit = New OutwardPermit(strJobNumber, "CR1", "U1")
+            Case "TNPPMT" : objPermit = New TranshipmentMovementPermit(strJobNumber, "CR1", "U1")
+            Case "IPTUPT" : objPermit = New InPaymentUpdatePermit(strJobNumber, "CR1", "U1")
+            Case "INPUPT" : objPermit = New InNonPaymentUpdatePermit(strJobNumber, "CR1", "U1")
+            Case "OUTUPT" : objPermit = New OutwardUpdatePermit(strJobNumber, "CR1", "U1")
+            Case "TNPUPT" : objPermit = New TranshipmentMovementUpdatePermit(strJobNumber, "CR1", "U1")
+        End Select
+        objPermit.LoadRecord(strJobNumber, "CR1", "U1")
+        Return objPermit
+    End Function
+
+    ''' <summary>
+    ''' Each permit kind is saved whole by its reader: the declaration under its message type
+    ''' with the importer, the permit number, an update permit's update part, and the sent
+    ''' message marked received ("R") and returned. (IPTPMT: DeclarationTests.)
+    ''' </summary>
+    <Theory>
+    <InlineData("inp", "InNonPaymentPermit", "INPPMT")>
+    <InlineData("out", "OutwardPermit", "OUTPMT")>
+    <InlineData("tnp", "TranshipmentMovementPermit", "TNPPMT")>
+    <InlineData("ipt", "InPaymentUpdatePermit", "IPTUPT")>
+    <InlineData("inp", "InNonPaymentUpdatePermit", "INPUPT")>
+    <InlineData("out", "OutwardUpdatePermit", "OUTUPT")>
+    <InlineData("tnp", "TranshipmentMovementUpdatePermit", "TNPUPT")>
+    Public Sub PermitResponseSavedWhole(ByVal strPrefix As String, ByVal strElement As String, ByVal strMessageType As String)
+        Dim strFolder As String = TestDatabase.Create()
+        StoreSent("202403050001", strMessageType)
+        WriteResponses(strFolder, PermitMessage(strPrefix, strElement, strMessageType, 1, "PN1"))
+        Dim objMessages As TradeNetMessages = CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
+
+        Assert.Equal(1, objMessages.Count)
+        Assert.Equal("R", objMessages(0).MessageStatus)
+        Dim objPermit As Object = loadPermit("202403050001", strMessageType)
+        Assert.Equal("PN1", objPermit.HeaderPermitNumber)
+        Assert.Equal("IMPORTER", objPermit.HeaderImporterName)
+        Assert.Equal("R", objPermit.TradeNetMessageStatus)
+        If strMessageType.EndsWith("UPT") Then
+            Dim objUpdate As New Update("202403050001", "CR1", "U1", True)
+            Assert.Equal("PRG", objUpdate.UpdateIndicatorCode)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' A certificate of origin approval is saved by its reader: the declaration under COODCI
+    ''' with its exporter, the certificate number in its permit row, the message received.
+    ''' </summary>
+    <Fact>
+    Public Sub CertificateOfOriginApprovalResponseSaved()
+        Dim strFolder As String = TestDatabase.Create()
+        StoreSent("202403050001", "COODCI")
+        WriteResponses(strFolder, "<coo:CertificateOfOriginApproval><coo:OriginalApplication><coo:Header><cbc:CommonAccessReference>COODCI</cbc:CommonAccessReference>" &
+            "<cac:UniqueReferenceNumber><cbc:ID>CR1</cbc:ID><cbc:Date>20240305</cbc:Date><cbc:SequenceNumeric>1</cbc:SequenceNumeric></cac:UniqueReferenceNumber></coo:Header>" &
+            "<coo:Party><cac:ExporterParty><cac:PartyDetail><cac:PartyName><cbc:Name>EXPORTER</cbc:Name></cac:PartyName></cac:PartyDetail></cac:ExporterParty></coo:Party></coo:OriginalApplication>" &
+            "<coo:Approval><cbc:CertificateNumber>C123</cbc:CertificateNumber></coo:Approval></coo:CertificateOfOriginApproval>")
+        Assert.Equal(1, CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder).Count)
+
+        Dim objApproval As New CertificateOfOriginApproval("202403050001", "CR1", "U1", "COO", "COODCI")
+        objApproval.LoadRecord("202403050001", "CR1", "U1", "COODCI")
+        Assert.Equal("C123", objApproval.HeaderPermitNumber)
+        Assert.Equal("EXPORTER", objApproval.HeaderExporterName)
+        Assert.Equal("R", New TradeNetMessage("202403050001", "CR1", "U1", "COODCI", True).MessageStatus)
+    End Sub
+
+    ''' <summary>
+    ''' Only the permit the filtered table keeps for a job (the highest permit number) is saved;
+    ''' the job's other permit response is skipped, whichever comes first.
+    ''' </summary>
+    <Fact>
+    Public Sub PermitNotInFilteredTableSkipped()
+        Dim strFolder As String = TestDatabase.Create()
+        StoreSent("202403050001", "IPTPMT")
+        WriteResponses(strFolder, PermitMessage("ipt", "InPaymentPermit", "IPTPMT", 1, "PN2"), PermitMessage("ipt", "InPaymentPermit", "IPTPMT", 1, "PN1"))
+
+        Assert.Equal(1, CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder).Count)
+        Assert.Equal("PN2", loadPermit("202403050001", "IPTPMT").HeaderPermitNumber)
+    End Sub
+
+    ''' <summary>
+    ''' An inward payment permit's item keeps its tariff's preferential code, spelled as the ipt
+    ''' messages spell it (InPaymentXML writes it so).
+    ''' </summary>
+    <Fact>
+    Public Sub InPaymentPermitItemRead()
+        Dim strFolder As String = TestDatabase.Create()
+        StoreSent("202403050001", "IPTPMT")
+        WriteResponses(strFolder, PermitMessage("ipt", "InPaymentPermit", "IPTPMT", 1, "PN1", "<ipt:Item><cbc:ItemHarmonizedSystemCode>84713000</cbc:ItemHarmonizedSystemCode><cac:Tariff><cbc:PreferentialCode>PC1</cbc:PreferentialCode></cac:Tariff></ipt:Item>"))
+        CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
+
+        Dim objPermit As New InPaymentPermit("202403050001", "CR1", "U1")
+        objPermit.LoadRecord("202403050001", "CR1", "U1")
+        Assert.Equal("84713000", objPermit.InPayment.Items(0).HSCode)
+        Assert.Equal("PC1", objPermit.InPayment.Items(0).PreferentialCode)
+    End Sub
+
+    ''' <summary>
+    ''' A permit clears the job's query status reply (STATUS of type CQR or AQR) from the in-tray
+    ''' and leaves a status of any other type.
+    ''' </summary>
+    <Fact>
+    Public Sub PermitClearsQueryStatus()
+        For Each strStatus As String() In New String()() {New String() {"CQR", ""}, New String() {"OTH", "OTH"}}
+            Dim strFolder As String = TestDatabase.Create()
+            StoreSent("202403050001", "INPPMT")
+            Dim objStatus As New RejectionMessage("202403050001", "CR1", "U1")
+            objStatus.StatusHeader.StatusType = strStatus(0)
+            objStatus.Update()
+            WriteResponses(strFolder, PermitMessage("inp", "InNonPaymentPermit", "INPPMT", 1, "PN1"))
+            CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
+
+            objStatus = New RejectionMessage("202403050001", "CR1", "U1")
+            objStatus.LoadRecord("202403050001", "CR1", "U1")
+            Assert.Equal(strStatus(1), objStatus.StatusHeader.StatusType)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Text outside the responses and an element of no known kind in an OutboundMessage are
+    ''' passed over; the permit beside them is saved.
+    ''' </summary>
+    <Fact>
+    Public Sub StrayTextAndUnknownElementIgnored()
+        Dim strFolder As String = TestDatabase.Create()
+        StoreSent("202403050001", "OUTPMT")
+        WriteResponses(strFolder, "<cac:Unknown>X</cac:Unknown>" & PermitMessage("out", "OutwardPermit", "OUTPMT", 1, "PN1"))
+        IO.File.WriteAllText(strFolder & "recv.xml", "stray" & IO.File.ReadAllText(strFolder & "recv.xml") & "stray")
+
+        Assert.Equal(1, CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder).Count)
+        Assert.Equal("PN1", loadPermit("202403050001", "OUTPMT").HeaderPermitNumber)
+    End Sub
+
+    ''' <summary>
+    ''' The permit is saved under the user of the job's sent message (GetActualUserID, a query
+    ''' of its own per database type), and under the caller's user when the job has none.
+    ''' </summary>
+    <Theory>
+    <InlineData("SQLite")>
+    <InlineData("SQLEXPRESS")>
+    Public Sub PermitSavedUnderSenderOrCaller(ByVal strDatabaseType As String)
+        Dim strFolder As String = TestDatabase.Create(strDatabaseType)
+        Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
+            Dim objSent As New TradeNetMessage("202403050001", "CR1", "U9", "TNPPMT", False) With {.MessageStatus = "S"}
+            objSent.Update()
+            WriteResponses(strFolder, PermitMessage("tnp", "TranshipmentMovementPermit", "TNPPMT", 1, "PN1"), PermitMessage("tnp", "TranshipmentMovementPermit", "TNPPMT", 2, "PN2"))
+            Assert.Equal(2, CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder).Count)
+
+            Dim objPermit As New TranshipmentMovementPermit("202403050001", "CR1", "U9")
+            objPermit.LoadRecord("202403050001", "CR1", "U9")
+            Assert.Equal("PN1", objPermit.HeaderPermitNumber)
+            Assert.Equal("R", objPermit.TradeNetMessageStatus)
+            Assert.Equal("PN2", loadPermit("202403050002", "TNPPMT").HeaderPermitNumber)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Both filters give one row per job, job number first: the job's highest permit number
+    ''' (a certificate number for a certificate approval); a permit with no number gives none.
+    ''' </summary>
+    <Fact>
+    Public Sub FiltersKeepHighestPermitOfEachJob()
+        Dim lstResponses As New List(Of String)
+        For Each strMessage As String In New String() {PermitMessage("inp", "InNonPaymentPermit", "INPPMT", 1, "PN1"), PermitMessage("inp", "InNonPaymentUpdatePermit", "INPUPT", 1, "PN2"),
+                PermitMessage("out", "OutwardPermit", "OUTPMT", 3, ""), "<coo:CertificateOfOriginApproval><coo:OriginalApplication><coo:Header><cac:UniqueReferenceNumber><cbc:ID>CR1</cbc:ID><cbc:Date>20240305</cbc:Date>" &
+                "<cbc:SequenceNumeric>2</cbc:SequenceNumeric></cac:UniqueReferenceNumber></coo:Header></coo:OriginalApplication><coo:Approval><cbc:CertificateNumber>C1</cbc:CertificateNumber></coo:Approval></coo:CertificateOfOriginApproval>"}
+            lstResponses.Add("<TradenetResponse xmlns:cbc=""urn:cbc"" xmlns:cac=""urn:cac"" xmlns:inp=""urn:inp"" xmlns:out=""urn:out"" xmlns:coo=""urn:coo""><OutboundMessage>" & strMessage & "</OutboundMessage></TradenetResponse>")
+        Next
+        For intFilter As Integer = 0 To 1
+            Dim dtMsgTypes As New DataTable
+            For Each strColumn As String In New String() {"Job_Number", "CR_Number", "Permit_Number", "Message_Type"}
+                dtMsgTypes.Columns.Add(strColumn, GetType(String))
+            Next
+            If intFilter = 0 Then
+                dtMsgTypes = CreateXML.NewTradeNetResponseXML.CheckAndFilterOutboundMessage(dtMsgTypes, lstResponses)
+            Else
+                dtMsgTypes = CreateXML.NewTradeNetResponseXML.CheckAndFilterOutboundMessageOrg(dtMsgTypes, lstResponses)
+            End If
+            Assert.Equal(2, dtMsgTypes.Rows.Count)
+            Assert.Equal(New Object() {"202403050002", "CR1", "C1", ""}, dtMsgTypes.Rows(0).ItemArray)
+            Assert.Equal(New Object() {"202403050001", "CR1", "PN2", "INPUPT"}, dtMsgTypes.Rows(1).ItemArray)
+        Next
+    End Sub
+End Class
