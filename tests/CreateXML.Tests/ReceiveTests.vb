@@ -1,0 +1,155 @@
+Imports TradEPermit.UC
+Imports TradEConnectUC
+
+''' <summary>
+''' The receiving jobs: replies, fees, exchange rates and code tables written as TradeNet sends
+''' them, saved by saveOutboundMessage and read back through the model classes.
+''' </summary>
+Public Class ReceiveTests
+    ''' <summary>The reference of job 202403050001 of CR1, as a reply carries it.</summary>
+    Private Const mstrUCR As String = "<cac:UniqueReferenceNumber><cbc:ID>CR1</cbc:ID><cbc:Date>20240305</cbc:Date><cbc:SequenceNumeric>1</cbc:SequenceNumeric></cac:UniqueReferenceNumber>"
+
+    ''' <summary>
+    ''' Makes a new database (of the type given) holding the submitted TradeNet message of the type
+    ''' for job 202403050001 of CR1 and user U1, and returns its folder.
+    ''' </summary>
+    Friend Shared Function Prepare(ByVal strMessageType As String, Optional ByVal strDatabaseType As String = "SQLite") As String
+        Dim strFolder As String = TestDatabase.Create(strDatabaseType)
+        Dim objMessage As New TradeNetMessage("202403050001", "CR1", "U1", strMessageType, False)
+        objMessage.DateSubmitted = New Date(2024, 3, 5, 9, 0, 0)
+        objMessage.MessageStatus = "S"
+        objMessage.Update()
+        Return strFolder
+    End Function
+
+    ''' <summary>A TradenetResponse that declares the prefixes, around the OutboundMessage content.</summary>
+    Friend Shared Function Response(ByVal strContent As String) As String
+        Return "<TradenetResponse xmlns:cbc=""urn:cbc"" xmlns:cac=""urn:cac"" xmlns:app=""urn:app"" xmlns:rej=""urn:rej"" xmlns:err=""urn:err"" xmlns:fee=""urn:fee"" xmlns:cux=""urn:cux"" xmlns:com=""urn:com"">" &
+            "<cbc:RecipientID>R1</cbc:RecipientID><OutboundMessage>" & strContent & "</OutboundMessage></TradenetResponse>"
+    End Function
+
+    ''' <summary>Writes recv.xml with the response around the content and receives it.</summary>
+    Private Shared Function receive(ByVal strFolder As String, ByVal strContent As String) As TradeNetMessages
+        IO.File.WriteAllText(strFolder & "recv.xml", Response(strContent))
+        Return CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
+    End Function
+
+    ''' <summary>The stored TradeNet message of the type for the job.</summary>
+    Private Shared Function stored(ByVal strMessageType As String) As TradeNetMessage
+        Dim objMessage As New TradeNetMessage("202403050001", "CR1", "U1", strMessageType, True)
+        objMessage.LoadRecord()
+        Return objMessage
+    End Function
+
+    ''' <summary>An approval: its conditions with two texts each, the STATUS message received and approved.</summary>
+    <Fact>
+    Public Sub ApprovalIsSaved()
+        Dim strFolder As String = Prepare("STATUS")
+        Dim objSaved As TradeNetMessages = receive(strFolder, "<app:ApprovalMessage><cbc:MessageReference>M1</cbc:MessageReference>" & mstrUCR &
+            "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>APR</cbc:StatusType><cbc:PermitNumber>P1</cbc:PermitNumber>" &
+            "<cac:ApprovalCondition><cbc:ConditionCode>C1</cbc:ConditionCode><cbc:FreeText>a</cbc:FreeText><cbc:FreeText>b</cbc:FreeText></cac:ApprovalCondition></app:ApprovalMessage>")
+
+        Assert.Equal(1, objSaved.Count)
+        Dim objApproval As New ApprovalMessage("202403050001", "CR1", "U1", "STATUS")
+        objApproval.LoadRecord("202403050001", "CR1", "U1", "STATUS", "A")
+        Assert.Equal("M1", objApproval.Header.MessageReference)
+        Assert.Equal("R1", objApproval.Header.DeclarantID)
+        Assert.Equal("P1", objApproval.StatusHeader.PermitNumber)
+        Assert.Equal("C1 a b", objApproval.StatusMessages(0).ConditionCode & " " & objApproval.StatusMessages(0).MessageDescription1 & " " & objApproval.StatusMessages(0).MessageDescription2)
+        Dim objMessage As TradeNetMessage = stored("STATUS")
+        Assert.Equal("RA", objMessage.MessageStatus & objMessage.DocumentStatus)
+        Assert.Equal(New Date(2024, 3, 5, 9, 0, 0), objMessage.DateSubmitted)
+    End Sub
+
+    ''' <summary>A rejection: its detail with its error sequence, the STATUS message received and rejected.</summary>
+    <Fact>
+    Public Sub RejectionIsSaved()
+        Dim strFolder As String = Prepare("STATUS")
+        receive(strFolder, "<rej:RejectionMessage>" & mstrUCR & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>REJ</cbc:StatusType>" &
+            "<cac:RejectionDetail><cbc:ErrorID>R9</cbc:ErrorID><cbc:ErrorDescription>d1</cbc:ErrorDescription><cbc:ErrorSequenceNumeric>3</cbc:ErrorSequenceNumeric></cac:RejectionDetail></rej:RejectionMessage>")
+
+        Dim objRejection As New RejectionMessage("202403050001", "CR1", "U1", "STATUS")
+        objRejection.LoadRecord("202403050001", "CR1", "U1", "STATUS", "R")
+        Assert.Equal("REJ", objRejection.StatusHeader.StatusType)
+        Assert.Equal("R9 d1 3", objRejection.StatusMessage(0).ErrorID & " " & objRejection.StatusMessage(0).MessageDescription1 & " " & objRejection.StatusMessage(0).ErrorSequence)
+        Dim objMessage As TradeNetMessage = stored("STATUS")
+        Assert.Equal("RR", objMessage.MessageStatus & objMessage.DocumentStatus)
+    End Sub
+
+    ''' <summary>An error reply: its detail with two traces numbered under it, the ERRORM message received.</summary>
+    <Fact>
+    Public Sub ErrorIsSaved()
+        Dim strFolder As String = Prepare("ERRORM")
+        receive(strFolder, "<err:ErrorMessage>" & mstrUCR & "<cbc:CommonAccessReference>ERRORM</cbc:CommonAccessReference>" &
+            "<cac:ErrorDetail><cbc:ErrorCode>E1</cbc:ErrorCode><cbc:ErrorDescription>bad</cbc:ErrorDescription><cbc:ErrorTrace>T1</cbc:ErrorTrace><cbc:ErrorTrace>T2</cbc:ErrorTrace></cac:ErrorDetail></err:ErrorMessage>")
+
+        Dim objError As New ErrorMessage("202403050001", "CR1", "U1", "ERRORM")
+        objError.LoadRecord("202403050001", "CR1", "U1", "ERRORM")
+        Assert.Equal("E1 bad", objError.StatusMessage(0).ErrorID & " " & objError.StatusMessage(0).MessageDescription1)
+        Dim objDetails As StatusMessageDetails = objError.StatusMessage(0).StatusMessageDetails
+        Assert.Equal("1/1 T1, 1/2 T2", objDetails(0).ErrorID & "/" & objDetails(0).SequenceNumber & " " & objDetails(0).ErrorTrace & ", " & objDetails(1).ErrorID & "/" & objDetails(1).SequenceNumber & " " & objDetails(1).ErrorTrace)
+        Assert.Equal("R", stored("ERRORM").MessageStatus)
+    End Sub
+
+    ''' <summary>A fee notification: its permit, licence and fee, the FEEMSG message received.</summary>
+    <Fact>
+    Public Sub FeeIsSaved()
+        Dim strFolder As String = Prepare("FEEMSG")
+        receive(strFolder, "<fee:FeeMessage>" & mstrUCR & "<cbc:IssueDateTime>202403041230</cbc:IssueDateTime><cbc:PermitNumber>P1</cbc:PermitNumber>" &
+            "<cac:Licence><cbc:ReferenceID>L1</cbc:ReferenceID></cac:Licence><cac:FeeDetail><cbc:FeeAmount currencyID=""SGD"">0.5</cbc:FeeAmount>" &
+            "<cbc:FeeDate>20150307</cbc:FeeDate><cac:FeeRemarks><cbc:FreeText>r1</cbc:FreeText></cac:FeeRemarks></cac:FeeDetail></fee:FeeMessage>")
+
+        Dim objFee As New FeeMessage
+        objFee.LoadRecord("202403050001", "CR1", "U1")
+        Assert.Equal("P1", objFee.Permit.PermitNumber)
+        Assert.Equal(New Date(2024, 3, 4, 12, 30, 0), objFee.Permit.CAApprovalDateTime)
+        Assert.Equal("L1", objFee.Licence(0).IDNumber)
+        Assert.Equal("0.5 SGD r1", objFee.FeeMessageDetail.FeeAmount & " " & objFee.FeeMessageDetail.FeeCurrencyCode & " " & objFee.FeeMessageDetail.FeeRemarks1)
+        Assert.Equal(New Date(2015, 3, 7), objFee.FeeMessageDetail.FeeDate)
+        Assert.Equal("R", stored("FEEMSG").MessageStatus)
+    End Sub
+
+    ''' <summary>
+    ''' Exchange rates: a rate per 100 units saved per unit for the period, beside the fixed SGD
+    ''' rate; received again, the rates are replaced, not added.
+    ''' </summary>
+    <Fact>
+    Public Sub ExchangeRatesAreSaved()
+        Dim strFolder As String = TestDatabase.Create()
+        Dim strRates As String = "<cux:CustomsExchangeRate><cac:EffectivePeriod><cbc:StartDate>20240301</cbc:StartDate><cbc:EndDate>20240331</cbc:EndDate></cac:EffectivePeriod>" &
+            "<cac:ExchangeRate><cbc:CurrencyCode>JPY</cbc:CurrencyCode><cbc:CurrencyExchangeRate>0.9</cbc:CurrencyExchangeRate><cbc:RateUnit>100</cbc:RateUnit></cac:ExchangeRate></cux:CustomsExchangeRate>"
+        receive(strFolder, strRates)
+        Assert.Equal("CUSEXR", receive(strFolder, strRates)(0).MessageType)
+
+        Dim objRates As List(Of CurrencyExchangeRate) = DataAccess.LoadAll(Of CurrencyExchangeRate)("ttec_currency_exchange_rate", "Currency_Code")
+        Assert.Equal(2, objRates.Count)
+        Assert.Equal("JPY 0.009 SGD 1", objRates(0).CurrencyCode & " " & objRates(0).CurrencyExchangeRate & " " & objRates(1).CurrencyCode & " " & objRates(1).CurrencyExchangeRate)
+        Assert.Equal(New Date(2024, 3, 1, 0, 0, 1), objRates(0).IssueDate)
+        Assert.Equal(New Date(2024, 3, 31, 23, 59, 59), objRates(0).EndDate)
+    End Sub
+
+    ''' <summary>The code-table message of the records given (table name, then records).</summary>
+    Friend Shared Function CommonCode(ByVal strRecords As String) As String
+        Return "<com:CustomsCommonCode><cbc:MessageReference>CC1</cbc:MessageReference><cbc:ReleaseNumber>R2</cbc:ReleaseNumber><cbc:ReleaseDate>20240301</cbc:ReleaseDate>" &
+            "<cac:CustomsCommonCodeInformation>" & strRecords & "</cac:CustomsCommonCodeInformation></com:CustomsCommonCode>"
+    End Function
+
+    ''' <summary>A record of the operation, code and description, in effect from 1 March 2024.</summary>
+    Friend Shared Function Record(ByVal strOperation As String, ByVal strCode As String, ByVal strDescription As String, Optional ByVal strMore As String = "") As String
+        Return "<cac:Record OperationCode=""" & strOperation & """><cbc:ReferenceID>1</cbc:ReferenceID><cbc:Code>" & strCode & "</cbc:Code>" &
+            "<cac:Description><cbc:FreeText>" & strDescription & "</cbc:FreeText></cac:Description>" & strMore & "<cbc:EffectiveDate>20240301000000</cbc:EffectiveDate></cac:Record>"
+    End Function
+
+    ''' <summary>Common codes: the message's header saved and its country staged with the release.</summary>
+    <Fact>
+    Public Sub CommonCodesAreStaged()
+        Dim strFolder As String = TestDatabase.Create()
+        receive(strFolder, CommonCode("<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "ZZ", "ZEDLAND")))
+
+        Dim objHeader As CustomsCommonCodes = DataAccess.LoadAll(Of CustomsCommonCodes)("ttec_customs_common_codes", "Message_Reference")(0)
+        Assert.Equal("CC1 R2 CTYCODE", objHeader.MessageReference & " " & objHeader.ReleaseNumber & " " & objHeader.CustomsCommonCodeTableName)
+        Dim dtStaged As DataTable = DataAccess.Query("SELECT * FROM ttec_country_code_temp")
+        Assert.Equal("ZZ ZEDLAND ADD R2", dtStaged.Rows(0)("Country_Code").ToString() & " " & dtStaged.Rows(0)("Country_Name").ToString() & " " & dtStaged.Rows(0)("OperationCode").ToString() & " " & dtStaged.Rows(0)("ReleaseNumber").ToString())
+        Assert.Equal(New Date(2024, 3, 1), CDate(dtStaged.Rows(0)("EffectiveDate")))
+    End Sub
+End Class
