@@ -10,11 +10,11 @@ Public Class ReceiveTests
     Private Const mstrUCR As String = "<cac:UniqueReferenceNumber><cbc:ID>CR1</cbc:ID><cbc:Date>20240305</cbc:Date><cbc:SequenceNumeric>1</cbc:SequenceNumeric></cac:UniqueReferenceNumber>"
 
     ''' <summary>
-    ''' Makes a new database (of the type given) holding the submitted TradeNet message of the type
-    ''' for job 202403050001 of CR1 and user U1, and returns its folder.
+    ''' Stores the submitted TradeNet message of the type for job 202403050001 of CR1 and user U1 in
+    ''' the database of the folder given, or in a new one, and returns the folder.
     ''' </summary>
-    Friend Shared Function Prepare(ByVal strMessageType As String, Optional ByVal strDatabaseType As String = "SQLite") As String
-        Dim strFolder As String = TestDatabase.Create(strDatabaseType)
+    Friend Shared Function Prepare(ByVal strMessageType As String, Optional ByVal strFolder As String = "") As String
+        If strFolder = "" Then strFolder = TestDatabase.Create()
         Dim objMessage As New TradeNetMessage("202403050001", "CR1", "U1", strMessageType, False)
         objMessage.DateSubmitted = New Date(2024, 3, 5, 9, 0, 0)
         objMessage.MessageStatus = "S"
@@ -41,24 +41,32 @@ Public Class ReceiveTests
         Return objMessage
     End Function
 
-    ''' <summary>An approval: its conditions with two texts each, the STATUS message received and approved.</summary>
+    ''' <summary>
+    ''' An approval, on each database type (the sender's user is looked up by type): its conditions
+    ''' with two texts each, the STATUS message received and approved.
+    ''' </summary>
     <Fact>
     Public Sub ApprovalIsSaved()
-        Dim strFolder As String = Prepare("STATUS")
-        Dim objSaved As TradeNetMessages = receive(strFolder, "<app:ApprovalMessage><cbc:MessageReference>M1</cbc:MessageReference>" & mstrUCR &
-            "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>APR</cbc:StatusType><cbc:PermitNumber>P1</cbc:PermitNumber>" &
-            "<cac:ApprovalCondition><cbc:ConditionCode>C1</cbc:ConditionCode><cbc:FreeText>a</cbc:FreeText><cbc:FreeText>b</cbc:FreeText></cac:ApprovalCondition></app:ApprovalMessage>")
+        For Each strDatabaseType As String In New String() {"SQLite", "SQLEXPRESS"}
+            Dim strFolder As String = TestDatabase.Create(strDatabaseType)
+            Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
+                Prepare("STATUS", strFolder)
+                Dim objSaved As TradeNetMessages = receive(strFolder, "<app:ApprovalMessage><cbc:MessageReference>M1</cbc:MessageReference>" & mstrUCR &
+                    "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>APR</cbc:StatusType><cbc:PermitNumber>P1</cbc:PermitNumber>" &
+                    "<cac:ApprovalCondition><cbc:ConditionCode>C1</cbc:ConditionCode><cbc:FreeText>a</cbc:FreeText><cbc:FreeText>b</cbc:FreeText></cac:ApprovalCondition></app:ApprovalMessage>")
 
-        Assert.Equal(1, objSaved.Count)
-        Dim objApproval As New ApprovalMessage("202403050001", "CR1", "U1", "STATUS")
-        objApproval.LoadRecord("202403050001", "CR1", "U1", "STATUS", "A")
-        Assert.Equal("M1", objApproval.Header.MessageReference)
-        Assert.Equal("R1", objApproval.Header.DeclarantID)
-        Assert.Equal("P1", objApproval.StatusHeader.PermitNumber)
-        Assert.Equal("C1 a b", objApproval.StatusMessages(0).ConditionCode & " " & objApproval.StatusMessages(0).MessageDescription1 & " " & objApproval.StatusMessages(0).MessageDescription2)
-        Dim objMessage As TradeNetMessage = stored("STATUS")
-        Assert.Equal("RA", objMessage.MessageStatus & objMessage.DocumentStatus)
-        Assert.Equal(New Date(2024, 3, 5, 9, 0, 0), objMessage.DateSubmitted)
+                Assert.Equal(1, objSaved.Count)
+                Dim objApproval As New ApprovalMessage("202403050001", "CR1", "U1", "STATUS")
+                objApproval.LoadRecord("202403050001", "CR1", "U1", "STATUS", "A")
+                Assert.Equal("M1", objApproval.Header.MessageReference)
+                Assert.Equal("R1", objApproval.Header.DeclarantID)
+                Assert.Equal("P1", objApproval.StatusHeader.PermitNumber)
+                Assert.Equal("C1 a b", objApproval.StatusMessages(0).ConditionCode & " " & objApproval.StatusMessages(0).MessageDescription1 & " " & objApproval.StatusMessages(0).MessageDescription2)
+                Dim objMessage As TradeNetMessage = stored("STATUS")
+                Assert.Equal("RA", objMessage.MessageStatus & objMessage.DocumentStatus)
+                Assert.Equal(New Date(2024, 3, 5, 9, 0, 0), objMessage.DateSubmitted)
+            End Using
+        Next
     End Sub
 
     ''' <summary>A rejection: its detail with its error sequence, the STATUS message received and rejected.</summary>
