@@ -142,10 +142,10 @@ Public Class ReceiveTests
             "<cac:CustomsCommonCodeInformation>" & strRecords & "</cac:CustomsCommonCodeInformation></com:CustomsCommonCode>"
     End Function
 
-    ''' <summary>A record of the operation, code and description, in effect from 1 March 2024.</summary>
+    ''' <summary>A record of the operation, code and description, in effect from 1 March 2024 to 2099.</summary>
     Friend Shared Function Record(ByVal strOperation As String, ByVal strCode As String, ByVal strDescription As String, Optional ByVal strMore As String = "") As String
         Return "<cac:Record OperationCode=""" & strOperation & """><cbc:ReferenceID>1</cbc:ReferenceID><cbc:Code>" & strCode & "</cbc:Code>" &
-            "<cac:Description><cbc:FreeText>" & strDescription & "</cbc:FreeText></cac:Description>" & strMore & "<cbc:EffectiveDate>20240301000000</cbc:EffectiveDate></cac:Record>"
+            "<cac:Description><cbc:FreeText>" & strDescription & "</cbc:FreeText></cac:Description>" & strMore & "<cbc:EffectiveDate>20240301000000</cbc:EffectiveDate><cbc:ExpiryDate>20991231000000</cbc:ExpiryDate></cac:Record>"
     End Function
 
     ''' <summary>Common codes: the message's header saved and its country staged with the release.</summary>
@@ -159,5 +159,67 @@ Public Class ReceiveTests
         Dim dtStaged As DataTable = DataAccess.Query("SELECT * FROM ttec_country_code_temp")
         Assert.Equal("ZZ ZEDLAND ADD R2", dtStaged.Rows(0)("Country_Code").ToString() & " " & dtStaged.Rows(0)("Country_Name").ToString() & " " & dtStaged.Rows(0)("OperationCode").ToString() & " " & dtStaged.Rows(0)("ReleaseNumber").ToString())
         Assert.Equal(New Date(2024, 3, 1), CDate(dtStaged.Rows(0)("EffectiveDate")))
+    End Sub
+
+    ''' <summary>
+    ''' Writes a file of the code-table message of the records given, receives it with
+    ''' saveCUSCOMOutboundMessage, then applies the staged rows in effect (as on start-up).
+    ''' </summary>
+    Private Shared Function receiveCusCom(ByVal strFolder As String, ByVal strRecords As String) As TradeNetMessages
+        Dim objMessages As New TradeNetMessages("", "", False)
+        IO.File.WriteAllText(strFolder & "cuscom.xml", Response(CommonCode(strRecords)))
+        CreateXML.NewTradeNetResponseXML.saveCUSCOMOutboundMessage("U1", strFolder, strFolder & "cuscom.xml", "CR1", objMessages)
+        GetType(CreateXML.NewTradeNetResponseXML).GetMethod("PerformCUSCOMUpdates", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+        Return objMessages
+    End Function
+
+    ''' <summary>
+    ''' A code-table message of each table is staged, then applied to the master tables, and its
+    ''' staging rows are gone.
+    ''' </summary>
+    <Fact>
+    Public Sub CusComIsStagedAndApplied()
+        Dim strFolder As String = TestDatabase.Create("SQLEXPRESS")
+        Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
+            Dim objMessages As TradeNetMessages = receiveCusCom(strFolder, "<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "ZZ", "ZEDLAND") &
+                "<cbc:CustomsCommonCodeTableName>PRTCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "ZZABC", "ABC PORT") &
+                "<cbc:CustomsCommonCodeTableName>LOCCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "L1", "JURONG") &
+                "<cbc:CustomsCommonCodeTableName>CHSCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "01011000", "HORSES", "<cbc:Field ID=""UOM"">NMB</cbc:Field>") &
+                "<cbc:CustomsCommonCodeTableName>CPCCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "AP1", "PROCEDURE", "<cbc:Code>CP1</cbc:Code>") &
+                "<cbc:CustomsCommonCodeTableName>CPDCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "PC1", "PRODUCT", "<cbc:Field ID=""HS"">01011000</cbc:Field><cbc:Field ID=""CTL"">IM</cbc:Field><cbc:Field ID=""CD"">SFA</cbc:Field>"))
+
+            Assert.Equal("CUSCOM CC1", objMessages(0).MessageType & " " & objMessages(0).JobNumber)
+            Assert.Equal("ZEDLAND", New TradEConnectDC.CountryDC().LoadRecord("ZZ").CountryName)
+            Assert.Equal("ABC PORT", New TradEConnectDC.InternationalPortDC().LoadRecord("ZZABC").PortName)
+            Assert.Equal("JURONG", New TradEConnectDC.SingaporePlaceDC().LoadRecordByShCd("L1").PlaceDescription)
+            Assert.Equal("HORSES NMB", New TradEConnectDC.HarmoniseSystemCodeDC().LoadRecordByShCd("01011000").Description1 & " " & New TradEConnectDC.HarmoniseSystemCodeDC().LoadRecordByShCd("01011000").HSUOM)
+            Assert.Equal("PROCEDURE", New TradEConnectDC.CustomsProcedureCodeLinkHSDC().LoadRecordCusCom("AP1", "CP1").Description)
+            Dim objLink As TradEConnectShared.Structures.structCASCProductLinkHS = New TradEConnectDC.CASCProductLinkHSDC().LoadRecord("01011000", "PC1")
+            Assert.Equal("PRODUCT True SFA", objLink.Description1 & " " & objLink.ImportIndicator & " " & objLink.ImportControlDepartement)
+            For Each strTable As String In New String() {"country_code", "international_port_code", "singapore_place_code", "harmonise_system_code", "customs_procedure_code_link_hs", "casc_product_code_link_hs"}
+                Assert.Equal(0, DataAccess.Query("SELECT * FROM ttec_" & strTable & "_temp").Rows.Count)
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Applied code-table rows: ADD adds a country, UPD changes its name, DEL removes it; an ADD of
+    ''' a country already there changes nothing and stays staged.
+    ''' </summary>
+    <Fact>
+    Public Sub CusComAddUpdateAndDeleteRows()
+        Dim strFolder As String = TestDatabase.Create("SQLEXPRESS")
+        Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
+            receiveCusCom(strFolder, "<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "ZZ", "ZEDLAND") & Record("ADD", "YY", "WYLAND") & Record("ADD", "WW", "DOUBLEU"))
+            receiveCusCom(strFolder, "<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & Record("UPD", "ZZ", "ZED") & Record("DEL", "YY", "") & Record("ADD", "WW", "OTHER"))
+
+            Dim objCountries As New TradEConnectDC.CountryDC
+            Assert.Equal("ZED", objCountries.LoadRecord("ZZ").CountryName)
+            Assert.Null(objCountries.LoadRecord("YY").CountryCode)
+            Assert.Equal("DOUBLEU", objCountries.LoadRecord("WW").CountryName)
+            Dim dtStaged As DataTable = DataAccess.Query("SELECT * FROM ttec_country_code_temp")
+            Assert.Equal(1, dtStaged.Rows.Count)
+            Assert.Equal("WW OTHER", dtStaged.Rows(0)("Country_Code").ToString() & " " & dtStaged.Rows(0)("Country_Name").ToString())
+        End Using
     End Sub
 End Class
