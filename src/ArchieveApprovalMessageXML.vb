@@ -138,10 +138,10 @@ Public Class ArchieveApprovalMessageXML
             ' test only skips empty descriptions. Each non-empty description becomes its own
             ' ApprovalCondition, giving zero to two per status message in list order.
             If Len(objStatusMessage.MessageDescription1.Replace("&", "&amp;").Replace("""", "&quot;").Replace("'", "&apos;").Replace("<", "&lt;").Replace(">", "&gt;")) > 0 Then
-                sb.Append("<ApprovalCondition>" & "<FreeText>" & objStatusMessage.MessageDescription1.Replace("&", "&amp;").Replace("""", "&quot;").Replace("'", "&apos;").Replace("<", "&lt;").Replace(">", "&gt;") & "</FreeText></ApprovalCondition>")
+                sb.Append("<cac:ApprovalCondition>" & "<cbc:FreeText>" & objStatusMessage.MessageDescription1.Replace("&", "&amp;").Replace("""", "&quot;").Replace("'", "&apos;").Replace("<", "&lt;").Replace(">", "&gt;") & "</cbc:FreeText></cac:ApprovalCondition>")
             End If
             If Len(objStatusMessage.MessageDescription2.Replace("&", "&amp;").Replace("""", "&quot;").Replace("'", "&apos;").Replace("<", "&lt;").Replace(">", "&gt;")) > 0 Then
-                sb.Append("<ApprovalCondition>" & "<FreeText>" & objStatusMessage.MessageDescription2.Replace("&", "&amp;").Replace("""", "&quot;").Replace("'", "&apos;").Replace("<", "&lt;").Replace(">", "&gt;") & "</FreeText></ApprovalCondition>")
+                sb.Append("<cac:ApprovalCondition>" & "<cbc:FreeText>" & objStatusMessage.MessageDescription2.Replace("&", "&amp;").Replace("""", "&quot;").Replace("'", "&apos;").Replace("<", "&lt;").Replace(">", "&gt;") & "</cbc:FreeText></cac:ApprovalCondition>")
             End If
         Next
         sb.Append("</ApprovalMessage>")

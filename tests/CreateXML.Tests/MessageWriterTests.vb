@@ -191,7 +191,7 @@ Public Class MessageWriterTests
         Assert.Null(xmlApproval.Element(cbc + "DateSubmitted"))
         Assert.Equal("0007", xmlApproval.Element(cac + "UniqueReferenceNumber").Element(cbc + "SequenceNumeric").Value)
         Assert.Equal("P1", xmlApproval.Element(cbc + "PermitNumber").Value)
-        Assert.Equal(New String() {"a<b", "second"}, xmlApproval.Elements("ApprovalCondition").Select(Function(x) x.Element("FreeText").Value).ToArray())
+        Assert.Equal(New String() {"a<b", "second"}, xmlApproval.Elements(cac + "ApprovalCondition").Select(Function(x) x.Element(cbc + "FreeText").Value).ToArray())
     End Sub
 
     ''' <summary>

@@ -24,7 +24,7 @@ Public Class ReceiveTests
 
     ''' <summary>A TradenetResponse that declares the prefixes, around the OutboundMessage content.</summary>
     Friend Shared Function Response(ByVal strContent As String) As String
-        Return "<TradenetResponse xmlns:cbc=""urn:cbc"" xmlns:cac=""urn:cac"" xmlns:app=""urn:app"" xmlns:rej=""urn:rej"" xmlns:err=""urn:err"" xmlns:fee=""urn:fee"" xmlns:cux=""urn:cux"" xmlns:com=""urn:com"">" &
+        Return "<TradenetResponse xmlns:cbc=""urn:cbc"" xmlns:cac=""urn:cac"" xmlns:app=""urn:app"" xmlns:rej=""urn:rej"" xmlns:err=""urn:err"" xmlns:fee=""urn:fee"" xmlns:cux=""urn:cux"" xmlns:com=""urn:com"" xmlns:ipt=""urn:ipt"">" &
             "<cbc:RecipientID>R1</cbc:RecipientID><OutboundMessage>" & strContent & "</OutboundMessage></TradenetResponse>"
     End Function
 
@@ -221,5 +221,49 @@ Public Class ReceiveTests
             Assert.Equal(1, dtStaged.Rows.Count)
             Assert.Equal("WW OTHER", dtStaged.Rows(0)("Country_Code").ToString() & " " & dtStaged.Rows(0)("Country_Name").ToString())
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' The archive round trip: an inward payment permit, an approval and an error reply received
+    ''' (jobs 1 to 3 of 5 March 2024), archived by WriteNewTradeNetArchieve one file a job, and the
+    ''' files read back by saveArchiveOutboundMessage into an empty database.
+    ''' </summary>
+    <Fact>
+    Public Sub ArchiveIsReadBack()
+        Dim strFolder As String = TestDatabase.Create()
+        IO.File.WriteAllText(strFolder & "recv.xml", Response("<ipt:InPaymentPermit><ipt:Declaration><ipt:Header><cbc:CommonAccessReference>IPTPMT</cbc:CommonAccessReference>" & mstrUCR &
+            "</ipt:Header><ipt:Party><cac:ImporterParty><cac:PartyName><cbc:Name>IMPORTER</cbc:Name></cac:PartyName></cac:ImporterParty></ipt:Party></ipt:Declaration>" &
+            "<cac:Permit><cbc:PermitNumber>PN1</cbc:PermitNumber></cac:Permit></ipt:InPaymentPermit>") &
+            Response("<app:ApprovalMessage>" & mstrUCR.Replace(">1<", ">2<") & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>APR</cbc:StatusType><cbc:PermitNumber>P2</cbc:PermitNumber>" &
+            "<cac:ApprovalCondition><cbc:ConditionCode>C1</cbc:ConditionCode><cbc:FreeText>a</cbc:FreeText></cac:ApprovalCondition></app:ApprovalMessage>") &
+            Response("<err:ErrorMessage>" & mstrUCR.Replace(">1<", ">3<") & "<cbc:CommonAccessReference>ERRORM</cbc:CommonAccessReference>" &
+            "<cac:ErrorDetail><cbc:ErrorCode>E1</cbc:ErrorCode><cbc:ErrorDescription>bad</cbc:ErrorDescription><cbc:ErrorTrace>T1</cbc:ErrorTrace></cac:ErrorDetail></err:ErrorMessage>"))
+        Dim objReceived As TradeNetMessages = CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
+        Assert.Equal(3, objReceived.Count)
+        For Each objMessage As TradeNetMessage In objReceived
+            ' A progress bar needs a display, so none is given: the step after each file fails.
+            Dim objOne As New TradeNetMessages("", "", False)
+            objOne.Add(objMessage)
+            Assert.Throws(Of NullReferenceException)(Sub() CreateXML.NewTradeNetArchieveXML.WriteNewTradeNetArchieve("1.0", "S1", "R1", 1, objOne, strFolder & "archive", "C1", Nothing))
+        Next
+
+        TestDatabase.Create()
+        Dim objRestored As New List(Of String)
+        For Each strFile As String In IO.Directory.GetFiles(strFolder & "archive")
+            For Each objMessage As TradeNetMessage In CreateXML.NewTradeNetResponseXML.saveArchiveOutboundMessage("CR1", "U1", strFile)
+                objRestored.Add(objMessage.JobNumber & " " & objMessage.MessageType)
+            Next
+        Next
+        objRestored.Sort()
+        Assert.Equal(New String() {"202403050001 IPTPMT", "202403050002 STATUS", "202403050003 ERRORM"}, objRestored.ToArray())
+        Dim objPermit As New InPaymentPermit("202403050001", "CR1", "U1", "IPTPMT")
+        objPermit.LoadRecord("202403050001", "CR1", "U1", "IPTPMT")
+        Assert.Equal("PN1 IMPORTER R", objPermit.HeaderPermitNumber & " " & objPermit.HeaderImporterName & " " & objPermit.TradeNetMessageStatus)
+        Dim objApproval As New ApprovalMessage("202403050002", "CR1", "U1", "STATUS")
+        objApproval.LoadRecord("202403050002", "CR1", "U1", "STATUS", "A")
+        Assert.Equal("P2 a", objApproval.StatusHeader.PermitNumber & " " & objApproval.StatusMessages(0).MessageDescription1)
+        Dim objError As New ErrorMessage("202403050003", "CR1", "U1", "ERRORM")
+        objError.LoadRecord("202403050003", "CR1", "U1", "ERRORM")
+        Assert.Equal("E1 bad T1", objError.StatusMessage(0).ErrorID & " " & objError.StatusMessage(0).MessageDescription1 & " " & objError.StatusMessage(0).StatusMessageDetails(0).ErrorTrace)
     End Sub
 End Class
