@@ -28,10 +28,10 @@ Public Class ReceiveTests
             "<cbc:RecipientID>R1</cbc:RecipientID><OutboundMessage>" & strContent & "</OutboundMessage></TradenetResponse>"
     End Function
 
-    ''' <summary>Writes recv.xml with the response around the content and receives it.</summary>
-    Private Shared Function receive(ByVal strFolder As String, ByVal strContent As String) As TradeNetMessages
+    ''' <summary>Writes recv.xml with the response around the content and receives it as the user.</summary>
+    Private Shared Function receive(ByVal strFolder As String, ByVal strContent As String, Optional ByVal strUserID As String = "U1") As TradeNetMessages
         IO.File.WriteAllText(strFolder & "recv.xml", Response(strContent))
-        Return CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
+        Return CreateXML.NewTradeNetResponseXML.saveOutboundMessage(strUserID, strFolder)
     End Function
 
     ''' <summary>The stored TradeNet message of the type for the job.</summary>
@@ -42,8 +42,9 @@ Public Class ReceiveTests
     End Function
 
     ''' <summary>
-    ''' An approval, on each database type (the sender's user is looked up by type): its conditions
-    ''' with two texts each, the STATUS message received and approved.
+    ''' An approval received by another user, on each database type: saved for the user of the
+    ''' job's message (looked up by type), its conditions with two texts each, the STATUS message
+    ''' received and approved.
     ''' </summary>
     <Fact>
     Public Sub ApprovalIsSaved()
@@ -53,7 +54,7 @@ Public Class ReceiveTests
                 Prepare("STATUS", strFolder)
                 Dim objSaved As TradeNetMessages = receive(strFolder, "<app:ApprovalMessage><cbc:MessageReference>M1</cbc:MessageReference>" & mstrUCR &
                     "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>APR</cbc:StatusType><cbc:PermitNumber>P1</cbc:PermitNumber>" &
-                    "<cac:ApprovalCondition><cbc:ConditionCode>C1</cbc:ConditionCode><cbc:FreeText>a</cbc:FreeText><cbc:FreeText>b</cbc:FreeText></cac:ApprovalCondition></app:ApprovalMessage>")
+                    "<cac:ApprovalCondition><cbc:ConditionCode>C1</cbc:ConditionCode><cbc:FreeText>a</cbc:FreeText><cbc:FreeText>b</cbc:FreeText></cac:ApprovalCondition></app:ApprovalMessage>", "U0")
 
                 Assert.Equal(1, objSaved.Count)
                 Dim objApproval As New ApprovalMessage("202403050001", "CR1", "U1", "STATUS")
@@ -148,7 +149,10 @@ Public Class ReceiveTests
             "<cac:Description><cbc:FreeText>" & strDescription & "</cbc:FreeText></cac:Description>" & strMore & "<cbc:EffectiveDate>20240301000000</cbc:EffectiveDate><cbc:ExpiryDate>20991231000000</cbc:ExpiryDate></cac:Record>"
     End Function
 
-    ''' <summary>Common codes: the message's header saved and its country staged with the release.</summary>
+    ''' <summary>
+    ''' Common codes: the message's header saved and its country staged with the release; on SQLite
+    ''' the staged rows are not applied.
+    ''' </summary>
     <Fact>
     Public Sub CommonCodesAreStaged()
         Dim strFolder As String = TestDatabase.Create()
@@ -159,6 +163,9 @@ Public Class ReceiveTests
         Dim dtStaged As DataTable = DataAccess.Query("SELECT * FROM ttec_country_code_temp")
         Assert.Equal("ZZ ZEDLAND ADD R2", dtStaged.Rows(0)("Country_Code").ToString() & " " & dtStaged.Rows(0)("Country_Name").ToString() & " " & dtStaged.Rows(0)("OperationCode").ToString() & " " & dtStaged.Rows(0)("ReleaseNumber").ToString())
         Assert.Equal(New Date(2024, 3, 1), CDate(dtStaged.Rows(0)("EffectiveDate")))
+        applyCusCom()
+        Assert.Equal(1, DataAccess.Query("SELECT * FROM ttec_country_code_temp").Rows.Count)
+        Assert.Null(New TradEConnectDC.CountryDC().LoadRecord("ZZ").CountryCode)
     End Sub
 
     ''' <summary>
@@ -169,9 +176,14 @@ Public Class ReceiveTests
         Dim objMessages As New TradeNetMessages("", "", False)
         IO.File.WriteAllText(strFolder & "cuscom.xml", Response(CommonCode(strRecords)))
         CreateXML.NewTradeNetResponseXML.saveCUSCOMOutboundMessage("U1", strFolder, strFolder & "cuscom.xml", "CR1", objMessages)
-        GetType(CreateXML.NewTradeNetResponseXML).GetMethod("PerformCUSCOMUpdates", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+        applyCusCom()
         Return objMessages
     End Function
+
+    ''' <summary>Applies the staged code-table rows in effect, as the program does on start-up.</summary>
+    Private Shared Sub applyCusCom()
+        GetType(CreateXML.NewTradeNetResponseXML).GetMethod("PerformCUSCOMUpdates", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+    End Sub
 
     ''' <summary>
     ''' A code-table message of each table is staged, then applied to the master tables, and its
@@ -204,22 +216,23 @@ Public Class ReceiveTests
 
     ''' <summary>
     ''' Applied code-table rows: ADD adds a country, UPD changes its name, DEL removes it; an ADD of
-    ''' a country already there changes nothing and stays staged.
+    ''' a country already there changes nothing and stays staged, as does a row not yet in effect.
     ''' </summary>
     <Fact>
     Public Sub CusComAddUpdateAndDeleteRows()
         Dim strFolder As String = TestDatabase.Create("SQLEXPRESS")
         Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
             receiveCusCom(strFolder, "<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "ZZ", "ZEDLAND") & Record("ADD", "YY", "WYLAND") & Record("ADD", "WW", "DOUBLEU"))
-            receiveCusCom(strFolder, "<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & Record("UPD", "ZZ", "ZED") & Record("DEL", "YY", "") & Record("ADD", "WW", "OTHER"))
+            receiveCusCom(strFolder, "<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & Record("UPD", "ZZ", "ZED") & Record("DEL", "YY", "") & Record("ADD", "WW", "OTHER") & Record("ADD", "VV", "LATER").Replace(">2024", ">2099"))
 
             Dim objCountries As New TradEConnectDC.CountryDC
             Assert.Equal("ZED", objCountries.LoadRecord("ZZ").CountryName)
             Assert.Null(objCountries.LoadRecord("YY").CountryCode)
             Assert.Equal("DOUBLEU", objCountries.LoadRecord("WW").CountryName)
-            Dim dtStaged As DataTable = DataAccess.Query("SELECT * FROM ttec_country_code_temp")
-            Assert.Equal(1, dtStaged.Rows.Count)
-            Assert.Equal("WW OTHER", dtStaged.Rows(0)("Country_Code").ToString() & " " & dtStaged.Rows(0)("Country_Name").ToString())
+            Assert.Null(objCountries.LoadRecord("VV").CountryCode)
+            Dim dtStaged As DataTable = DataAccess.Query("SELECT * FROM ttec_country_code_temp ORDER BY Country_Code")
+            Assert.Equal(2, dtStaged.Rows.Count)
+            Assert.Equal("VV LATER, WW OTHER", dtStaged.Rows(0)("Country_Code").ToString() & " " & dtStaged.Rows(0)("Country_Name").ToString() & ", " & dtStaged.Rows(1)("Country_Code").ToString() & " " & dtStaged.Rows(1)("Country_Name").ToString())
         End Using
     End Sub
 
