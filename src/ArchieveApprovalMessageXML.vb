@@ -41,14 +41,14 @@ Public Class ArchieveApprovalMessageXML
             ' Both the library's MinDate and Date.MinValue mean no date, and in that case the
             ' element is left out rather than written empty. A set date is written as 14 digits
             ' with no separators, year first.
-            sb.Append("<cbc:DateReceived>" & Format(objApprovalMessage.TradeNetMessage.DateReceived, "yyyyMMddhhmmss") & "</cbc:DateReceived>")
+            sb.Append("<cbc:DateReceived>" & Format(objApprovalMessage.TradeNetMessage.DateReceived, "yyyyMMddHHmmss") & "</cbc:DateReceived>")
         End If
         '--- Date Submitted
         If (objApprovalMessage.TradeNetMessage.DateSubmitted = CalnoRixConstant.MinDate) _
         Or (objApprovalMessage.TradeNetMessage.DateSubmitted = Date.MinValue) Then
             'no action
         Else
-            sb.Append("<cbc:DateSubmitted>" & Format(objApprovalMessage.TradeNetMessage.DateSubmitted, "yyyyMMddhhmmss") & "</cbc:DateSubmitted>")
+            sb.Append("<cbc:DateSubmitted>" & Format(objApprovalMessage.TradeNetMessage.DateSubmitted, "yyyyMMddHHmmss") & "</cbc:DateSubmitted>")
         End If
         '--- Unique Consignment Reference Number ---
         '--- ...Id

@@ -36,14 +36,14 @@ Public Class ArchieveErrorMessageXML
         Else
             ' Either empty-date marker leaves the element out. A set date is written as 14 digits,
             ' year first.
-            sb.Append("<cbc:DateReceived>" & Format(objErrorMessage.TradeNetMessage.DateReceived, "yyyyMMddhhmmss") & "</cbc:DateReceived>")
+            sb.Append("<cbc:DateReceived>" & Format(objErrorMessage.TradeNetMessage.DateReceived, "yyyyMMddHHmmss") & "</cbc:DateReceived>")
         End If
         '--- Date Submitted
         If (objErrorMessage.TradeNetMessage.DateSubmitted = CalnoRixConstant.MinDate) _
         Or (objErrorMessage.TradeNetMessage.DateSubmitted = Date.MinValue) Then
             'no action
         Else
-            sb.Append("<cbc:DateSubmitted>" & Format(objErrorMessage.TradeNetMessage.DateSubmitted, "yyyyMMddhhmmss") & "</cbc:DateSubmitted>")
+            sb.Append("<cbc:DateSubmitted>" & Format(objErrorMessage.TradeNetMessage.DateSubmitted, "yyyyMMddHHmmss") & "</cbc:DateSubmitted>")
         End If
         '--- Unique Consignment Reference Number ---
         '--- ...Id

@@ -44,14 +44,14 @@ Public Class ArchieveFeeMessageXML
         Else
             ' Either empty-date marker omits the element. A set date is written as 14 digits, year
             ' first.
-            sb.Append("<cbc:DateReceived>" & Format(objTradeNetMessage.DateReceived, "yyyyMMddhhmmss") & "</cbc:DateReceived>")
+            sb.Append("<cbc:DateReceived>" & Format(objTradeNetMessage.DateReceived, "yyyyMMddHHmmss") & "</cbc:DateReceived>")
         End If
         '--- Date Submitted
         If (objTradeNetMessage.DateSubmitted = CalnoRixConstant.MinDate) _
         Or (objTradeNetMessage.DateSubmitted = Date.MinValue) Then
             'no action
         Else
-            sb.Append("<cbc:DateSubmitted>" & Format(objTradeNetMessage.DateSubmitted, "yyyyMMddhhmmss") & "</cbc:DateSubmitted>")
+            sb.Append("<cbc:DateSubmitted>" & Format(objTradeNetMessage.DateSubmitted, "yyyyMMddHHmmss") & "</cbc:DateSubmitted>")
         End If
         '--- Unique Consignment Reference Number ---
         '--- ...Id
@@ -125,7 +125,7 @@ Public Class ArchieveFeeMessageXML
         Else
             ' The permit's CA approval time is written as IssueDateTime and is left out when it
             ' holds either empty-date marker.
-            sb.Append("<cbc:IssueDateTime>" & Format(objFeeMessage.Permit.CAApprovalDateTime, "yyyyMMddhhmmss") & "</cbc:IssueDateTime>")
+            sb.Append("<cbc:IssueDateTime>" & Format(objFeeMessage.Permit.CAApprovalDateTime, "yyyyMMddHHmmss") & "</cbc:IssueDateTime>")
         End If
         '--- Permit Numuber
         CurrStr = objFeeMessage.Permit.PermitNumber
@@ -169,7 +169,7 @@ Public Class ArchieveFeeMessageXML
             Or (objFeeMessage.FeeMessageDetail.FeeDate = Date.MinValue) Then
                 'no action
             Else
-                sb.Append("<cbc:FeeDate>" & Format(objFeeMessage.FeeMessageDetail.FeeDate, "yyyyMMddhhmmss") & "</cbc:FeeDate>")
+                sb.Append("<cbc:FeeDate>" & Format(objFeeMessage.FeeMessageDetail.FeeDate, "yyyyMMddHHmmss") & "</cbc:FeeDate>")
             End If
             '--- Fee Remark 1 ---
             If Len(objFeeMessage.FeeMessageDetail.FeeRemarks1) > 0 Then

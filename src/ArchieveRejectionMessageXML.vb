@@ -36,12 +36,12 @@ Public Class ArchieveRejectionMessageXML
         ' element is left out. A set date is written as 14 digits with no separators.
         If DateTime.Compare(objRejectionMessage.TradeNetMessage.DateReceived, CalnoRix.Utilities.CalnoRixConstant.MinDate()) = 0 Or DateTime.Compare(objRejectionMessage.TradeNetMessage.DateReceived, #12:00:00 AM#) = 0 Then
         Else
-            strXML.Append("<cbc:DateReceived>" & Format(objRejectionMessage.TradeNetMessage.DateReceived, "yyyyMMddhhmmss") & "</cbc:DateReceived>")
+            strXML.Append("<cbc:DateReceived>" & Format(objRejectionMessage.TradeNetMessage.DateReceived, "yyyyMMddHHmmss") & "</cbc:DateReceived>")
         End If
 
         If DateTime.Compare(objRejectionMessage.TradeNetMessage.DateSubmitted, CalnoRix.Utilities.CalnoRixConstant.MinDate()) = 0 Or DateTime.Compare(objRejectionMessage.TradeNetMessage.DateSubmitted, #12:00:00 AM#) = 0 Then
         Else
-            strXML.Append("<cbc:DateSubmitted>" & Format(objRejectionMessage.TradeNetMessage.DateSubmitted, "yyyyMMddhhmmss") & "</cbc:DateSubmitted>")
+            strXML.Append("<cbc:DateSubmitted>" & Format(objRejectionMessage.TradeNetMessage.DateSubmitted, "yyyyMMddHHmmss") & "</cbc:DateSubmitted>")
         End If
 
         ' The UniqueReferenceNumber block appears only if at least one part has text. Len gives

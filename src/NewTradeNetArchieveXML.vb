@@ -81,8 +81,8 @@ Public Class NewTradeNetArchieveXML
                                       "</ipt:Declaration>" & _
                                       PermitXML.WritePermitArchive(objInPayment.Permit, "") & _
                                       "<cac:OriginalDateDetails>" & _
-                                      "<cbc:DateReceived>" & Format(objInPayment.InPayment.TradeNetMessage.DateReceived, "yyyyMMddhhmmss") & "</cbc:DateReceived>" & _
-                                      "<cbc:DateSubmitted>" & Format(objInPayment.InPayment.TradeNetMessage.DateSubmitted, "yyyyMMddhhmmss") & "</cbc:DateSubmitted>" & _
+                                      "<cbc:DateReceived>" & Format(objInPayment.InPayment.TradeNetMessage.DateReceived, "yyyyMMddHHmmss") & "</cbc:DateReceived>" & _
+                                      "<cbc:DateSubmitted>" & Format(objInPayment.InPayment.TradeNetMessage.DateSubmitted, "yyyyMMddHHmmss") & "</cbc:DateSubmitted>" & _
                                       "</cac:OriginalDateDetails>" & _
                                       "</ipt:InPaymentPermit>")
 
@@ -96,8 +96,8 @@ Public Class NewTradeNetArchieveXML
                                       "</inp:Declaration>" & _
                                       PermitXML.WritePermitArchive(objNonPayment.Permit, "") & _
                                       "<cac:OriginalDateDetails>" & _
-                                      "<cbc:DateReceived>" & Format(objNonPayment.InNonPayment.TradeNetMessage.DateReceived, "yyyyMMddhhmmss") & "</cbc:DateReceived>" & _
-                                      "<cbc:DateSubmitted>" & Format(objNonPayment.InNonPayment.TradeNetMessage.DateSubmitted, "yyyyMMddhhmmss") & "</cbc:DateSubmitted>" & _
+                                      "<cbc:DateReceived>" & Format(objNonPayment.InNonPayment.TradeNetMessage.DateReceived, "yyyyMMddHHmmss") & "</cbc:DateReceived>" & _
+                                      "<cbc:DateSubmitted>" & Format(objNonPayment.InNonPayment.TradeNetMessage.DateSubmitted, "yyyyMMddHHmmss") & "</cbc:DateSubmitted>" & _
                                       "</cac:OriginalDateDetails>" & _
                                       "</inp:InNonPaymentPermit>")
 
@@ -111,8 +111,8 @@ Public Class NewTradeNetArchieveXML
                                       "</out:Declaration>" & _
                                       PermitXML.WritePermitArchive(objOutward.Permit, "") & _
                                       "<cac:OriginalDateDetails>" & _
-                                      "<cbc:DateReceived>" & Format(objOutward.Outward.TradeNetMessage.DateReceived, "yyyyMMddhhmmss") & "</cbc:DateReceived>" & _
-                                      "<cbc:DateSubmitted>" & Format(objOutward.Outward.TradeNetMessage.DateSubmitted, "yyyyMMddhhmmss") & "</cbc:DateSubmitted>" & _
+                                      "<cbc:DateReceived>" & Format(objOutward.Outward.TradeNetMessage.DateReceived, "yyyyMMddHHmmss") & "</cbc:DateReceived>" & _
+                                      "<cbc:DateSubmitted>" & Format(objOutward.Outward.TradeNetMessage.DateSubmitted, "yyyyMMddHHmmss") & "</cbc:DateSubmitted>" & _
                                       "</cac:OriginalDateDetails>" & _
                                       "</out:OutwardPermit>")
 
@@ -127,8 +127,8 @@ Public Class NewTradeNetArchieveXML
                                       "</tnp:Declaration>" & _
                                       PermitXML.WritePermitArchive(objTranshipment.Permit, "") & _
                                       "<cac:OriginalDateDetails>" & _
-                                      "<cbc:DateReceived>" & Format(objTranshipment.TranshipmentMovement.TradeNetMessage.DateReceived, "yyyyMMddhhmmss") & "</cbc:DateReceived>" & _
-                                      "<cbc:DateSubmitted>" & Format(objTranshipment.TranshipmentMovement.TradeNetMessage.DateSubmitted, "yyyyMMddhhmmss") & "</cbc:DateSubmitted>" & _
+                                      "<cbc:DateReceived>" & Format(objTranshipment.TranshipmentMovement.TradeNetMessage.DateReceived, "yyyyMMddHHmmss") & "</cbc:DateReceived>" & _
+                                      "<cbc:DateSubmitted>" & Format(objTranshipment.TranshipmentMovement.TradeNetMessage.DateSubmitted, "yyyyMMddHHmmss") & "</cbc:DateSubmitted>" & _
                                       "</cac:OriginalDateDetails>" & _
                                       "</tnp:TranshipmentMovementPermit>")
 
@@ -142,8 +142,8 @@ Public Class NewTradeNetArchieveXML
                                       "</coo:OriginalApplication>" & _
                                       PermitXML.WritePermitArchive(objCertificateOfOrigin.Header, "COODCI") & _
                                       "<cac:OriginalDateDetails>" & _
-                                      "<cbc:DateReceived>" & Format(objCertificateOfOrigin.CertificateOfOrigin.TradeNetMessage.DateReceived, "yyyyMMddhhmmss") & "</cbc:DateReceived>" & _
-                                      "<cbc:DateSubmitted>" & Format(objCertificateOfOrigin.CertificateOfOrigin.TradeNetMessage.DateSubmitted, "yyyyMMddhhmmss") & "</cbc:DateSubmitted>" & _
+                                      "<cbc:DateReceived>" & Format(objCertificateOfOrigin.CertificateOfOrigin.TradeNetMessage.DateReceived, "yyyyMMddHHmmss") & "</cbc:DateReceived>" & _
+                                      "<cbc:DateSubmitted>" & Format(objCertificateOfOrigin.CertificateOfOrigin.TradeNetMessage.DateSubmitted, "yyyyMMddHHmmss") & "</cbc:DateSubmitted>" & _
                                       "</cac:OriginalDateDetails>" & _
                                       "</coo:CertificateOfOriginApproval>")
 
@@ -170,8 +170,8 @@ Public Class NewTradeNetArchieveXML
                         sbResponse.Append(RefundOnlyXML.WriteRefundOnly(objInPaymentUpdate.InPayment.Header, objInPaymentUpdate.InPayment.Parties(0), objInPaymentUpdate.InPayment.SupportingDocRefs, objInPaymentUpdate.InPayment.Items, objInPaymentUpdate.InPayment.Summary))
                         sbResponse.Append(PermitXML.WritePermitArchive(objInPaymentUpdate.Permit, ""))
                         sbResponse.Append("<cac:OriginalDateDetails>" & _
-                                          "<cbc:DateReceived>" & Format(objInPaymentUpdate.InPayment.TradeNetMessage.DateReceived, "yyyyMMddhhmmss") & "</cbc:DateReceived>" & _
-                                          "<cbc:DateSubmitted>" & Format(objInPaymentUpdate.InPayment.TradeNetMessage.DateSubmitted, "yyyyMMddhhmmss") & "</cbc:DateSubmitted>" & _
+                                          "<cbc:DateReceived>" & Format(objInPaymentUpdate.InPayment.TradeNetMessage.DateReceived, "yyyyMMddHHmmss") & "</cbc:DateReceived>" & _
+                                          "<cbc:DateSubmitted>" & Format(objInPaymentUpdate.InPayment.TradeNetMessage.DateSubmitted, "yyyyMMddHHmmss") & "</cbc:DateSubmitted>" & _
                                           "</cac:OriginalDateDetails>")
                         sbResponse.Append("</ipt:InPaymentUpdatePermit>")
                     Else
@@ -182,8 +182,8 @@ Public Class NewTradeNetArchieveXML
                         sbResponse.Append("</ipt:Declaration>")
                         sbResponse.Append(PermitXML.WritePermitArchive(objInPaymentUpdate.Permit, ""))
                         sbResponse.Append("<cac:OriginalDateDetails>" & _
-                                          "<cbc:DateReceived>" & Format(objInPaymentUpdate.InPayment.TradeNetMessage.DateReceived, "yyyyMMddhhmmss") & "</cbc:DateReceived>" & _
-                                          "<cbc:DateSubmitted>" & Format(objInPaymentUpdate.InPayment.TradeNetMessage.DateSubmitted, "yyyyMMddhhmmss") & "</cbc:DateSubmitted>" & _
+                                          "<cbc:DateReceived>" & Format(objInPaymentUpdate.InPayment.TradeNetMessage.DateReceived, "yyyyMMddHHmmss") & "</cbc:DateReceived>" & _
+                                          "<cbc:DateSubmitted>" & Format(objInPaymentUpdate.InPayment.TradeNetMessage.DateSubmitted, "yyyyMMddHHmmss") & "</cbc:DateSubmitted>" & _
                                           "</cac:OriginalDateDetails>")
                         sbResponse.Append("</ipt:InPaymentUpdatePermit>")
                     End If
@@ -200,8 +200,8 @@ Public Class NewTradeNetArchieveXML
                     sbResponse.Append("</inp:Declaration>")
                     sbResponse.Append(PermitXML.WritePermitArchive(objInNonPaymentUpdate.Permit, ""))
                     sbResponse.Append("<cac:OriginalDateDetails>" & _
-                                      "<cbc:DateReceived>" & Format(objInNonPaymentUpdate.InNonPayment.TradeNetMessage.DateReceived, "yyyyMMddhhmmss") & "</cbc:DateReceived>" & _
-                                      "<cbc:DateSubmitted>" & Format(objInNonPaymentUpdate.InNonPayment.TradeNetMessage.DateSubmitted, "yyyyMMddhhmmss") & "</cbc:DateSubmitted>" & _
+                                      "<cbc:DateReceived>" & Format(objInNonPaymentUpdate.InNonPayment.TradeNetMessage.DateReceived, "yyyyMMddHHmmss") & "</cbc:DateReceived>" & _
+                                      "<cbc:DateSubmitted>" & Format(objInNonPaymentUpdate.InNonPayment.TradeNetMessage.DateSubmitted, "yyyyMMddHHmmss") & "</cbc:DateSubmitted>" & _
                                       "</cac:OriginalDateDetails>")
                     sbResponse.Append("</inp:InNonPaymentUpdatePermit>")
 
@@ -219,8 +219,8 @@ Public Class NewTradeNetArchieveXML
                     sbResponse.Append(PermitXML.WritePermitArchive(objOutwardUpdate.Permit, ""))
 
                     sbResponse.Append("<cac:OriginalDateDetails>" & _
-                                      "<cbc:DateReceived>" & Format(objOutwardUpdate.Outward.TradeNetMessage.DateReceived, "yyyyMMddhhmmss") & "</cbc:DateReceived>" & _
-                                      "<cbc:DateSubmitted>" & Format(objOutwardUpdate.Outward.TradeNetMessage.DateSubmitted, "yyyyMMddhhmmss") & "</cbc:DateSubmitted>" & _
+                                      "<cbc:DateReceived>" & Format(objOutwardUpdate.Outward.TradeNetMessage.DateReceived, "yyyyMMddHHmmss") & "</cbc:DateReceived>" & _
+                                      "<cbc:DateSubmitted>" & Format(objOutwardUpdate.Outward.TradeNetMessage.DateSubmitted, "yyyyMMddHHmmss") & "</cbc:DateSubmitted>" & _
                                       "</cac:OriginalDateDetails>")
 
                     sbResponse.Append("</out:OutwardUpdatePermit>")
@@ -240,8 +240,8 @@ Public Class NewTradeNetArchieveXML
 
 
                     sbResponse.Append("<cac:OriginalDateDetails>" & _
-                                      "<cbc:DateReceived>" & Format(objTranshipmentUpdate.TranshipmentMovement.TradeNetMessage.DateReceived, "yyyyMMddhhmmss") & "</cbc:DateReceived>" & _
-                                      "<cbc:DateSubmitted>" & Format(objTranshipmentUpdate.TranshipmentMovement.TradeNetMessage.DateSubmitted, "yyyyMMddhhmmss") & "</cbc:DateSubmitted>" & _
+                                      "<cbc:DateReceived>" & Format(objTranshipmentUpdate.TranshipmentMovement.TradeNetMessage.DateReceived, "yyyyMMddHHmmss") & "</cbc:DateReceived>" & _
+                                      "<cbc:DateSubmitted>" & Format(objTranshipmentUpdate.TranshipmentMovement.TradeNetMessage.DateSubmitted, "yyyyMMddHHmmss") & "</cbc:DateSubmitted>" & _
                                       "</cac:OriginalDateDetails>")
 
                     sbResponse.Append("</tnp:TranshipmentUpdatePermit>")

@@ -34,9 +34,9 @@ Public Class ReceiveTests
         Return CreateXML.NewTradeNetResponseXML.saveOutboundMessage(strUserID, strFolder)
     End Function
 
-    ''' <summary>The stored TradeNet message of the type for the job.</summary>
-    Private Shared Function stored(ByVal strMessageType As String) As TradeNetMessage
-        Dim objMessage As New TradeNetMessage("202403050001", "CR1", "U1", strMessageType, True)
+    ''' <summary>The stored TradeNet message of the type for the job (202403050001 unless given).</summary>
+    Private Shared Function stored(ByVal strMessageType As String, Optional ByVal strJobNumber As String = "202403050001") As TradeNetMessage
+        Dim objMessage As New TradeNetMessage(strJobNumber, "CR1", "U1", strMessageType, True)
         objMessage.LoadRecord()
         Return objMessage
     End Function
@@ -237,9 +237,10 @@ Public Class ReceiveTests
     End Sub
 
     ''' <summary>
-    ''' The archive round trip: an inward payment permit, an approval and an error reply received
-    ''' (jobs 1 to 3 of 5 March 2024), archived by WriteNewTradeNetArchieve one file a job, and the
-    ''' files read back by saveArchiveOutboundMessage into an empty database.
+    ''' The archive round trip: an inward payment permit, an approval, an error reply,
+    ''' a fee and a rejection (jobs 1 to 5 of 5 March 2024) received, archived by
+    ''' WriteNewTradeNetArchieve one file a job, and the files read back by saveArchiveOutboundMessage
+    ''' into an empty database, dates and times kept.
     ''' </summary>
     <Fact>
     Public Sub ArchiveIsReadBack()
@@ -250,9 +251,13 @@ Public Class ReceiveTests
             Response("<app:ApprovalMessage>" & mstrUCR.Replace(">1<", ">2<") & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>APR</cbc:StatusType><cbc:PermitNumber>P2</cbc:PermitNumber>" &
             "<cac:ApprovalCondition><cbc:ConditionCode>C1</cbc:ConditionCode><cbc:FreeText>a</cbc:FreeText></cac:ApprovalCondition></app:ApprovalMessage>") &
             Response("<err:ErrorMessage>" & mstrUCR.Replace(">1<", ">3<") & "<cbc:CommonAccessReference>ERRORM</cbc:CommonAccessReference>" &
-            "<cac:ErrorDetail><cbc:ErrorCode>E1</cbc:ErrorCode><cbc:ErrorDescription>bad</cbc:ErrorDescription><cbc:ErrorTrace>T1</cbc:ErrorTrace></cac:ErrorDetail></err:ErrorMessage>"))
+            "<cac:ErrorDetail><cbc:ErrorCode>E1</cbc:ErrorCode><cbc:ErrorDescription>bad</cbc:ErrorDescription><cbc:ErrorTrace>T1</cbc:ErrorTrace></cac:ErrorDetail></err:ErrorMessage>") &
+            Response("<fee:FeeMessage>" & mstrUCR.Replace(">1<", ">4<") & "<cbc:IssueDateTime>202403041230</cbc:IssueDateTime><cbc:PermitNumber>P4</cbc:PermitNumber>" &
+            "<cac:FeeDetail><cbc:FeeAmount currencyID=""SGD"">0.5</cbc:FeeAmount><cbc:FeeDate>20150307</cbc:FeeDate></cac:FeeDetail></fee:FeeMessage>") &
+            Response("<rej:RejectionMessage>" & mstrUCR.Replace(">1<", ">5<") & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>REJ</cbc:StatusType>" &
+            "<cac:RejectionDetail><cbc:ErrorID>R9</cbc:ErrorID><cbc:ErrorDescription>d1</cbc:ErrorDescription></cac:RejectionDetail></rej:RejectionMessage>"))
         Dim objReceived As TradeNetMessages = CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
-        Assert.Equal(3, objReceived.Count)
+        Assert.Equal(5, objReceived.Count)
         For Each objMessage As TradeNetMessage In objReceived
             ' A progress bar needs a display, so none is given: the step after each file fails.
             Dim objOne As New TradeNetMessages("", "", False)
@@ -268,7 +273,7 @@ Public Class ReceiveTests
             Next
         Next
         objRestored.Sort()
-        Assert.Equal(New String() {"202403050001 IPTPMT", "202403050002 STATUS", "202403050003 ERRORM"}, objRestored.ToArray())
+        Assert.Equal(New String() {"202403050001 IPTPMT", "202403050002 STATUS", "202403050003 ERRORM", "202403050004 FEEMSG", "202403050005 STATUS"}, objRestored.ToArray())
         Dim objPermit As New InPaymentPermit("202403050001", "CR1", "U1", "IPTPMT")
         objPermit.LoadRecord("202403050001", "CR1", "U1", "IPTPMT")
         Assert.Equal("PN1 IMPORTER R", objPermit.HeaderPermitNumber & " " & objPermit.HeaderImporterName & " " & objPermit.TradeNetMessageStatus)
@@ -278,5 +283,13 @@ Public Class ReceiveTests
         Dim objError As New ErrorMessage("202403050003", "CR1", "U1", "ERRORM")
         objError.LoadRecord("202403050003", "CR1", "U1", "ERRORM")
         Assert.Equal("E1 bad T1", objError.StatusMessage(0).ErrorID & " " & objError.StatusMessage(0).MessageDescription1 & " " & objError.StatusMessage(0).StatusMessageDetails(0).ErrorTrace)
+        Assert.Equal(Format(objReceived(2).DateReceived, "yyyyMMddHHmmss"), Format(stored("ERRORM", "202403050003").DateReceived, "yyyyMMddHHmmss"))
+        Dim objFee As New FeeMessage
+        objFee.LoadRecord("202403050004", "CR1", "U1")
+        Assert.Equal("P4 0.5 SGD", objFee.Permit.PermitNumber & " " & objFee.FeeMessageDetail.FeeAmount & " " & objFee.FeeMessageDetail.FeeCurrencyCode)
+        Assert.Equal(New Date(2015, 3, 7), objFee.FeeMessageDetail.FeeDate)
+        Dim objRejection As New RejectionMessage("202403050005", "CR1", "U1", "STATUS")
+        objRejection.LoadRecord("202403050005", "CR1", "U1", "STATUS", "R")
+        Assert.Equal("REJ R9 d1", objRejection.StatusHeader.StatusType & " " & objRejection.StatusMessage(0).ErrorID & " " & objRejection.StatusMessage(0).MessageDescription1)
     End Sub
 End Class
