@@ -187,7 +187,7 @@ Public Class ReceiveTests
 
     ''' <summary>
     ''' A code-table message of each table is staged, then applied to the master tables, and its
-    ''' staging rows are gone.
+    ''' staging rows are gone; the product's new unit is added to the units.
     ''' </summary>
     <Fact>
     Public Sub CusComIsStagedAndApplied()
@@ -198,7 +198,7 @@ Public Class ReceiveTests
                 "<cbc:CustomsCommonCodeTableName>LOCCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "L1", "JURONG") &
                 "<cbc:CustomsCommonCodeTableName>CHSCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "01011000", "HORSES", "<cbc:Field ID=""UOM"">NMB</cbc:Field>") &
                 "<cbc:CustomsCommonCodeTableName>CPCCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "AP1", "PROCEDURE", "<cbc:Code>CP1</cbc:Code>") &
-                "<cbc:CustomsCommonCodeTableName>CPDCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "PC1", "PRODUCT", "<cbc:Field ID=""HS"">01011000</cbc:Field><cbc:Field ID=""CTL"">IM</cbc:Field><cbc:Field ID=""CD"">SFA</cbc:Field>"))
+                "<cbc:CustomsCommonCodeTableName>CPDCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "PC1", "PRODUCT", "<cbc:Field ID=""HS"">01011000</cbc:Field><cbc:Field ID=""CTL"">IM</cbc:Field><cbc:Field ID=""CD"">SFA</cbc:Field><cbc:Field ID=""UOM"">KGM</cbc:Field>"))
 
             Assert.Equal("CUSCOM CC1", objMessages(0).MessageType & " " & objMessages(0).JobNumber)
             Assert.Equal("ZEDLAND", New TradEConnectDC.CountryDC().LoadRecord("ZZ").CountryName)
@@ -207,7 +207,10 @@ Public Class ReceiveTests
             Assert.Equal("HORSES NMB", New TradEConnectDC.HarmoniseSystemCodeDC().LoadRecordByShCd("01011000").Description1 & " " & New TradEConnectDC.HarmoniseSystemCodeDC().LoadRecordByShCd("01011000").HSUOM)
             Assert.Equal("PROCEDURE", New TradEConnectDC.CustomsProcedureCodeLinkHSDC().LoadRecordCusCom("AP1", "CP1").Description)
             Dim objLink As TradEConnectShared.Structures.structCASCProductLinkHS = New TradEConnectDC.CASCProductLinkHSDC().LoadRecord("01011000", "PC1")
-            Assert.Equal("PRODUCT True SFA", objLink.Description1 & " " & objLink.ImportIndicator & " " & objLink.ImportControlDepartement)
+            Assert.Equal("PRODUCT True False SFA KGM", objLink.Description1 & " " & objLink.ImportIndicator & " " & objLink.ExportIndicator & " " & objLink.ImportControlDepartement & " " & objLink.CASCProductUOM)
+            Dim objUnit As New UnitOfMeasurement("KGM")
+            objUnit.LoadRecord()
+            Assert.Equal("KGM", objUnit.UOMCode)
             For Each strTable As String In New String() {"country_code", "international_port_code", "singapore_place_code", "harmonise_system_code", "customs_procedure_code_link_hs", "casc_product_code_link_hs"}
                 Assert.Equal(0, DataAccess.Query("SELECT * FROM ttec_" & strTable & "_temp").Rows.Count)
             Next
