@@ -100,22 +100,31 @@ Public Class ReceiveTests
         Assert.Equal("R", stored("ERRORM").MessageStatus)
     End Sub
 
-    ''' <summary>A fee notification: its permit, licence and fee, the FEEMSG message received.</summary>
+    ''' <summary>
+    ''' A fee notification, on each database type: its permit (its approval time unset), licence
+    ''' and fee, the FEEMSG message received.
+    ''' </summary>
     <Fact>
     Public Sub FeeIsSaved()
-        Dim strFolder As String = Prepare("FEEMSG")
-        receive(strFolder, "<fee:FeeMessage>" & mstrUCR & "<cbc:IssueDateTime>202403041230</cbc:IssueDateTime><cbc:PermitNumber>P1</cbc:PermitNumber>" &
-            "<cac:Licence><cbc:ReferenceID>L1</cbc:ReferenceID></cac:Licence><cac:FeeDetail><cbc:FeeAmount currencyID=""SGD"">0.5</cbc:FeeAmount>" &
-            "<cbc:FeeDate>20150307</cbc:FeeDate><cac:FeeRemarks><cbc:FreeText>r1</cbc:FreeText></cac:FeeRemarks></cac:FeeDetail></fee:FeeMessage>")
+        For Each strDatabaseType As String In New String() {"SQLite", "SQLEXPRESS"}
+            Dim strFolder As String = TestDatabase.Create(strDatabaseType)
+            Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
+                Prepare("FEEMSG", strFolder)
+                receive(strFolder, "<fee:FeeMessage>" & mstrUCR & "<cbc:IssueDateTime>202403041230</cbc:IssueDateTime><cbc:PermitNumber>P1</cbc:PermitNumber>" &
+                    "<cac:Licence><cbc:ReferenceID>L1</cbc:ReferenceID></cac:Licence><cac:FeeDetail><cbc:FeeAmount currencyID=""SGD"">0.5</cbc:FeeAmount>" &
+                    "<cbc:FeeDate>20150307</cbc:FeeDate><cac:FeeRemarks><cbc:FreeText>r1</cbc:FreeText></cac:FeeRemarks></cac:FeeDetail></fee:FeeMessage>")
 
-        Dim objFee As New FeeMessage
-        objFee.LoadRecord("202403050001", "CR1", "U1")
-        Assert.Equal("P1", objFee.Permit.PermitNumber)
-        Assert.Equal(New Date(2024, 3, 4, 12, 30, 0), objFee.Permit.CAApprovalDateTime)
-        Assert.Equal("L1", objFee.Licence(0).IDNumber)
-        Assert.Equal("0.5 SGD r1", objFee.FeeMessageDetail.FeeAmount & " " & objFee.FeeMessageDetail.FeeCurrencyCode & " " & objFee.FeeMessageDetail.FeeRemarks1)
-        Assert.Equal(New Date(2015, 3, 7), objFee.FeeMessageDetail.FeeDate)
-        Assert.Equal("R", stored("FEEMSG").MessageStatus)
+                Dim objFee As New FeeMessage
+                objFee.LoadRecord("202403050001", "CR1", "U1")
+                Assert.Equal("P1", objFee.Permit.PermitNumber)
+                Assert.Equal(New Date(2024, 3, 4, 12, 30, 0), objFee.Permit.CAApprovalDateTime)
+                Assert.Equal(Date.MinValue, objFee.Permit.PermitApprovalDateTime)
+                Assert.Equal("L1", objFee.Licence(0).IDNumber)
+                Assert.Equal("0.5 SGD r1", objFee.FeeMessageDetail.FeeAmount & " " & objFee.FeeMessageDetail.FeeCurrencyCode & " " & objFee.FeeMessageDetail.FeeRemarks1)
+                Assert.Equal(New Date(2015, 3, 7), objFee.FeeMessageDetail.FeeDate)
+                Assert.Equal("R", stored("FEEMSG").MessageStatus)
+            End Using
+        Next
     End Sub
 
     ''' <summary>

@@ -40,6 +40,10 @@ Namespace Global.TradEPermit.UC
                 objParameter.ParameterName = "@" & CStr(objPairs(intIndex))
                 If objPairs(intIndex + 1) Is Nothing Then
                     objParameter.Value = DBNull.Value
+                ElseIf TypeOf objConnection Is SqlConnection AndAlso TypeOf objPairs(intIndex + 1) Is Date AndAlso CDate(objPairs(intIndex + 1)) < SqlTypes.SqlDateTime.MinValue.Value Then
+                    ' SQL Server's DATETIME starts in 1753: an earlier date (an unset Date.MinValue)
+                    ' is stored as NULL, which loads back as the property's unset value.
+                    objParameter.Value = DBNull.Value
                 Else
                     objParameter.Value = objPairs(intIndex + 1)
                 End If
