@@ -13,7 +13,7 @@ Public Class ReceiveTests
     ''' Stores the submitted TradeNet message of the type for job 202403050001 of CR1 and user U1 in
     ''' the database of the folder given, or in a new one, and returns the folder.
     ''' </summary>
-    Friend Shared Function Prepare(ByVal strMessageType As String, Optional ByVal strFolder As String = "") As String
+    Private Shared Function prepare(ByVal strMessageType As String, Optional ByVal strFolder As String = "") As String
         If strFolder = "" Then strFolder = TestDatabase.Create()
         Dim objMessage As New TradeNetMessage("202403050001", "CR1", "U1", strMessageType, False)
         objMessage.DateSubmitted = New Date(2024, 3, 5, 9, 0, 0)
@@ -23,14 +23,14 @@ Public Class ReceiveTests
     End Function
 
     ''' <summary>A TradenetResponse that declares the prefixes, around the OutboundMessage content.</summary>
-    Friend Shared Function Response(ByVal strContent As String) As String
+    Private Shared Function response(ByVal strContent As String) As String
         Return "<TradenetResponse xmlns:cbc=""urn:cbc"" xmlns:cac=""urn:cac"" xmlns:app=""urn:app"" xmlns:rej=""urn:rej"" xmlns:err=""urn:err"" xmlns:fee=""urn:fee"" xmlns:cux=""urn:cux"" xmlns:com=""urn:com"" xmlns:ipt=""urn:ipt"">" &
             "<cbc:RecipientID>R1</cbc:RecipientID><OutboundMessage>" & strContent & "</OutboundMessage></TradenetResponse>"
     End Function
 
     ''' <summary>Writes recv.xml with the response around the content and receives it as the user.</summary>
     Private Shared Function receive(ByVal strFolder As String, ByVal strContent As String, Optional ByVal strUserID As String = "U1") As TradeNetMessages
-        IO.File.WriteAllText(strFolder & "recv.xml", Response(strContent))
+        IO.File.WriteAllText(strFolder & "recv.xml", response(strContent))
         Return CreateXML.NewTradeNetResponseXML.saveOutboundMessage(strUserID, strFolder)
     End Function
 
@@ -51,7 +51,7 @@ Public Class ReceiveTests
         For Each strDatabaseType As String In New String() {"SQLite", "SQLEXPRESS"}
             Dim strFolder As String = TestDatabase.Create(strDatabaseType)
             Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
-                Prepare("STATUS", strFolder)
+                prepare("STATUS", strFolder)
                 Dim objSaved As TradeNetMessages = receive(strFolder, "<app:ApprovalMessage><cbc:MessageReference>M1</cbc:MessageReference>" & mstrUCR &
                     "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>APR</cbc:StatusType><cbc:PermitNumber>P1</cbc:PermitNumber>" &
                     "<cac:ApprovalCondition><cbc:ConditionCode>C1</cbc:ConditionCode><cbc:FreeText>a</cbc:FreeText><cbc:FreeText>b</cbc:FreeText></cac:ApprovalCondition></app:ApprovalMessage>", "U0")
@@ -73,7 +73,7 @@ Public Class ReceiveTests
     ''' <summary>A rejection: its detail with its error sequence, the STATUS message received and rejected.</summary>
     <Fact>
     Public Sub RejectionIsSaved()
-        Dim strFolder As String = Prepare("STATUS")
+        Dim strFolder As String = prepare("STATUS")
         receive(strFolder, "<rej:RejectionMessage>" & mstrUCR & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>REJ</cbc:StatusType>" &
             "<cac:RejectionDetail><cbc:ErrorID>R9</cbc:ErrorID><cbc:ErrorDescription>d1</cbc:ErrorDescription><cbc:ErrorSequenceNumeric>3</cbc:ErrorSequenceNumeric></cac:RejectionDetail></rej:RejectionMessage>")
 
@@ -88,7 +88,7 @@ Public Class ReceiveTests
     ''' <summary>An error reply: its detail with two traces numbered under it, the ERRORM message received.</summary>
     <Fact>
     Public Sub ErrorIsSaved()
-        Dim strFolder As String = Prepare("ERRORM")
+        Dim strFolder As String = prepare("ERRORM")
         receive(strFolder, "<err:ErrorMessage>" & mstrUCR & "<cbc:CommonAccessReference>ERRORM</cbc:CommonAccessReference>" &
             "<cac:ErrorDetail><cbc:ErrorCode>E1</cbc:ErrorCode><cbc:ErrorDescription>bad</cbc:ErrorDescription><cbc:ErrorTrace>T1</cbc:ErrorTrace><cbc:ErrorTrace>T2</cbc:ErrorTrace></cac:ErrorDetail></err:ErrorMessage>")
 
@@ -109,7 +109,7 @@ Public Class ReceiveTests
         For Each strDatabaseType As String In New String() {"SQLite", "SQLEXPRESS"}
             Dim strFolder As String = TestDatabase.Create(strDatabaseType)
             Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
-                Prepare("FEEMSG", strFolder)
+                prepare("FEEMSG", strFolder)
                 receive(strFolder, "<fee:FeeMessage>" & mstrUCR & "<cbc:IssueDateTime>202403041230</cbc:IssueDateTime><cbc:PermitNumber>P1</cbc:PermitNumber>" &
                     "<cac:Licence><cbc:ReferenceID>L1</cbc:ReferenceID></cac:Licence><cac:FeeDetail><cbc:FeeAmount currencyID=""SGD"">0.5</cbc:FeeAmount>" &
                     "<cbc:FeeDate>20150307</cbc:FeeDate><cac:FeeRemarks><cbc:FreeText>r1</cbc:FreeText></cac:FeeRemarks></cac:FeeDetail></fee:FeeMessage>")
@@ -147,13 +147,13 @@ Public Class ReceiveTests
     End Sub
 
     ''' <summary>The code-table message of the records given (table name, then records).</summary>
-    Friend Shared Function CommonCode(ByVal strRecords As String) As String
+    Private Shared Function commonCode(ByVal strRecords As String) As String
         Return "<com:CustomsCommonCode><cbc:MessageReference>CC1</cbc:MessageReference><cbc:ReleaseNumber>R2</cbc:ReleaseNumber><cbc:ReleaseDate>20240301</cbc:ReleaseDate>" &
             "<cac:CustomsCommonCodeInformation>" & strRecords & "</cac:CustomsCommonCodeInformation></com:CustomsCommonCode>"
     End Function
 
     ''' <summary>A record of the operation, code and description, in effect from 1 March 2024 to 2099.</summary>
-    Friend Shared Function Record(ByVal strOperation As String, ByVal strCode As String, ByVal strDescription As String, Optional ByVal strMore As String = "") As String
+    Private Shared Function record(ByVal strOperation As String, ByVal strCode As String, ByVal strDescription As String, Optional ByVal strMore As String = "") As String
         Return "<cac:Record OperationCode=""" & strOperation & """><cbc:ReferenceID>1</cbc:ReferenceID><cbc:Code>" & strCode & "</cbc:Code>" &
             "<cac:Description><cbc:FreeText>" & strDescription & "</cbc:FreeText></cac:Description>" & strMore & "<cbc:EffectiveDate>20240301000000</cbc:EffectiveDate><cbc:ExpiryDate>20991231000000</cbc:ExpiryDate></cac:Record>"
     End Function
@@ -165,7 +165,7 @@ Public Class ReceiveTests
     <Fact>
     Public Sub CommonCodesAreStaged()
         Dim strFolder As String = TestDatabase.Create()
-        receive(strFolder, CommonCode("<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "ZZ", "ZEDLAND")))
+        receive(strFolder, commonCode("<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & record("ADD", "ZZ", "ZEDLAND")))
 
         Dim objHeader As CustomsCommonCodes = DataAccess.LoadAll(Of CustomsCommonCodes)("ttec_customs_common_codes", "Message_Reference")(0)
         Assert.Equal("CC1 R2 CTYCODE", objHeader.MessageReference & " " & objHeader.ReleaseNumber & " " & objHeader.CustomsCommonCodeTableName)
@@ -183,7 +183,7 @@ Public Class ReceiveTests
     ''' </summary>
     Private Shared Function receiveCusCom(ByVal strFolder As String, ByVal strRecords As String) As TradeNetMessages
         Dim objMessages As New TradeNetMessages("", "", False)
-        IO.File.WriteAllText(strFolder & "cuscom.xml", Response(CommonCode(strRecords)))
+        IO.File.WriteAllText(strFolder & "cuscom.xml", response(commonCode(strRecords)))
         CreateXML.NewTradeNetResponseXML.saveCUSCOMOutboundMessage("U1", strFolder, strFolder & "cuscom.xml", "CR1", objMessages)
         applyCusCom()
         Return objMessages
@@ -202,12 +202,12 @@ Public Class ReceiveTests
     Public Sub CusComIsStagedAndApplied()
         Dim strFolder As String = TestDatabase.Create("SQLEXPRESS")
         Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
-            Dim objMessages As TradeNetMessages = receiveCusCom(strFolder, "<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "ZZ", "ZEDLAND") &
-                "<cbc:CustomsCommonCodeTableName>PRTCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "ZZABC", "ABC PORT") &
-                "<cbc:CustomsCommonCodeTableName>LOCCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "L1", "JURONG") &
-                "<cbc:CustomsCommonCodeTableName>CHSCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "01011000", "HORSES", "<cbc:Field ID=""UOM"">NMB</cbc:Field>") &
-                "<cbc:CustomsCommonCodeTableName>CPCCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "AP1", "PROCEDURE", "<cbc:Code>CP1</cbc:Code>") &
-                "<cbc:CustomsCommonCodeTableName>CPDCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "PC1", "PRODUCT", "<cbc:Field ID=""HS"">01011000</cbc:Field><cbc:Field ID=""CTL"">IM</cbc:Field><cbc:Field ID=""CD"">SFA</cbc:Field><cbc:Field ID=""UOM"">KGM</cbc:Field>"))
+            Dim objMessages As TradeNetMessages = receiveCusCom(strFolder, "<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & record("ADD", "ZZ", "ZEDLAND") &
+                "<cbc:CustomsCommonCodeTableName>PRTCODE</cbc:CustomsCommonCodeTableName>" & record("ADD", "ZZABC", "ABC PORT") &
+                "<cbc:CustomsCommonCodeTableName>LOCCODE</cbc:CustomsCommonCodeTableName>" & record("ADD", "L1", "JURONG") &
+                "<cbc:CustomsCommonCodeTableName>CHSCODE</cbc:CustomsCommonCodeTableName>" & record("ADD", "01011000", "HORSES", "<cbc:Field ID=""UOM"">NMB</cbc:Field>") &
+                "<cbc:CustomsCommonCodeTableName>CPCCODE</cbc:CustomsCommonCodeTableName>" & record("ADD", "AP1", "PROCEDURE", "<cbc:Code>CP1</cbc:Code>") &
+                "<cbc:CustomsCommonCodeTableName>CPDCODE</cbc:CustomsCommonCodeTableName>" & record("ADD", "PC1", "PRODUCT", "<cbc:Field ID=""HS"">01011000</cbc:Field><cbc:Field ID=""CTL"">IM</cbc:Field><cbc:Field ID=""CD"">SFA</cbc:Field><cbc:Field ID=""UOM"">KGM</cbc:Field>"))
 
             Assert.Equal("CUSCOM CC1", objMessages(0).MessageType & " " & objMessages(0).JobNumber)
             Assert.Equal("ZEDLAND", New TradEConnectDC.CountryDC().LoadRecord("ZZ").CountryName)
@@ -234,8 +234,8 @@ Public Class ReceiveTests
     Public Sub CusComAddUpdateAndDeleteRows()
         Dim strFolder As String = TestDatabase.Create("SQLEXPRESS")
         Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
-            receiveCusCom(strFolder, "<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & Record("ADD", "ZZ", "ZEDLAND") & Record("ADD", "YY", "WYLAND") & Record("ADD", "WW", "DOUBLEU"))
-            receiveCusCom(strFolder, "<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & Record("UPD", "ZZ", "ZED") & Record("DEL", "YY", "") & Record("ADD", "WW", "OTHER") & Record("ADD", "VV", "LATER").Replace(">2024", ">2099"))
+            receiveCusCom(strFolder, "<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & record("ADD", "ZZ", "ZEDLAND") & record("ADD", "YY", "WYLAND") & record("ADD", "WW", "DOUBLEU"))
+            receiveCusCom(strFolder, "<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & record("UPD", "ZZ", "ZED") & record("DEL", "YY", "") & record("ADD", "WW", "OTHER") & record("ADD", "VV", "LATER").Replace(">2024", ">2099"))
 
             Dim objCountries As New TradEConnectDC.CountryDC
             Assert.Equal("ZED", objCountries.LoadRecord("ZZ").CountryName)
@@ -257,16 +257,16 @@ Public Class ReceiveTests
     <Fact>
     Public Sub ArchiveIsReadBack()
         Dim strFolder As String = TestDatabase.Create()
-        IO.File.WriteAllText(strFolder & "recv.xml", Response("<ipt:InPaymentPermit><ipt:Declaration><ipt:Header><cbc:CommonAccessReference>IPTPMT</cbc:CommonAccessReference>" & mstrUCR &
+        IO.File.WriteAllText(strFolder & "recv.xml", response("<ipt:InPaymentPermit><ipt:Declaration><ipt:Header><cbc:CommonAccessReference>IPTPMT</cbc:CommonAccessReference>" & mstrUCR &
             "</ipt:Header><ipt:Party><cac:ImporterParty><cac:PartyName><cbc:Name>IMPORTER</cbc:Name></cac:PartyName></cac:ImporterParty></ipt:Party></ipt:Declaration>" &
             "<cac:Permit><cbc:PermitNumber>PN1</cbc:PermitNumber></cac:Permit></ipt:InPaymentPermit>") &
-            Response("<app:ApprovalMessage>" & mstrUCR.Replace(">1<", ">2<") & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>APR</cbc:StatusType><cbc:PermitNumber>P2</cbc:PermitNumber>" &
+            response("<app:ApprovalMessage>" & mstrUCR.Replace(">1<", ">2<") & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>APR</cbc:StatusType><cbc:PermitNumber>P2</cbc:PermitNumber>" &
             "<cac:ApprovalCondition><cbc:ConditionCode>C1</cbc:ConditionCode><cbc:FreeText>a</cbc:FreeText></cac:ApprovalCondition></app:ApprovalMessage>") &
-            Response("<err:ErrorMessage>" & mstrUCR.Replace(">1<", ">3<") & "<cbc:CommonAccessReference>ERRORM</cbc:CommonAccessReference>" &
+            response("<err:ErrorMessage>" & mstrUCR.Replace(">1<", ">3<") & "<cbc:CommonAccessReference>ERRORM</cbc:CommonAccessReference>" &
             "<cac:ErrorDetail><cbc:ErrorCode>E1</cbc:ErrorCode><cbc:ErrorDescription>bad</cbc:ErrorDescription><cbc:ErrorTrace>T1</cbc:ErrorTrace></cac:ErrorDetail></err:ErrorMessage>") &
-            Response("<fee:FeeMessage>" & mstrUCR.Replace(">1<", ">4<") & "<cbc:IssueDateTime>202403041230</cbc:IssueDateTime><cbc:PermitNumber>P4</cbc:PermitNumber>" &
+            response("<fee:FeeMessage>" & mstrUCR.Replace(">1<", ">4<") & "<cbc:IssueDateTime>202403041230</cbc:IssueDateTime><cbc:PermitNumber>P4</cbc:PermitNumber>" &
             "<cac:FeeDetail><cbc:FeeAmount currencyID=""SGD"">0.5</cbc:FeeAmount><cbc:FeeDate>20150307</cbc:FeeDate></cac:FeeDetail></fee:FeeMessage>") &
-            Response("<rej:RejectionMessage>" & mstrUCR.Replace(">1<", ">5<") & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>REJ</cbc:StatusType>" &
+            response("<rej:RejectionMessage>" & mstrUCR.Replace(">1<", ">5<") & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>REJ</cbc:StatusType>" &
             "<cac:RejectionDetail><cbc:ErrorID>R9</cbc:ErrorID><cbc:ErrorDescription>d1</cbc:ErrorDescription></cac:RejectionDetail></rej:RejectionMessage>"))
         Dim objReceived As TradeNetMessages = CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
         Assert.Equal(5, objReceived.Count)
