@@ -179,7 +179,7 @@ Public Class ReceiveTests
 
     ''' <summary>
     ''' Writes a file of the code-table message of the records given, receives it with
-    ''' saveCUSCOMOutboundMessage, then applies the staged rows in effect (as on start-up).
+    ''' saveCUSCOMOutboundMessage, then applies the staged rows in effect.
     ''' </summary>
     Private Shared Function receiveCusCom(ByVal strFolder As String, ByVal strRecords As String) As TradeNetMessages
         Dim objMessages As New TradeNetMessages("", "", False)
@@ -189,7 +189,7 @@ Public Class ReceiveTests
         Return objMessages
     End Function
 
-    ''' <summary>Applies the staged code-table rows in effect, as the program does on start-up.</summary>
+    ''' <summary>Applies the staged code-table rows in effect (PerformCUSCOMUpdates is private and uncalled).</summary>
     Private Shared Sub applyCusCom()
         GetType(CreateXML.NewTradeNetResponseXML).GetMethod("PerformCUSCOMUpdates", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
     End Sub
