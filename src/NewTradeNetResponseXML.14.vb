@@ -116,6 +116,7 @@ Partial Public Class NewTradeNetResponseXML
 
 
         Next
+        PerformCUSCOMUpdates()
         Return objRecvMessages
     End Function
 
