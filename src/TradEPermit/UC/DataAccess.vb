@@ -40,6 +40,10 @@ Namespace Global.TradEPermit.UC
                 objParameter.ParameterName = "@" & CStr(objPairs(intIndex))
                 If objPairs(intIndex + 1) Is Nothing Then
                     objParameter.Value = DBNull.Value
+                ElseIf TypeOf objConnection Is SqlConnection AndAlso TypeOf objPairs(intIndex + 1) Is Date AndAlso CDate(objPairs(intIndex + 1)) < SqlTypes.SqlDateTime.MinValue.Value Then
+                    ' SQL Server's datetime starts in 1753: an earlier date (Date.MinValue, unset) is
+                    ' stored as NULL, which Fill leaves at the property's default.
+                    objParameter.Value = DBNull.Value
                 Else
                     objParameter.Value = objPairs(intIndex + 1)
                 End If
