@@ -9,10 +9,12 @@ Imports CreateXML
 Public Class GeneralReportTests
     ''' <summary>
     ''' Stores jobs J1 and J2 under the message type (importer "IMPORTER n", totals n and 10 n,
-    ''' permit PNn) and loads them as the permits of the list's item class.
+    ''' permit PNn, update PRG of permit PNn, message status Sn submitted on n March 2024) and loads
+    ''' them as the list's items.
     ''' </summary>
-    Friend Shared Function Permits(Of L As {IList, New})(ByVal strMessageType As String) As L
+    Friend Shared Function Records(Of L As {IList, New})(ByVal strMessageType As String) As L
         Dim objList As New L
+        Dim objType As Type = GetType(L).BaseType.GetGenericArguments()(0)
         For intIndex As Integer = 1 To 2
             Dim strJob As String = "J" & intIndex
             Dim objDeclaration As New InPayment(strJob, "CR1", "U1", strMessageType)
@@ -22,8 +24,14 @@ Public Class GeneralReportTests
             objDeclaration.Update()
             Dim objPermit As New Permit(strJob, "CR1", "U1") With {.PermitNumber = "PN" & intIndex, .CertificateNumber = "PN" & intIndex}
             objPermit.Update()
-            Dim objLoaded As Object = Activator.CreateInstance(GetType(L).BaseType.GetGenericArguments()(0), strJob, "CR1", "U1", strMessageType)
-            objLoaded.LoadRecord(strJob, "CR1", "U1")
+            Dim objUpdate As New Update(strJob, "CR1", "U1", False) With {.UpdateIndicatorCode = "PRG", .UpdatePermitNumber = "PN" & intIndex}
+            objUpdate.Update()
+            Dim objMessage As New TradeNetMessage(strJob, "CR1", "U1", strMessageType, False) With {.MessageStatus = "S" & intIndex, .DateCreated = New Date(2024, 3, intIndex), .DateSubmitted = New Date(2024, 3, intIndex)}
+            objMessage.Update()
+            Dim objArgs As New List(Of Object) From {strJob, "CR1", "U1", strMessageType}
+            If objType Is GetType(InPaymentUpdate) Then objArgs.Add("")
+            Dim objLoaded As Object = Activator.CreateInstance(objType, objArgs.ToArray())
+            objLoaded.LoadRecord(strJob, "CR1", "U1", strMessageType)
             objList.Add(objLoaded)
         Next
         Return objList
@@ -50,7 +58,7 @@ Public Class GeneralReportTests
         Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
             StoreCompany()
             Dim objProgressbar As Windows.Forms.ToolStripProgressBar = Nothing
-            GeneralReportXml.writeGSTDuty(Permits(Of InPaymentPermits)("IPTPMT"), "CR1", "U1", "A1", New Date(2024, 3, 5), CalnoRix.Utilities.CalnoRixConstant.MinDate, objProgressbar)
+            GeneralReportXml.writeGSTDuty(Records(Of InPaymentPermits)("IPTPMT"), "CR1", "U1", "A1", New Date(2024, 3, 5), CalnoRix.Utilities.CalnoRixConstant.MinDate, objProgressbar)
             Dim xeRoot As XElement = Report("GSTDutyReport.xml")
             Assert.Equal(New String() {"A & B"}, PartWriterTests.Texts(xeRoot, "CompanyName1"))
             Assert.Equal("LINE 3", PartWriterTests.Texts(xeRoot, "CompanyName3")(0))
@@ -61,7 +69,7 @@ Public Class GeneralReportTests
             Assert.Equal("3.00", PartWriterTests.Texts(xeRoot, "GrandTotalGSTAmount")(0))
             Assert.Equal("30.00", PartWriterTests.Texts(xeRoot, "GrandTotalAmountPaid")(0))
 
-            GeneralReportXml.writeGSTDuty(Permits(Of InPaymentUpdatePermits)("IPTUPT"), "CR9", "U1", "A1", CalnoRix.Utilities.CalnoRixConstant.MinDate, New Date(2024, 12, 31), objProgressbar)
+            GeneralReportXml.writeGSTDuty(Records(Of InPaymentUpdatePermits)("IPTUPT"), "CR9", "U1", "A1", CalnoRix.Utilities.CalnoRixConstant.MinDate, New Date(2024, 12, 31), objProgressbar)
             xeRoot = Report("GSTDutyReport.xml")
             Assert.Equal("", PartWriterTests.Texts(xeRoot, "CompanyName1")(0))
             Assert.Equal("", PartWriterTests.Texts(xeRoot, "DateFrom")(0))
@@ -81,15 +89,15 @@ Public Class GeneralReportTests
             StoreCompany()
             Dim dteMin As Date = CalnoRix.Utilities.CalnoRixConstant.MinDate
             Dim objKinds As New List(Of Action) From {
-                Sub() GeneralReportXml.writeSubmittedDeclaration(Permits(Of InPaymentPermits)("IPTPMT"), "CR1", "U1", "IPTPMT", "BKT", dteMin, dteMin),
-                Sub() GeneralReportXml.writeSubmittedDeclaration(Permits(Of InPaymentUpdatePermits)("IPTUPT"), "CR1", "U1", "IPTUPT", "BKT", dteMin, dteMin),
-                Sub() GeneralReportXml.writeSubmittedDeclaration(Permits(Of InNonPaymentPermits)("INPPMT"), "CR1", "U1", "INPPMT", "BKT", dteMin, dteMin),
-                Sub() GeneralReportXml.writeSubmittedDeclaration(Permits(Of InNonPaymentUpdatePermits)("INPUPT"), "CR1", "U1", "INPUPT", "BKT", dteMin, dteMin),
-                Sub() GeneralReportXml.writeSubmittedDeclaration(Permits(Of OutwardPermits)("OUTPMT"), "CR1", "U1", "OUTPMT", "BKT", dteMin, dteMin),
-                Sub() GeneralReportXml.writeSubmittedDeclaration(Permits(Of OutwardUpdatePermits)("OUTUPT"), "CR1", "U1", "OUTUPT", "BKT", dteMin, dteMin),
-                Sub() GeneralReportXml.writeSubmittedDeclaration(Permits(Of TranshipmentMovementPermits)("TNPPMT"), "CR1", "U1", "TNPPMT", "BKT", dteMin, dteMin),
-                Sub() GeneralReportXml.writeSubmittedDeclaration(Permits(Of TranshipmentMovementUpdatePermits)("TNPUPT"), "CR1", "U1", "TNPUPT", "BKT", dteMin, dteMin),
-                Sub() GeneralReportXml.writeSubmittedDeclaration(Permits(Of CertificateOfOriginApprovals)("COODCI"), "CR1", "U1", "COODCI", "BKT", dteMin, dteMin)}
+                Sub() GeneralReportXml.writeSubmittedDeclaration(Records(Of InPaymentPermits)("IPTPMT"), "CR1", "U1", "IPTPMT", "BKT", dteMin, dteMin),
+                Sub() GeneralReportXml.writeSubmittedDeclaration(Records(Of InPaymentUpdatePermits)("IPTUPT"), "CR1", "U1", "IPTUPT", "BKT", dteMin, dteMin),
+                Sub() GeneralReportXml.writeSubmittedDeclaration(Records(Of InNonPaymentPermits)("INPPMT"), "CR1", "U1", "INPPMT", "BKT", dteMin, dteMin),
+                Sub() GeneralReportXml.writeSubmittedDeclaration(Records(Of InNonPaymentUpdatePermits)("INPUPT"), "CR1", "U1", "INPUPT", "BKT", dteMin, dteMin),
+                Sub() GeneralReportXml.writeSubmittedDeclaration(Records(Of OutwardPermits)("OUTPMT"), "CR1", "U1", "OUTPMT", "BKT", dteMin, dteMin),
+                Sub() GeneralReportXml.writeSubmittedDeclaration(Records(Of OutwardUpdatePermits)("OUTUPT"), "CR1", "U1", "OUTUPT", "BKT", dteMin, dteMin),
+                Sub() GeneralReportXml.writeSubmittedDeclaration(Records(Of TranshipmentMovementPermits)("TNPPMT"), "CR1", "U1", "TNPPMT", "BKT", dteMin, dteMin),
+                Sub() GeneralReportXml.writeSubmittedDeclaration(Records(Of TranshipmentMovementUpdatePermits)("TNPUPT"), "CR1", "U1", "TNPUPT", "BKT", dteMin, dteMin),
+                Sub() GeneralReportXml.writeSubmittedDeclaration(Records(Of CertificateOfOriginApprovals)("COODCI"), "CR1", "U1", "COODCI", "BKT", dteMin, dteMin)}
             For Each objKind As Action In objKinds
                 objKind()
                 Dim xeRoot As XElement = Report("SubmittedDeclarationReport.xml")
@@ -104,4 +112,129 @@ Public Class GeneralReportTests
             Next
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The out tray lists the messages handed in; the permit condition search the permits, each
+    ''' with the condition code searched.
+    ''' </summary>
+    <Fact>
+    Public Sub OutTrayAndPermitConditionSearch()
+        TestDatabase.Create("SQLEXPRESS")
+        Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
+            StoreCompany()
+            Dim objPermits As InPaymentPermits = Records(Of InPaymentPermits)("IPTPMT")
+            GeneralReportXml.writeOutTray(New TradeNetMessages("CR1", "U1", True), "CR1", "U1", "S", CalnoRix.Utilities.CalnoRixConstant.MinDate, CalnoRix.Utilities.CalnoRixConstant.MinDate)
+            Dim xeRoot As XElement = Report("OutTrayReport.xml")
+            Assert.Equal("LINE 2", PartWriterTests.Texts(xeRoot, "CompanyName2")(0))
+            Assert.Equal(New String() {"J1", "J2"}, PartWriterTests.Texts(xeRoot, "JobNumber"))
+            Assert.Equal(New String() {"IPTPMT", "IPTPMT"}, PartWriterTests.Texts(xeRoot, "MessageType"))
+
+            GeneralReportXml.writePermitConditionSearchXML(objPermits, "CR1", "U1", "IPTPMT", "C01", CalnoRix.Utilities.CalnoRixConstant.MinDate, New Date(2024, 3, 5))
+            xeRoot = Report("PermitConditionReport.xml")
+            Assert.Equal("5/3/2024", PartWriterTests.Texts(xeRoot, "DateTo")(0))
+            Assert.Equal(New String() {"PN1", "PN2"}, PartWriterTests.Texts(xeRoot, "PermitNumber"))
+            Assert.Equal(New String() {"C01", "C01"}, PartWriterTests.Texts(xeRoot, "PermitConditionCode"))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The entries Write_Audit_Trail stored, with the company names read from the database of
+    ''' either type.
+    ''' </summary>
+    <Fact>
+    Public Sub AuditTrailOnBothDatabaseTypes()
+        For Each strType As String In New String() {"SQLite", "SQLEXPRESS"}
+            TestDatabase.Create(strType)
+            Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
+                StoreCompany()
+                Dim objReports As New CalnoRix.Reports.Reports
+                objReports.Write_Audit_Trail("CR1", "U1", "Declaration", "Saved")
+                objReports.Write_Audit_Trail("CR1", "U1", "Permit", "Printed")
+                GeneralReportXml.writeAuditTrail(New AuditTrails("CR1", "U1"), "CR1", "U1", CalnoRix.Utilities.CalnoRixConstant.MinDate, CalnoRix.Utilities.CalnoRixConstant.MinDate)
+                Dim xeRoot As XElement = Report("AuditTrail.xml")
+                Assert.Equal("A & B", PartWriterTests.Texts(xeRoot, "CompanyName1")(0))
+                Assert.Equal("", PartWriterTests.Texts(xeRoot, "DateFrom")(0))
+                Assert.Equal(New String() {"Declaration", "Permit"}, PartWriterTests.Texts(xeRoot, "FunctionName"))
+                Assert.Equal(New String() {"Saved", "Printed"}, PartWriterTests.Texts(xeRoot, "Action"))
+            End Using
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The update report of one job (an approved update permit), and of the update messages handed
+    ''' in on either database type: one row per message, the status looked up from the STATUS
+    ''' message when the update has none, the bar stepped once per message, and a date range
+    ''' keeping only the messages submitted in it.
+    ''' </summary>
+    <Fact>
+    Public Sub UpdateReportOnBothDatabaseTypes()
+        TestDatabase.Create()
+        Records(Of InPaymentUpdatePermits)("IPTUPT")
+        GeneralReportXml.WriteUpdateXML("J2", "CR1", "U1", "IPTUPD")
+        Dim xeRoot As XElement = Report("UpdateReport.xml")
+        Assert.Equal("PN2", PartWriterTests.Texts(xeRoot, "PermitNo")(0))
+        Assert.Equal("Approved", PartWriterTests.Texts(xeRoot, "Status")(0))
+        Assert.Equal("20", PartWriterTests.Texts(xeRoot, "TOTAmtPaid")(0))
+
+        For Each strType As String In New String() {"SQLite", "SQLEXPRESS"}
+            TestDatabase.Create(strType)
+            Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
+                StoreCompany()
+                Records(Of InPaymentUpdates)("IPTUPD")
+                Dim objStatus As New TradeNetMessage("J2", "CR1", "U1", "STATUS", False) With {.DocumentStatus = "R"}
+                objStatus.Update()
+                Dim objMessages As New TradeNetMessages("CR1", "U1", True)
+                Dim objProgressbar As Windows.Forms.ToolStripProgressBar = ProgressBar()
+                GeneralReportXml.WriteUpdateXML(objMessages, "CR1", "U1", "IPTUPD", CalnoRix.Utilities.CalnoRixConstant.MinDate, CalnoRix.Utilities.CalnoRixConstant.MinDate, objProgressbar)
+                xeRoot = Report("UpdateReport.xml")
+                Assert.Equal("LINE 3", PartWriterTests.Texts(xeRoot, "CompanyName3")(0))
+                Assert.Equal(New String() {"J1", "J2"}, PartWriterTests.Texts(xeRoot, "JobNumber"))
+                Assert.Equal(New String() {"PN1", "PN2"}, PartWriterTests.Texts(xeRoot, "PermitNo"))
+                Assert.Equal(New String() {"Pending", "Rejected"}, PartWriterTests.Texts(xeRoot, "Status"))
+                Assert.Equal(New String() {"Partial Refund (General)", "Partial Refund (General)"}, PartWriterTests.Texts(xeRoot, "Update"))
+                Assert.Equal(New String() {"10.00", "20.00"}, PartWriterTests.Texts(xeRoot, "TOTAmtPaid"))
+                Assert.Equal(3, objProgressbar.Value)
+
+                GeneralReportXml.WriteUpdateXML(objMessages, "CR1", "U1", "IPTUPD", New Date(2024, 3, 2), New Date(2024, 3, 2), ProgressBar())
+                Assert.Equal(New String() {"J2"}, PartWriterTests.Texts(Report("UpdateReport.xml"), "JobNumber"))
+            End Using
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Each declaration list writes DeclarationReport.xml with a message per record handed in.
+    ''' </summary>
+    <Fact>
+    Public Sub DeclarationListsWriteEachRecord()
+        TestDatabase.Create()
+        Dim objLists As New List(Of Action) From {
+            Sub() GeneralReportXml.writeIPTDEC(Records(Of InPayments)("IPTDEC"), "CR1", "U1", "IPTDEC"),
+            Sub() GeneralReportXml.writeIPTUPD(Records(Of InPaymentUpdates)("IPTUPD"), "CR1", "U1", "IPTUPD"),
+            Sub() GeneralReportXml.writeIPTUPT(Records(Of InPaymentUpdatePermits)("IPTUPT"), "CR1", "U1", "IPTUPT"),
+            Sub() GeneralReportXml.writeINPDEC(Records(Of InNonPayments)("INPDEC"), "CR1", "U1", "INPDEC"),
+            Sub() GeneralReportXml.writeINPUPD(Records(Of InNonPaymentUpdates)("INPUPD"), "CR1", "U1", "INPUPD"),
+            Sub() GeneralReportXml.writeTNPUPD(Records(Of TranshipmentMovementUpdates)("TNPUPD"), "CR1", "U1", "TNPUPD"),
+            Sub() GeneralReportXml.writeTNPUPT(Records(Of TranshipmentMovementUpdatePermits)("TNPUPT"), "CR1", "U1", "TNPUPT"),
+            Sub() GeneralReportXml.writeCOODEC(Records(Of CertificateOfOrigins)("COODEC"), "CR1", "U1", "COODEC"),
+            Sub() GeneralReportXml.writeCOODCI(Records(Of CertificateOfOriginApprovals)("COODCI"), "CR1", "U1", "COODCI")}
+        For Each objList As Action In objLists
+            objList()
+            Dim xeRoot As XElement = Report("DeclarationReport.xml")
+            Assert.Equal(New String() {"J1", "J2"}, PartWriterTests.Texts(xeRoot, "JobNumber"))
+            Assert.Equal(New String() {"IMPORTER 1", "IMPORTER 2"}, PartWriterTests.Texts(xeRoot, "Importer"))
+            Assert.Equal(New String() {"S1", "S2"}, PartWriterTests.Texts(xeRoot, "MessageStatus"))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A progress bar that works without a display: its bar is made without running the
+    ''' constructors that open one, with a step of 1.
+    ''' </summary>
+    Private Shared Function ProgressBar() As Windows.Forms.ToolStripProgressBar
+        Dim objBar As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(Windows.Forms.ProgressBar))
+        GetType(Windows.Forms.ProgressBar).GetField("step", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(objBar, 1)
+        Dim objHost As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(Windows.Forms.ToolStripProgressBar))
+        GetType(Windows.Forms.ToolStripControlHost).GetField("control", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(objHost, objBar)
+        Return objHost
+    End Function
 End Class
