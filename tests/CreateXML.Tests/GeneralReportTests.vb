@@ -161,26 +161,31 @@ Public Class GeneralReportTests
     End Sub
 
     ''' <summary>
-    ''' The update report of one job (an approved update permit), and of the update messages handed
-    ''' in on either database type: one row per message, the status looked up from the STATUS
-    ''' message when the update has none, the bar stepped once per message, and a date range
-    ''' keeping only the messages submitted in it.
+    ''' The update report of one job (an approved update permit of each of the four kinds), and
+    ''' of the messages handed in on either database type: a row per message of the eight update
+    ''' types, the status looked up from the STATUS message when the update has none, the bar
+    ''' stepped once per message, and a date range keeping only the messages dated in it.
     ''' </summary>
     <Fact>
     Public Sub UpdateReportOnBothDatabaseTypes()
         TestDatabase.Create()
-        Records(Of InPaymentUpdatePermits)("IPTUPT")
-        GeneralReportXml.WriteUpdateXML("J2", "CR1", "U1", "IPTUPD")
-        Dim xeRoot As XElement = Report("UpdateReport.xml")
-        Assert.Equal("PN2", PartWriterTests.Texts(xeRoot, "PermitNo")(0))
-        Assert.Equal("Approved", PartWriterTests.Texts(xeRoot, "Status")(0))
-        Assert.Equal("20", PartWriterTests.Texts(xeRoot, "TOTAmtPaid")(0))
+        Dim xeRoot As XElement
+        For Each strMessageType As String In New String() {"IPTUPD", "INPUPD", "OUTUPD", "TNPUPD"}
+            Records(Of InPayments)(strMessageType.Replace("UPD", "UPT"))
+            GeneralReportXml.WriteUpdateXML("J2", "CR1", "U1", strMessageType)
+            xeRoot = Report("UpdateReport.xml")
+            Assert.Equal("PN2", PartWriterTests.Texts(xeRoot, "PermitNo")(0))
+            Assert.Equal("Approved", PartWriterTests.Texts(xeRoot, "Status")(0))
+            Assert.Equal("20", PartWriterTests.Texts(xeRoot, "TOTAmtPaid")(0))
+        Next
 
         For Each strType As String In New String() {"SQLite", "SQLEXPRESS"}
             TestDatabase.Create(strType)
             Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
                 StoreCompany()
-                Records(Of InPaymentUpdates)("IPTUPD")
+                For Each strMessageType As String In New String() {"IPTUPD", "IPTUPT", "INPUPD", "INPUPT", "OUTUPD", "OUTUPT", "TNPUPD", "TNPUPT"}
+                    Records(Of InPayments)(strMessageType)
+                Next
                 Dim objStatus As New TradeNetMessage("J2", "CR1", "U1", "STATUS", False) With {.DocumentStatus = "R"}
                 objStatus.Update()
                 Dim objMessages As New TradeNetMessages("CR1", "U1", True)
@@ -188,15 +193,17 @@ Public Class GeneralReportTests
                 GeneralReportXml.WriteUpdateXML(objMessages, "CR1", "U1", "IPTUPD", CalnoRix.Utilities.CalnoRixConstant.MinDate, CalnoRix.Utilities.CalnoRixConstant.MinDate, objProgressbar)
                 xeRoot = Report("UpdateReport.xml")
                 Assert.Equal("LINE 3", PartWriterTests.Texts(xeRoot, "CompanyName3")(0))
-                Assert.Equal(New String() {"J1", "J2"}, PartWriterTests.Texts(xeRoot, "JobNumber"))
-                Assert.Equal(New String() {"PN1", "PN2"}, PartWriterTests.Texts(xeRoot, "PermitNo"))
-                Assert.Equal(New String() {"Pending", "Rejected"}, PartWriterTests.Texts(xeRoot, "Status"))
-                Assert.Equal(New String() {"Partial Refund (General)", "Partial Refund (General)"}, PartWriterTests.Texts(xeRoot, "Update"))
-                Assert.Equal(New String() {"10.00", "20.00"}, PartWriterTests.Texts(xeRoot, "TOTAmtPaid"))
-                Assert.Equal(3, objProgressbar.Value)
+                ' The STATUS message (made on MinDate) comes first, then J1's eight, then J2's.
+                Dim strStatuses As String() = PartWriterTests.Texts(xeRoot, "Status")
+                Assert.Equal(16, strStatuses.Length)
+                Assert.Equal(New String() {"Pending", "Approved", "Rejected", "Approved"}, New String() {strStatuses(0), strStatuses(1), strStatuses(8), strStatuses(9)})
+                Assert.Equal("Partial Refund (General)", PartWriterTests.Texts(xeRoot, "Update")(0))
+                Assert.Equal(New String() {"10.00", "20.00"}, New String() {PartWriterTests.Texts(xeRoot, "TOTAmtPaid")(0), PartWriterTests.Texts(xeRoot, "TOTAmtPaid")(8)})
+                Assert.Equal(17, objProgressbar.Value)
 
+                ' Updates are kept by the date submitted, update permits by the approval date (none here).
                 GeneralReportXml.WriteUpdateXML(objMessages, "CR1", "U1", "IPTUPD", New Date(2024, 3, 2), New Date(2024, 3, 2), ProgressBar())
-                Assert.Equal(New String() {"J2"}, PartWriterTests.Texts(Report("UpdateReport.xml"), "JobNumber"))
+                Assert.Equal(New String() {"J2", "J2", "J2", "J2"}, PartWriterTests.Texts(Report("UpdateReport.xml"), "JobNumber"))
             End Using
         Next
     End Sub
