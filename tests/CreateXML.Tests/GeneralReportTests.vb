@@ -57,6 +57,7 @@ Public Class GeneralReportTests
         TestDatabase.Create("SQLEXPRESS")
         Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
             StoreCompany()
+            ' The report takes a progress bar but never moves it.
             Dim objProgressbar As Windows.Forms.ToolStripProgressBar = Nothing
             GeneralReportXml.writeGSTDuty(Records(Of InPaymentPermits)("IPTPMT"), "CR1", "U1", "A1", New Date(2024, 3, 5), CalnoRix.Utilities.CalnoRixConstant.MinDate, objProgressbar)
             Dim xeRoot As XElement = Report("GSTDutyReport.xml")
@@ -80,7 +81,7 @@ Public Class GeneralReportTests
     End Sub
 
     ''' <summary>
-    ''' The nine kinds: each writes the company names, its permits and, where it has them, totals.
+    ''' The nine kinds: each writes the company names, its permits and their totals summed.
     ''' </summary>
     <Fact>
     Public Sub SubmittedDeclarationWritesEachKind()
@@ -104,11 +105,9 @@ Public Class GeneralReportTests
                 Assert.Equal("A & B", PartWriterTests.Texts(xeRoot, "CompanyName1")(0))
                 Assert.Equal("", PartWriterTests.Texts(xeRoot, "DateFrom")(0))
                 Assert.Equal(New String() {"J1", "J2"}, PartWriterTests.Texts(xeRoot, "JobNumber"))
-                Dim strNumbers As String() = PartWriterTests.Texts(xeRoot, "PermitNumber")
-                If strNumbers.Length = 0 Then strNumbers = PartWriterTests.Texts(xeRoot, "CertificateNumber")
-                Assert.Equal(New String() {"PN1", "PN2"}, strNumbers)
-                Dim strTotals As String() = PartWriterTests.Texts(xeRoot, "GrandTotalGSTAmount")
-                If strTotals.Length > 0 Then Assert.Equal("3.00", strTotals(0))
+                Assert.Equal(New String() {"PN1", "PN2"}, PartWriterTests.Texts(xeRoot, "PermitNumber"))
+                Assert.Equal("3.00", PartWriterTests.Texts(xeRoot, "GrandTotalGSTAmount")(0))
+                Assert.Equal("30.00", PartWriterTests.Texts(xeRoot, "GrandTotalAmountPaid")(0))
             Next
         End Using
     End Sub
