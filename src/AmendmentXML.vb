@@ -18,33 +18,22 @@ Public Class AmendmentXML
         sbDetails.Append("<cbc:NumberOfAmended>" & CStr(objAmendment.NumberOfAmendedFields) & "</cbc:NumberOfAmended>")
         For Each objSCIn As UpdatePermitSCInformation In objAmendment.SCUpdateInformations
             sbDetails.Append("<cac:SCUpdateInformation>")
-            sbDetails.Append("<cbc:UpdateSummaryCode>" & escapeText(objSCIn.UpdateSummaryCode1) & "</cbc:UpdateSummaryCode>")
-            sbDetails.Append("<cbc:UpdateSummaryCode>" & escapeText(objSCIn.UpdateSummaryCode2) & "</cbc:UpdateSummaryCode>")
-            sbDetails.Append("<cbc:UpdateSummaryCode>" & escapeText(objSCIn.UpdateSummaryCode3) & "</cbc:UpdateSummaryCode>")
-            sbDetails.Append("<cbc:UpdateSummaryCode>" & escapeText(objSCIn.UpdateSummaryCode4) & "</cbc:UpdateSummaryCode>")
-            sbDetails.Append("<cbc:UpdateSummaryCode>" & escapeText(objSCIn.UpdateSummaryCode5) & "</cbc:UpdateSummaryCode>")
-            sbDetails.Append("<cbc:UpdateType>" & escapeText(objSCIn.UpdateType) & "</cbc:UpdateType>")
+            sbDetails.Append("<cbc:UpdateSummaryCode>" & WriterText.Escape(objSCIn.UpdateSummaryCode1) & "</cbc:UpdateSummaryCode>")
+            sbDetails.Append("<cbc:UpdateSummaryCode>" & WriterText.Escape(objSCIn.UpdateSummaryCode2) & "</cbc:UpdateSummaryCode>")
+            sbDetails.Append("<cbc:UpdateSummaryCode>" & WriterText.Escape(objSCIn.UpdateSummaryCode3) & "</cbc:UpdateSummaryCode>")
+            sbDetails.Append("<cbc:UpdateSummaryCode>" & WriterText.Escape(objSCIn.UpdateSummaryCode4) & "</cbc:UpdateSummaryCode>")
+            sbDetails.Append("<cbc:UpdateSummaryCode>" & WriterText.Escape(objSCIn.UpdateSummaryCode5) & "</cbc:UpdateSummaryCode>")
+            sbDetails.Append("<cbc:UpdateType>" & WriterText.Escape(objSCIn.UpdateType) & "</cbc:UpdateType>")
             sbDetails.Append("</cac:SCUpdateInformation>")
         Next
         sbDetails.Append("<cbc:PermitValidityExtensionIndicator>" & CStr(objAmendment.PermitValidityExtensionIndicator).ToLower & "</cbc:PermitValidityExtensionIndicator>")
         For Each objReason As AmendmentReasons In objAmendment.ExtensionReasonsS
-            sbDetails.Append("<cbc:ExtensionReason>" & escapeText(objReason.Reason) & "</cbc:ExtensionReason>")
+            sbDetails.Append("<cbc:ExtensionReason>" & WriterText.Escape(objReason.Reason) & "</cbc:ExtensionReason>")
         Next
         For Each objReason As AmendmentReasons In objAmendment.AmendmentReasonsS
-            sbDetails.Append("<cbc:AmendmentReason>" & escapeText(objReason.Reason) & "</cbc:AmendmentReason>")
+            sbDetails.Append("<cbc:AmendmentReason>" & WriterText.Escape(objReason.Reason) & "</cbc:AmendmentReason>")
         Next
         sbDetails.Append("</cac:Amendment>")
         Return sbDetails.ToString()
-    End Function
-
-    ''' <summary>
-    ''' The text with the five XML characters replaced, the ampersand first.
-    ''' </summary>
-    Private Shared Function escapeText(ByVal strValue As String) As String
-        Dim strTemp As String = strValue.Replace("&", "&amp;")
-        strTemp = strTemp.Replace("""", "&quot;")
-        strTemp = strTemp.Replace("'", "&apos;")
-        strTemp = strTemp.Replace("<", "&lt;")
-        Return strTemp.Replace(">", "&gt;")
     End Function
 End Class

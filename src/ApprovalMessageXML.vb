@@ -11,20 +11,20 @@ Public Class ApprovalMessageXML
     Public Shared Function WriteReportXML(ByVal objApprovalMessage As TradEPermit.UC.ApprovalMessage) As String
         Dim output As New StringBuilder
         output.Append("<ApprovalMessage>")
-        output.Append("<MessageReference>" & escapeText(objApprovalMessage.Header.MessageReference) & "</MessageReference>")
-        output.Append("<UCRID>" & escapeText(objApprovalMessage.Header.UCRID) & "</UCRID>")
-        output.Append("<UCRDate>" & escapeText(objApprovalMessage.Header.UCRDate) & "</UCRDate>")
-        output.Append("<UCRSequence>" & escapeText(objApprovalMessage.Header.UCRSequence) & "</UCRSequence>")
-        output.Append("<CommonAccessReference>" & escapeText(objApprovalMessage.Header.MessageType) & "</CommonAccessReference>")
-        output.Append("<StatusType>" & escapeText(objApprovalMessage.StatusHeader.StatusType) & "</StatusType>")
-        output.Append("<PermitNumber>" & escapeText(objApprovalMessage.StatusHeader.PermitNumber) & "</PermitNumber>")
+        output.Append("<MessageReference>" & WriterText.Escape(objApprovalMessage.Header.MessageReference) & "</MessageReference>")
+        output.Append("<UCRID>" & WriterText.Escape(objApprovalMessage.Header.UCRID) & "</UCRID>")
+        output.Append("<UCRDate>" & WriterText.Escape(objApprovalMessage.Header.UCRDate) & "</UCRDate>")
+        output.Append("<UCRSequence>" & WriterText.Escape(objApprovalMessage.Header.UCRSequence) & "</UCRSequence>")
+        output.Append("<CommonAccessReference>" & WriterText.Escape(objApprovalMessage.Header.MessageType) & "</CommonAccessReference>")
+        output.Append("<StatusType>" & WriterText.Escape(objApprovalMessage.StatusHeader.StatusType) & "</StatusType>")
+        output.Append("<PermitNumber>" & WriterText.Escape(objApprovalMessage.StatusHeader.PermitNumber) & "</PermitNumber>")
         output.Append("</ApprovalMessage>")
 
         For Each objCondition As StatusMessage In objApprovalMessage.StatusMessages
             output.Append("<ApprovalMessageDetail>")
-            output.Append("<ConditionCode>" & escapeText(objCondition.ConditionCode) & "</ConditionCode>")
-            output.Append("<MessageDescription1>" & escapeText(objCondition.MessageDescription1) & "</MessageDescription1>")
-            output.Append("<MessageDescription2>" & escapeText(objCondition.MessageDescription2) & "</MessageDescription2>")
+            output.Append("<ConditionCode>" & WriterText.Escape(objCondition.ConditionCode) & "</ConditionCode>")
+            output.Append("<MessageDescription1>" & WriterText.Escape(objCondition.MessageDescription1) & "</MessageDescription1>")
+            output.Append("<MessageDescription2>" & WriterText.Escape(objCondition.MessageDescription2) & "</MessageDescription2>")
             output.Append("</ApprovalMessageDetail>")
         Next
 
@@ -34,12 +34,4 @@ Public Class ApprovalMessageXML
 
         Return output.ToString
     End Function
-
-    ''' <summary>
-    ''' Escapes the five XML special characters.
-    ''' </summary>
-    Private Shared Function escapeText(ByVal strText As String) As String
-        Return System.Security.SecurityElement.Escape(strText)
-    End Function
-
 End Class

@@ -11,20 +11,20 @@ Public Class RejectionMessageXML
     Public Shared Function WriteReportXML(ByVal objRejectionMessage As TradEPermit.UC.RejectionMessage) As String
         Dim output As New StringBuilder
         output.Append("<RejectionMessage>")
-        output.Append("<MessageReference>" & escapeText(objRejectionMessage.Header.MessageReference) & "</MessageReference>")
-        output.Append("<UCRID>" & escapeText(objRejectionMessage.Header.UCRID) & "</UCRID>")
-        output.Append("<UCRDate>" & escapeText(objRejectionMessage.Header.UCRDate) & "</UCRDate>")
-        output.Append("<UCRSequence>" & escapeText(objRejectionMessage.Header.UCRSequence) & "</UCRSequence>")
-        output.Append("<CommonAccessReference>" & escapeText(objRejectionMessage.Header.MessageType) & "</CommonAccessReference>")
-        output.Append("<StatusType>" & escapeText(objRejectionMessage.StatusHeader.StatusType) & "</StatusType>")
-        output.Append("<PermitNumber>" & escapeText(objRejectionMessage.StatusHeader.PermitNumber) & "</PermitNumber>")
+        output.Append("<MessageReference>" & WriterText.Escape(objRejectionMessage.Header.MessageReference) & "</MessageReference>")
+        output.Append("<UCRID>" & WriterText.Escape(objRejectionMessage.Header.UCRID) & "</UCRID>")
+        output.Append("<UCRDate>" & WriterText.Escape(objRejectionMessage.Header.UCRDate) & "</UCRDate>")
+        output.Append("<UCRSequence>" & WriterText.Escape(objRejectionMessage.Header.UCRSequence) & "</UCRSequence>")
+        output.Append("<CommonAccessReference>" & WriterText.Escape(objRejectionMessage.Header.MessageType) & "</CommonAccessReference>")
+        output.Append("<StatusType>" & WriterText.Escape(objRejectionMessage.StatusHeader.StatusType) & "</StatusType>")
+        output.Append("<PermitNumber>" & WriterText.Escape(objRejectionMessage.StatusHeader.PermitNumber) & "</PermitNumber>")
         output.Append("</RejectionMessage>")
 
         For Each objRejection As StatusMessage In objRejectionMessage.StatusMessage
             output.Append("<RejectionMessageDetail>")
-            output.Append("<ErrorCode>" & escapeText(objRejection.ErrorID) & "</ErrorCode>")
-            output.Append("<ErrorDescription1>" & escapeText(objRejection.MessageDescription1) & "</ErrorDescription1>")
-            output.Append("<ErrorDescription2>" & escapeText(objRejection.MessageDescription2) & "</ErrorDescription2>")
+            output.Append("<ErrorCode>" & WriterText.Escape(objRejection.ErrorID) & "</ErrorCode>")
+            output.Append("<ErrorDescription1>" & WriterText.Escape(objRejection.MessageDescription1) & "</ErrorDescription1>")
+            output.Append("<ErrorDescription2>" & WriterText.Escape(objRejection.MessageDescription2) & "</ErrorDescription2>")
             output.Append("<ErrorSequence>" & objRejection.ErrorSequence & "</ErrorSequence>")
             output.Append("</RejectionMessageDetail>")
         Next
@@ -35,12 +35,4 @@ Public Class RejectionMessageXML
 
         Return output.ToString
     End Function
-
-    ''' <summary>
-    ''' Escapes the five XML special characters.
-    ''' </summary>
-    Private Shared Function escapeText(ByVal strText As String) As String
-        Return System.Security.SecurityElement.Escape(strText)
-    End Function
-
 End Class
