@@ -30,7 +30,8 @@ Namespace Global.TradEPermit.UC
         End Function
 
         ''' <summary>
-        ''' A command with its parameters, given as name and value pairs (the name without @).
+        ''' A command with its parameters, given as name and value pairs (the name without @); Date.MinValue
+        ''' (a date-time not set) goes as NULL, as SQL Server's dates start in 1753.
         ''' </summary>
         Private Shared Function newCommand(ByVal objConnection As DbConnection, ByVal strSQL As String, ByVal objPairs() As Object) As DbCommand
             Dim objCommand As DbCommand = objConnection.CreateCommand()
@@ -38,7 +39,7 @@ Namespace Global.TradEPermit.UC
             For intIndex As Integer = 0 To objPairs.Length - 2 Step 2
                 Dim objParameter As DbParameter = objCommand.CreateParameter()
                 objParameter.ParameterName = "@" & CStr(objPairs(intIndex))
-                If objPairs(intIndex + 1) Is Nothing Then
+                If objPairs(intIndex + 1) Is Nothing OrElse (TypeOf objPairs(intIndex + 1) Is Date AndAlso CDate(objPairs(intIndex + 1)) = Date.MinValue) Then
                     objParameter.Value = DBNull.Value
                 Else
                     objParameter.Value = objPairs(intIndex + 1)
