@@ -395,8 +395,8 @@ Partial Public Class GeneralReportXml
                     sbXML.Append("</TradeNetMessage>")
                     objOutward = Nothing
                 Case "OUTUPD"
-                    Dim objOutwardUpdate As New OutwardUpdate(objTradeNetMessage.JobNumber, objTradeNetMessage.CRNumber, objTradeNetMessage.UserID, "TNPUPD")
-                    objOutwardUpdate.LoadRecord(objTradeNetMessage.JobNumber, objTradeNetMessage.CRNumber, objTradeNetMessage.UserID, "TNPUPD")
+                    Dim objOutwardUpdate As New OutwardUpdate(objTradeNetMessage.JobNumber, objTradeNetMessage.CRNumber, objTradeNetMessage.UserID, "OUTUPD")
+                    objOutwardUpdate.LoadRecord(objTradeNetMessage.JobNumber, objTradeNetMessage.CRNumber, objTradeNetMessage.UserID, "OUTUPD")
                     sbXML.Append("<TradeNetMessage>")
                     sbXML.Append("<JobNumber>" & objOutwardUpdate.HeaderJobNumber & "</JobNumber>")
                     sbXML.Append("<MessageType>" & objOutwardUpdate.HeaderMessageType & "</MessageType>")
@@ -722,8 +722,8 @@ Partial Public Class GeneralReportXml
                         objTranshipmentMovementPermit = Nothing
                     End If
                 Case "TNPUPT"
-                    Dim objTranshipmentMovementUpdatePermit As New TranshipmentMovementUpdatePermit(objTradeNetMessage.JobNumber, objTradeNetMessage.CRNumber, objTradeNetMessage.UserID, "TNPDEC")
-                    objTranshipmentMovementUpdatePermit.LoadRecord(objTradeNetMessage.JobNumber, objTradeNetMessage.CRNumber, objTradeNetMessage.UserID, "TNPDEC")
+                    Dim objTranshipmentMovementUpdatePermit As New TranshipmentMovementUpdatePermit(objTradeNetMessage.JobNumber, objTradeNetMessage.CRNumber, objTradeNetMessage.UserID, "TNPUPT")
+                    objTranshipmentMovementUpdatePermit.LoadRecord(objTradeNetMessage.JobNumber, objTradeNetMessage.CRNumber, objTradeNetMessage.UserID, "TNPUPT")
                     If objTradeNetMessage.MessageStatus = "R" Then
                         sbXML.Append("<TradeNetMessage>")
                         sbXML.Append("<JobNumber>" & objTranshipmentMovementUpdatePermit.HeaderJobNumber & "</JobNumber>")

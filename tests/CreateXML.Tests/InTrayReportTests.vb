@@ -14,20 +14,21 @@ Public Class InTrayReportTests
     ''' <summary>
     ''' Stores a received job of the type: its declaration (importer, inward vessel), its permit
     ''' P[job] (certificate C[job]) approved on 5 March 2024, its update part with the indicator
-    ''' and its message (status "R", document status given).
+    ''' and its message (status "R", document status A, submitted on 4 March 2024).
     ''' </summary>
-    Private Shared Sub storePermit(ByVal strJob As String, ByVal strType As String, Optional ByVal strIndicator As String = "PRG", Optional ByVal strDocumentStatus As String = "A")
+    Private Shared Sub storePermit(ByVal strJob As String, ByVal strType As String)
         Dim objDeclaration As New InPayment(strJob, CR, USR, strType)
         objDeclaration.Header.DeclarationType = "BKT"
         objDeclaration.Header.MessageReference = "REF" & strJob
         objDeclaration.Parties.Add(New Party With {.Type = "IM", .PartyName1 = "IMP & " & strJob})
         objDeclaration.Transports.Add(New Transport With {.Direction = "IN", .VesselName = "SEA STAR"})
+        objDeclaration.Summary.TotalGoodsServicesTaxAmount = 7
         objDeclaration.Update()
         Dim objPermit As New Permit(strJob, CR, USR) With {.PermitNumber = "P" & strJob, .CertificateNumber = "C" & strJob, .PermitApprovalDate = New Date(2024, 3, 5)}
         objPermit.Update()
-        Dim objUpdate As New Update(strJob, CR, USR, False) With {.UpdateIndicatorCode = strIndicator}
+        Dim objUpdate As New Update(strJob, CR, USR, False) With {.UpdateIndicatorCode = "PRG"}
         objUpdate.Update()
-        Dim objMessage As New TradeNetMessage(strJob, CR, USR, strType, False) With {.MessageStatus = "R", .DocumentStatus = strDocumentStatus, .DateReceived = New Date(2024, 3, 6)}
+        Dim objMessage As New TradeNetMessage(strJob, CR, USR, strType, False) With {.MessageStatus = "R", .DocumentStatus = "A", .DateSubmitted = New Date(2024, 3, 4), .DateReceived = New Date(2024, 3, 6)}
         objMessage.Update()
     End Sub
 
@@ -79,11 +80,14 @@ Public Class InTrayReportTests
     ''' <summary>
     ''' A progress bar stepping by one. Mono's Windows Forms open an X display to make any control,
     ''' so the bar and its ProgressBar are made without their constructors: Maximum, Step, Value
-    ''' and PerformStep need no window.
+    ''' and PerformStep need no window (nor do they finalize: their Dispose needs what was not made).
     ''' </summary>
     Public Shared Function ProgressBar() As ToolStripProgressBar
         Dim objBar As ToolStripProgressBar = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ToolStripProgressBar)), ToolStripProgressBar)
-        GetType(ToolStripControlHost).GetField("control", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(objBar, Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(Windows.Forms.ProgressBar)))
+        Dim objControl As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(Windows.Forms.ProgressBar))
+        GC.SuppressFinalize(objBar)
+        GC.SuppressFinalize(objControl)
+        GetType(ToolStripControlHost).GetField("control", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(objBar, objControl)
         objBar.Step = 1
         Return objBar
     End Function
@@ -147,6 +151,104 @@ Public Class InTrayReportTests
                 Assert.Equal(objKind(2) & "|" & objKind(2), values(xeRoot, "Status"))
                 If objKind(0) = "FEEMSG" Then Assert.Equal("2.5|2.5", values(xeRoot, "FeeAmount"))
             Next
+        End Using
+    End Sub
+
+    ''' <summary>The kinds of message the single-message reports take, each stored as job [kind].</summary>
+    Private Shared ReadOnly mstrKinds() As String = {"IPTDEC", "IPTUPD", "INPDEC", "INPUPD", "TNPDEC", "TNPUPD", "OUTDEC", "OUTUPD", "COODEC",
+        "IPTPMT", "IPTUPT", "INPPMT", "INPUPT", "TNPPMT", "TNPUPT", "OUTPMT", "OUTUPT", "COODCI", "STATUSA", "STATUSR", "ERRORM", "FEEMSG"}
+
+    ''' <summary>Stores a received job of each kind (from the first kind given) and returns its message, loaded.</summary>
+    Private Shared Function storeKinds(ByVal intFirst As Integer) As List(Of TradeNetMessage)
+        Dim lstMessages As New List(Of TradeNetMessage)
+        For intKind As Integer = intFirst To mstrKinds.Length - 1
+            Dim strKind As String = mstrKinds(intKind)
+            If intKind < 18 Then storePermit(strKind, strKind) Else storeReply(strKind, strKind)
+            lstMessages.Add(New TradeNetMessage(strKind, CR, USR, If(strKind.StartsWith("STATUS"), "STATUS", strKind), True))
+        Next
+        Return lstMessages
+    End Function
+
+    ''' <summary>The job, message type and permit number of each entry, with "/" between entries.</summary>
+    Private Shared Function entries(ByVal xeRoot As XElement, ByVal strPermitElement As String) As String
+        Return String.Join("/", xeRoot.Elements().Select(Function(x) x.Element("JobNumber").Value & "|" & x.Element("MessageType").Value & "|" & x.Element(strPermitElement).Value))
+    End Function
+
+    ''' <summary>The entries expected of the kinds: the job, the type, the permit number of a permit.</summary>
+    Private Shared Function expected(ByVal intFirst As Integer) As String
+        Dim lstEntries As New List(Of String)
+        For intKind As Integer = intFirst To mstrKinds.Length - 1
+            Dim strKind As String = mstrKinds(intKind)
+            lstEntries.Add(strKind & "|" & If(strKind.StartsWith("STATUS"), "STATUS", strKind) & "|" & If(strKind = "COODCI", "C", If(intKind >= 9 And intKind < 18 Or strKind = "FEEMSG", "P", "")) & If(intKind >= 9 And intKind < 18 Or strKind = "FEEMSG", strKind, ""))
+        Next
+        Return String.Join("/", lstEntries)
+    End Function
+
+    ''' <summary>
+    ''' The report of all messages writes an entry for each received permit and reply, and none for
+    ''' a declaration or a status reply not received; the bar steps once per message.
+    ''' </summary>
+    <Fact>
+    Public Sub AllReportWritesEachReceivedPermitAndReply()
+        TestDatabase.Create("SQLEXPRESS")
+        Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
+            storePermit("IPTDEC", "IPTDEC")
+            storeKinds(9)
+            Dim objSent As New TradeNetMessage("J0", CR, USR, "STATUS", False) With {.MessageStatus = "S"}
+            objSent.Update()
+            Dim objMessages As New TradeNetMessages(CR, USR, True)
+            Dim objBar As ToolStripProgressBar = ProgressBar()
+            CreateXML.GeneralReportXml.WriteInTrayXMLALL(objMessages, CR, USR, "", CalnoRixConstant.MinDate, CalnoRixConstant.MinDate, objBar)
+            Assert.Equal(15, objBar.Value)
+            Dim xeRoot As XElement = XElement.Load(CalnoRixRegReader.getDatabaseDirectory() & "InTrayReport.xml")
+            Assert.Equal(expected(9), entries(xeRoot, "PermitNo"))
+            Assert.Equal("Approved|Approved|Approved|Approved|Approved|Approved|Approved|Approved|Approved|Approved|Rejected|ERRORM|Approved", values(xeRoot, "Status"))
+        End Using
+    End Sub
+
+    ''' <summary>The status file of one message holds its entry, whatever its kind.</summary>
+    <Fact>
+    Public Sub SentReportWritesTheMessage()
+        TestDatabase.Create("SQLEXPRESS")
+        Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
+            Dim lstEntries As New List(Of String)
+            For Each objMessage As TradeNetMessage In storeKinds(0)
+                CreateXML.GeneralReportXml.WriteInTrayXML_Sent(objMessage, CR, USR, "", CalnoRixConstant.MinDate, CalnoRixConstant.MinDate)
+                lstEntries.Add(entries(XElement.Load(CalnoRixRegReader.getDatabaseDirectory() & "FENTERIAPermitStatusData.xml"), "PermitNumber"))
+            Next
+            ' The approval of a certificate writes no permit number here.
+            Assert.Equal(expected(0).Replace("COODCI|CCOODCI", "COODCI|"), String.Join("/", lstEntries))
+        End Using
+    End Sub
+
+    ''' <summary>The shipped status file, put in the database directory, gains one entry per message.</summary>
+    <Fact>
+    Public Sub AppendReportAddsEachMessage()
+        Dim strFolder As String = TestDatabase.Create("SQLEXPRESS")
+        IO.File.Copy(IO.Path.Combine(Application.StartupPath, "Database", "MHXPermitStatusData.xml"), strFolder & "MHXPermitStatusData.xml")
+        Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
+            For Each objMessage As TradeNetMessage In storeKinds(0)
+                CreateXML.GeneralReportXml.WriteInTrayXMLAppend(objMessage, CR, USR, "", CalnoRixConstant.MinDate, CalnoRixConstant.MinDate)
+            Next
+            Assert.Equal(expected(0), entries(XElement.Load(strFolder & "MHXPermitStatusData.xml"), "PermitNumber"))
+        End Using
+    End Sub
+
+    ''' <summary>The search report writes each permit of the list with its totals.</summary>
+    <Fact>
+    Public Sub SearchReportWritesEachPermit()
+        TestDatabase.Create("SQLEXPRESS")
+        Using objServer As SqlServerStandIn = SqlServerStandIn.Start()
+            storePermit("J1", "IPTUPT")
+            storePermit("J2", "IPTUPT")
+            Dim objBar As ToolStripProgressBar = ProgressBar()
+            CreateXML.GeneralReportXml.writeInTraySearchXML(loaded(GetType(InPaymentUpdatePermits), "IPTUPT", "J1", "J2"), CR, USR, "IPTUPT", "BKT", CalnoRixConstant.MinDate, CalnoRixConstant.MinDate, objBar)
+            Assert.Equal(2, objBar.Value)
+            Dim xeRoot As XElement = XElement.Load(CalnoRixRegReader.getDatabaseDirectory() & "SubmittedDeclarationReport.xml")
+            Assert.Equal("J1|J2", values(xeRoot, "JobNumber"))
+            Assert.Equal("PJ1|PJ2", values(xeRoot, "PermitNumber"))
+            Assert.Equal("IMP & J1|IMP & J2", values(xeRoot, "ImporterPartyName"))
+            Assert.Equal("7.00|7.00", values(xeRoot, "TotalGST"))
         End Using
     End Sub
 End Class

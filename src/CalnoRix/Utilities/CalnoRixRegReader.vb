@@ -78,7 +78,7 @@ Namespace Global.CalnoRix.Utilities
             If strDatabaseName = "" Then strDatabaseName = getValue("DatabaseName", "CreateXML")
             If strDatabaseType = "SQLEXPRESS" Then
                 Return "Data Source=127.0.0.1," & getValue("SqlServerPort", "14330") & ";Initial Catalog=" & strDatabaseName &
-                    ";User ID=" & getValue("SqlServerUser", "CreateXML") & ";Password=" & getValue("SqlServerPassword", "") & ";Pooling=False"
+                    ";User ID=" & getValue("SqlServerUser", "CreateXML") & ";Password=" & getValue("SqlServerPassword", "")
             End If
             Dim strFile As String = getDatabaseDirectory() & strDatabaseName & ".db"
             If isUsingDBExtPath Then strFile = getValue("DatabaseExtPath", strFile)
