@@ -77,19 +77,9 @@ Public Class InTrayReportTests
         Return objList
     End Function
 
-    ''' <summary>
-    ''' A progress bar stepping by one. Mono's Windows Forms open an X display to make any control,
-    ''' so the bar and its ProgressBar are made without their constructors: Maximum, Step, Value
-    ''' and PerformStep need no window (nor do they finalize: their Dispose needs what was not made).
-    ''' </summary>
-    Public Shared Function ProgressBar() As ToolStripProgressBar
-        Dim objBar As ToolStripProgressBar = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ToolStripProgressBar)), ToolStripProgressBar)
-        Dim objControl As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(Windows.Forms.ProgressBar))
-        GC.SuppressFinalize(objBar)
-        GC.SuppressFinalize(objControl)
-        GetType(ToolStripControlHost).GetField("control", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(objBar, objControl)
-        objBar.Step = 1
-        Return objBar
+    ''' <summary>A progress bar stepping by one.</summary>
+    Private Shared Function ProgressBar() As ToolStripProgressBar
+        Return New ToolStripProgressBar With {.Step = 1}
     End Function
 
     ''' <summary>Runs the in-tray report of the kind on the list; the bar must step once per record.</summary>

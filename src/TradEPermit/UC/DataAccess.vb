@@ -30,8 +30,7 @@ Namespace Global.TradEPermit.UC
         End Function
 
         ''' <summary>
-        ''' A command with its parameters, given as name and value pairs (the name without @); Date.MinValue
-        ''' (a date-time not set) goes as NULL, as SQL Server's dates start in 1753.
+        ''' A command with its parameters, given as name and value pairs (the name without @).
         ''' </summary>
         Private Shared Function newCommand(ByVal objConnection As DbConnection, ByVal strSQL As String, ByVal objPairs() As Object) As DbCommand
             Dim objCommand As DbCommand = objConnection.CreateCommand()
@@ -39,7 +38,7 @@ Namespace Global.TradEPermit.UC
             For intIndex As Integer = 0 To objPairs.Length - 2 Step 2
                 Dim objParameter As DbParameter = objCommand.CreateParameter()
                 objParameter.ParameterName = "@" & CStr(objPairs(intIndex))
-                If objPairs(intIndex + 1) Is Nothing OrElse (TypeOf objPairs(intIndex + 1) Is Date AndAlso CDate(objPairs(intIndex + 1)) = Date.MinValue) Then
+                If objPairs(intIndex + 1) Is Nothing Then
                     objParameter.Value = DBNull.Value
                 ElseIf TypeOf objParameter Is SqlParameter AndAlso TypeOf objPairs(intIndex + 1) Is Date AndAlso CDate(objPairs(intIndex + 1)) < SqlTypes.SqlDateTime.MinValue.Value Then
                     ' SQL Server keeps no date before 1753 (an unset Date.MinValue): NULL, which
