@@ -23,7 +23,7 @@ Public Class PermitXMLTests
         objPermit.PermitApprovalDateTime = New Date(2024, 3, 4, 5, 6, 7)
         objPermit.CAApprovalConditions.Add(New PermitApprovalCondition With {.SequenceNumber = 1, .AgencyCode = "CA", .ConditionCode = "C1", .ConditionCodeDescription1 = "a<b", .ConditionCodeDescription2 = "second"})
         objPermit.SCApprovalConditions.Add(New PermitApprovalCondition With {.SequenceNumber = 1, .AgencyCode = "XX", .ConditionCode = "S1", .ConditionCodeDescription1 = "sc"})
-        objPermit.REApprovalConditions.Add(New PermitApprovalCondition With {.SequenceNumber = 1, .ConditionCode = "R1", .ConditionCodeDescription1 = "re"})
+        objPermit.REApprovalConditions.Add(New PermitApprovalCondition With {.SequenceNumber = 1, .ConditionCode = "R1", .ConditionCodeDescription1 = "re " & String.Join(" ", Enumerable.Repeat("word", 20))})
         objPermit.Update()
         Dim objLoaded As New Permit("J1", "C1", "U1")
         Assert.True(objLoaded.LoadRecord())
@@ -88,7 +88,7 @@ Public Class PermitXMLTests
 
     ''' <summary>
     ''' The report layout writes dd/MM/yyyy dates, then the CA, RE and SC groups in that order,
-    ''' each block with its code and descriptions 1 to 7.
+    ''' each block with its code and its text wrapped into descriptions 1 to 7.
     ''' </summary>
     <Fact>
     Public Sub WritePermitReportWritesConditionGroups()
@@ -102,7 +102,9 @@ Public Class PermitXMLTests
         Assert.Equal(New String() {"Permit", "CAApprovalConditions", "REApprovalConditions", "SCApprovalConditions"}, lstNames.ToArray())
         Dim xmlRE As XElement = xmlReport.Element(cbc + "REApprovalConditions")
         Assert.Equal("R1", xmlRE.Element(cbc + "RECode").Value)
-        Assert.Equal("re", xmlRE.Element(cbc + "REConditionCodeDescription1").Value.Trim())
+        ' The condition text, indented seven spaces, wraps at 80 characters.
+        Assert.Equal("re " & String.Join(" ", Enumerable.Repeat("word", 14)), xmlRE.Element(cbc + "REConditionCodeDescription1").Value.Trim())
+        Assert.Equal(String.Join(" ", Enumerable.Repeat("word", 6)), xmlRE.Element(cbc + "REConditionCodeDescription2").Value.Trim())
         Assert.NotNull(xmlRE.Element(cbc + "REConditionCodeDescription7"))
         Assert.Equal("a<b", xmlReport.Element(cbc + "CAApprovalConditions").Element(cbc + "CAConditionCodeDescription1").Value.Trim())
     End Sub
