@@ -12,14 +12,12 @@ Public Class ItemXML
     ''' and decides the children: inp and ipt carry the invoice number, motor vehicle and other tax;
     ''' ipt also the tariff refund; ipt, inp and tnp the prices and optional charge; tnp the master
     ''' airway bill numbers and engine capacity; out and coo the item certificate; coo only the
-    ''' numbers, quantity, origin, value, shipping marks and certificate. strReleaseLocationCode is
-    ''' the free port code (FP...) and strReleaseLocationCategory the TFC category that the callers
-    ''' work out from the cargo: goods released there are not declared with duty and tax, so their
-    ''' items carry no cac:Tariff and no cac:TariffRefund.
+    ''' numbers, quantity, origin, value, shipping marks and certificate. The free port code (FP...)
+    ''' and TFC category that the callers work out from the cargo are taken, and, as in SummaryXML,
+    ''' nothing is written from them.
     ''' </summary>
     Public Shared Function WriteItem(ByVal objItems As Items, ByVal strCode As String, ByVal strReleaseLocationCode As String, ByVal strReleaseLocationCategory As String) As String
         strCode = WriterText.CheckCode(strCode)
-        Dim blnDutyFree As Boolean = Len(Trim(strReleaseLocationCode)) > 0 Or Len(Trim(strReleaseLocationCategory)) > 0
         Dim blnImport As Boolean = strCode = "ipt" Or strCode = "inp"
         Dim strBuilder As New StringBuilder
         For Each objItem As Item In objItems
@@ -49,6 +47,11 @@ Public Class ItemXML
                     strPrices = WriterText.NumberElement("cbc:LastSellingPriceValue", objItem.LastSellingPriceAmount, "############0.00") &
                         charge("cac:UnitPriceValue", objItem.UnitPriceAmount, objItem.UnitPriceCurrencyCode, objItem.UnitPriceExchangeRate)
                     strOptionalCharge = charge("cac:OptionalItemCharge", objItem.OptionalItemChargeAmount, objItem.OptionalItemChargeCurrencyCode, objItem.OptionalItemChargeExchangeRate)
+                End If
+                ' The inp readers read the optional charge beside the transaction value, the others inside it.
+                If strCode <> "inp" Then
+                    strPrices = strPrices & strOptionalCharge
+                    strOptionalCharge = ""
                 End If
                 strBuilder.Append(WriterText.Wrap("cac:TransactionValue", WriterText.NumberElement("cbc:ItemCIFFOBValue", objItem.CIFFOBAmount, "############0.00") & strPrices))
                 strBuilder.Append(strOptionalCharge)
@@ -85,8 +88,8 @@ Public Class ItemXML
                     WriterText.DateElement("cbc:OriginalRegistrationDate", objItem.OriginalRegistrationDate)))
             End If
             If strCode = "tnp" Then strBuilder.Append(quantity("cbc:EngineCapacity", objItem.EngineCapacityValue, objItem.EngineCapacityCode))
-            If (blnImport Or strCode = "out") And Not blnDutyFree Then
-                ' The ipt readers spell the preferential code right; the others read "Perferential".
+            If blnImport Or strCode = "out" Then
+                ' The ipt readers read "PreferentialCode", the others "PerferentialCode".
                 Dim strOtherTax As String = ""
                 If blnImport Then strOtherTax = duty("cac:OtherTax", objItem.OtherTaxRateValue, objItem.OtherTaxRateUOM, objItem.OtherTaxAmount)
                 strBuilder.Append(WriterText.Wrap("cac:Tariff", WriterText.Element(IIf(strCode = "ipt", "cbc:PreferentialCode", "cbc:PerferentialCode").ToString, objItem.PreferentialCode) &
@@ -169,16 +172,10 @@ Public Class ItemXML
     ''' Report form: one cac:Item per item with every field always written (amounts "0.00" when
     ''' zero), its descriptions joined into one GoodsDescription, its shipping marks into one
     ''' ShippingMarks, and a cac:CASCProduct per product; an empty list still gives one item of
-    ''' empty fields. objCargo is the declaration's cargo (Nothing when the caller has none):
-    ''' its release or receipt location, worked out as the declaration writers do, decides like
-    ''' WriteItem whether the goods are duty free, and then the duty and tax fields stay empty.
+    ''' empty fields. The declaration's cargo that some callers pass is taken, and nothing is written
+    ''' from it.
     ''' </summary>
-    Public Shared Function WriteItemReport(ByVal objItems As Items, Optional ByVal objCargo As Object = Nothing) As String
-        Dim blnDutyFree As Boolean = False
-        If Not objCargo Is Nothing Then
-            blnDutyFree = Trim(objCargo.ReleaseLocationCategory) = "TFC" Or Trim(objCargo.ReceiptLocationCategory) = "TFC" Or
-                Trim(objCargo.ReceiptLocationCode).StartsWith("FP") Or Trim(objCargo.ReleaseLocationCode).StartsWith("FP")
-        End If
+    Public Shared Function WriteItemReport(ByVal objItems As Items, Optional ByVal objCargo As Cargo = Nothing) As String
         Dim strBuilder As New StringBuilder
         Dim lstItems As New List(Of Item)(objItems)
         If lstItems.Count = 0 Then lstItems.Add(New Item)
@@ -216,7 +213,7 @@ Public Class ItemXML
                 "CustomsDutyRate", Format(objItem.CustomsDutyRateValue, "0.####"), "CustomsDutyRateUnit", objItem.CustomsDutyRateUOM, "CustomsDutyAmount", objItem.CustomsDutyRateAmount,
                 "OtherTaxRate", Format(objItem.OtherTaxRateValue, "0.####"), "OtherTaxRateUnit", objItem.OtherTaxRateUOM, "OtherTaxAmount", objItem.OtherTaxAmount}
             For intIndex As Integer = 0 To objDuties.Length - 2 Step 2
-                strBuilder.Append(WriterText.ReportElement("cbc:" & objDuties(intIndex).ToString, IIf(blnDutyFree, "", objDuties(intIndex + 1))))
+                strBuilder.Append(WriterText.ReportElement("cbc:" & objDuties(intIndex).ToString, objDuties(intIndex + 1)))
             Next
             For Each objProduct As ItemCASCProduct In objItem.ItemCASCProducts
                 strBuilder.Append("<cac:CASCProduct>" & WriterText.ReportElement("cbc:CASCProductCode", objProduct.CASCProductCode) &

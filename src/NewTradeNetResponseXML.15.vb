@@ -1707,10 +1707,7 @@ Partial Public Class NewTradeNetResponseXML
 
                                                                                     Case Else
                                                                                         Select Case xmlNodeName
-                                                                                            ' The match is on this exact spelling. An element
-                                                                                            ' spelled any other way is ignored and
-                                                                                            ' PreferentialCode stays unset.
-                                                                                            Case "cbc:PerferentialCode"
+                                                                                            Case "cbc:PreferentialCode"
                                                                                                 objInPaymentPermit.InPayment.Items(numOfItem).PreferentialCode = xmlNodeInner3.InnerText.Trim()
                                                                                             Case "cac:GoodsAndServicesTax"
                                                                                                 For Each xmlNodeInner4 In xmlChildNodes3

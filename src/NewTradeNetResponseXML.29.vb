@@ -1093,28 +1093,21 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 End Select
                                                                             End If
                                                                         Next
+                                                                    Case "cac:OptionalItemCharge"
+                                                                        '43. Dumping Duty Per – Unit (currency) 44.Dumping Duty Per – Unit (Exch.Rates)
+                                                                        For Each xmlItem1a As XmlNode In xmlItem1
+                                                                            Select Case xmlItem1a.Name
+                                                                                Case "cbc:Amount"
+                                                                                    objInPaymentPermit.InPayment.Items(intPermitItem).OptionalItemChargeAmount = Convert.ToDouble(xmlItem1a.InnerText.Trim)
+                                                                                    If xmlItem1a.Attributes(0).Name = "currencyID" Then
+                                                                                        objInPaymentPermit.InPayment.Items(intPermitItem).OptionalItemChargeCurrencyCode = xmlItem1a.Attributes(0).Value
+                                                                                    End If
+                                                                                Case "cbc:ExchangeRate"
+                                                                                    objInPaymentPermit.InPayment.Items(intPermitItem).OptionalItemChargeExchangeRate = Convert.ToDouble(xmlItem1a.InnerText.Trim)
+                                                                            End Select
+                                                                        Next
                                                                 End Select
                                                             Next
-                                                        Case "cac:OptionalItemCharge"
-                                                            '43. Dumping Duty Per – Unit (currency) 44.Dumping Duty Per – Unit (Exch.Rates)
-
-                                                            For Each xmlItem1 As XmlNode In xmlBaseChildIdentifier
-                                                                xmlBaseChildMeasurement = xmlItem1.ChildNodes
-                                                                xmlBaseTag = xmlItem1.Name
-
-                                                                If Not xmlBaseTag = "#text" Then
-                                                                    Select Case xmlBaseTag
-                                                                        Case "cbc:Amount"
-                                                                            objInPaymentPermit.InPayment.Items(intPermitItem).OptionalItemChargeAmount = Convert.ToDouble(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "currencyID" Then
-                                                                                objInPaymentPermit.InPayment.Items(intPermitItem).OptionalItemChargeCurrencyCode = xmlItem1.Attributes(0).Value
-                                                                            End If
-                                                                        Case "cbc:ExchangeRate"
-                                                                            objInPaymentPermit.InPayment.Items(intPermitItem).OptionalItemChargeExchangeRate = Convert.ToDouble(xmlItem1.InnerText.Trim)
-                                                                    End Select
-                                                                End If
-                                                            Next
-
                                                         Case "cac:CASCProduct"
                                                             If intHCPC < 5 Then
                                                                 objItemCASCProduct = New ItemCASCProduct

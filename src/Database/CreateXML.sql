@@ -63,8 +63,6 @@ CREATE TABLE ttec_ted_header (
     Certificate_Additional_Information_3 TEXT,
     Certificate_Additional_Information_4 TEXT,
     Certificate_Additional_Information_5 TEXT,
-    Certificate_Number TEXT,
-    Permit_Approval_Date DATETIME,
     Submission_Datetime DATETIME,
     With_CO_Indicator INTEGER
 );

@@ -74,28 +74,17 @@ Public Class DeclarationTests
     End Sub
 
     ''' <summary>
-    ''' The party part is written only past 23 characters (an empty Party element is 23), and a
-    ''' TFC category or an FP code in the cargo's locations leaves the items' tariff out (004, 005,
-    ''' OutwardXML).
+    ''' The party part is written only past 23 characters (an empty Party element is 23).
     ''' </summary>
     <Fact>
-    Public Sub PartyAndReleaseLocationRules()
+    Public Sub PartyWrittenPast23Characters()
         TestDatabase.Create()
         Dim objEmpty As New InPayment("J0", "CR1", "U1", "IPTDEC")
         Assert.Empty(PartWriterTests.Texts(PartWriterTests.Parse(CreateXML.InPaymentXML.WriteInPayment(objEmpty)), "Party"))
-
-        For Each strLocation As String() In New String()() {New String() {"", "", "1"}, New String() {"TFC", "", "0"}, New String() {"", "FP01", "0"}}
-            store(New InPayment("J1", "CR1", "U1", "IPTDEC"), strLocation(0), strLocation(1))
-            Dim objInPayment As New InPayment("J1", "CR1", "U1", "IPTDEC")
-            objInPayment.LoadRecord("J1", "CR1", "U1", "IPTDEC")
-            Dim objInNonPayment As New InNonPayment("J1", "CR1", "U1", "IPTDEC")
-            objInNonPayment.LoadRecord("J1", "CR1", "U1", "IPTDEC")
-            Assert.Equal(CInt(strLocation(2)), PartWriterTests.Texts(PartWriterTests.Parse(CreateXML.InPaymentXML.WriteInPayment(objInPayment)), "Tariff").Length)
-            Assert.Equal(CInt(strLocation(2)), PartWriterTests.Texts(PartWriterTests.Parse(CreateXML.InNonPaymentXML.WriteInNonPayment(objInNonPayment)), "Tariff").Length)
-            Dim objOutward As New Outward("J1", "CR1", "U1", "IPTDEC")
-            objOutward.LoadRecord("J1", "CR1", "U1", "IPTDEC")
-            Assert.Equal(CInt(strLocation(2)), PartWriterTests.Texts(PartWriterTests.Parse(CreateXML.OutwardXML.WriteOutward(objOutward)), "Tariff").Length)
-        Next
+        store(New InPayment("J1", "CR1", "U1", "IPTDEC"), "", "")
+        Dim objInPayment As New InPayment("J1", "CR1", "U1", "IPTDEC")
+        objInPayment.LoadRecord("J1", "CR1", "U1", "IPTDEC")
+        Assert.Single(PartWriterTests.Texts(PartWriterTests.Parse(CreateXML.InPaymentXML.WriteInPayment(objInPayment)), "Party"))
     End Sub
 
     ''' <summary>

@@ -401,4 +401,23 @@ Public Class MessageWriterTests
         xmlStatus = parse(CreateXML.MessageStatusXML.WriteMessageStatus(objD.Header, New Party With {.TelephoneNumber = "123"}, New Transport, New Permit, New TradeNetMessage)).Element(cac + "MessageStatus")
         Assert.Empty(xmlStatus.Element(cac + "DeclarantParty").Elements())
     End Sub
+
+    ''' <summary>
+    ''' A permit saved for a job replaces the job's declaration header only: the header of a reply
+    ''' received for the job before stays.
+    ''' </summary>
+    <Fact>
+    Public Sub PermitKeepsTheReplyHeaders()
+        TestDatabase.Create()
+        Dim objError As New ErrorMessage("J1", "CR1", "U1", "ERRORM")
+        objError.Header.UCRID = "E1"
+        objError.Update()
+        Dim objPermit As New InPaymentPermit("J1", "CR1", "U1")
+        objPermit.InPayment.Header.UCRID = "P1"
+        objPermit.Update_MessageType()
+
+        Dim objLoaded As New ErrorMessage
+        objLoaded.LoadRecord("J1", "CR1", "U1", "ERRORM")
+        Assert.Equal("E1", objLoaded.Header.UCRID)
+    End Sub
 End Class

@@ -248,7 +248,9 @@ Public Class ReceiveTests
     Public Sub ArchiveIsReadBack()
         Dim strFolder As String = TestDatabase.Create()
         IO.File.WriteAllText(strFolder & "recv.xml", response("<ipt:InPaymentPermit><ipt:Declaration><ipt:Header><cbc:CommonAccessReference>IPTPMT</cbc:CommonAccessReference>" & mstrUCR &
-            "</ipt:Header><ipt:Party><cac:ImporterParty><cac:PartyName><cbc:Name>IMPORTER</cbc:Name></cac:PartyName></cac:ImporterParty></ipt:Party></ipt:Declaration>" &
+            "</ipt:Header><ipt:Party><cac:ImporterParty><cac:PartyName><cbc:Name>IMPORTER</cbc:Name></cac:PartyName></cac:ImporterParty></ipt:Party>" &
+            "<ipt:Item><cbc:ItemHarmonizedSystemCode>84713000</cbc:ItemHarmonizedSystemCode><cac:TransactionValue><cac:OptionalItemCharge><cbc:Amount currencyID=""SGD"">2.5</cbc:Amount></cac:OptionalItemCharge></cac:TransactionValue>" &
+            "<cac:Tariff><cbc:PreferentialCode>PC1</cbc:PreferentialCode></cac:Tariff></ipt:Item></ipt:Declaration>" &
             "<cac:Permit><cbc:PermitNumber>PN1</cbc:PermitNumber></cac:Permit></ipt:InPaymentPermit>") &
             response("<app:ApprovalMessage>" & mstrUCR.Replace(">1<", ">2<") & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>APR</cbc:StatusType><cbc:PermitNumber>P2</cbc:PermitNumber>" &
             "<cac:ApprovalCondition><cbc:ConditionCode>C1</cbc:ConditionCode><cbc:FreeText>a</cbc:FreeText></cac:ApprovalCondition></app:ApprovalMessage>") &
@@ -260,6 +262,11 @@ Public Class ReceiveTests
             "<cac:RejectionDetail><cbc:ErrorID>R9</cbc:ErrorID><cbc:ErrorDescription>d1</cbc:ErrorDescription></cac:RejectionDetail></rej:RejectionMessage>"))
         Dim objReceived As TradeNetMessages = CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
         Assert.Equal(5, objReceived.Count)
+        ' An afternoon time, which a 12-hour clock would not keep.
+        For Each objMessage As TradeNetMessage In objReceived
+            objMessage.DateReceived = New Date(2024, 3, 5, 17, 4, 0)
+            objMessage.Update()
+        Next
         CreateXML.NewTradeNetArchieveXML.WriteNewTradeNetArchieve("1.0", "S1", "R1", 1, objReceived, strFolder & "archive", "C1", New Windows.Forms.ToolStripProgressBar)
 
         TestDatabase.Create()
@@ -274,13 +281,15 @@ Public Class ReceiveTests
         Dim objPermit As New InPaymentPermit("202403050001", "CR1", "U1", "IPTPMT")
         objPermit.LoadRecord("202403050001", "CR1", "U1", "IPTPMT")
         Assert.Equal("PN1 IMPORTER R", objPermit.HeaderPermitNumber & " " & objPermit.HeaderImporterName & " " & objPermit.TradeNetMessageStatus)
+        Assert.Equal("PC1 2.5", objPermit.InPayment.Items(0).PreferentialCode & " " & objPermit.InPayment.Items(0).OptionalItemChargeAmount)
         Dim objApproval As New ApprovalMessage("202403050002", "CR1", "U1", "STATUS")
         objApproval.LoadRecord("202403050002", "CR1", "U1", "STATUS", "A")
         Assert.Equal("P2 a", objApproval.StatusHeader.PermitNumber & " " & objApproval.StatusMessages(0).MessageDescription1)
         Dim objError As New ErrorMessage("202403050003", "CR1", "U1", "ERRORM")
         objError.LoadRecord("202403050003", "CR1", "U1", "ERRORM")
         Assert.Equal("E1 bad T1", objError.StatusMessage(0).ErrorID & " " & objError.StatusMessage(0).MessageDescription1 & " " & objError.StatusMessage(0).StatusMessageDetails(0).ErrorTrace)
-        Assert.Equal(Format(objReceived(2).DateReceived, "yyyyMMddHHmmss"), Format(stored("ERRORM", "202403050003").DateReceived, "yyyyMMddHHmmss"))
+        Assert.Equal(New Date(2024, 3, 5, 17, 4, 0), stored("ERRORM", "202403050003").DateReceived)
+        Assert.Equal(New Date(2024, 3, 5, 17, 4, 0), stored("IPTPMT").DateReceived)
         Dim objFee As New FeeMessage
         objFee.LoadRecord("202403050004", "CR1", "U1")
         Assert.Equal("P4 0.5 SGD", objFee.Permit.PermitNumber & " " & objFee.FeeMessageDetail.FeeAmount & " " & objFee.FeeMessageDetail.FeeCurrencyCode)

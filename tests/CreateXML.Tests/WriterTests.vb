@@ -108,10 +108,5 @@ Public Class WriterTests
         Assert.Equal("PE", text(objDocument, "out:Item/cac:ItemCertificate/cbc:OriginCriterion"))
         Assert.Equal("10.00", text(objDocument, "out:Item/cac:Tariff/cac:CustomsDuty/cbc:DutyAmount"))
         Assert.Equal("M1", text(objDocument, "cac:Item/cbc:ShippingMarks"))
-
-        ' A free port release location reaches the item: its goods carry no tariff.
-        objDocument = parse(ItemXML.WriteItem(objLoaded, "ipt", "FP01", ""))
-        Assert.Equal("84713000", text(objDocument, "ipt:Item/cbc:ItemHarmonizedSystemCode"))
-        Assert.Null(text(objDocument, "ipt:Item/cac:Tariff"))
     End Sub
 End Class

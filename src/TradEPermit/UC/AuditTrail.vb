@@ -20,10 +20,6 @@ Namespace Global.TradEPermit.UC
     Public Class AuditTrails
         Inherits List(Of AuditTrail)
 
-        ''' <summary>An empty list.</summary>
-        Public Sub New()
-        End Sub
-
         ''' <summary>The stored entries of the CR number and user, oldest first.</summary>
         Public Sub New(ByVal strCRNumber As String, ByVal strUserID As String)
             AddRange(DataAccess.LoadAll(Of AuditTrail)("ttec_audit_trail", "Execution_Date_Time", "CR_Number", strCRNumber, "User_ID", strUserID))

@@ -298,13 +298,6 @@ Namespace Global.TradEPermit.UC
             End Get
         End Property
 
-        ''' <summary>The status of the job's TradeNet message under the permit's message type.</summary>
-        Public ReadOnly Property TradeNetMessageStatus As String
-            Get
-                Return Declared.TradeNetMessage.MessageStatus
-            End Get
-        End Property
-
         ''' <summary>A date as dd/MM/yyyy; empty for MinDate.</summary>
         Private Shared Function DateText(ByVal dteValue As Date) As String
             If dteValue = CalnoRixConstant.MinDate Then Return ""

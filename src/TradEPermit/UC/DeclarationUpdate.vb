@@ -24,34 +24,6 @@ Namespace Global.TradEPermit.UC
             End Get
         End Property
 
-        ''' <summary>The update indicator code the declaration writer routes on.</summary>
-        Public ReadOnly Property UpdateIndicatorCode As String
-            Get
-                Return mobjUpdate.UpdateIndicatorCode
-            End Get
-        End Property
-
-        ''' <summary>The number of the permit updated.</summary>
-        Public ReadOnly Property UpdatePermitNumber As String
-            Get
-                Return mobjUpdate.UpdatePermitNumber
-            End Get
-        End Property
-
-        ''' <summary>The task ID of the update.</summary>
-        Public ReadOnly Property TaskID As String
-            Get
-                Return mobjUpdate.TaskID
-            End Get
-        End Property
-
-        ''' <summary>The status of the job's TradeNet message under the update's message type.</summary>
-        Public ReadOnly Property TradeNetMessageStatus As String
-            Get
-                Return mobjDeclaration.TradeNetMessage.MessageStatus
-            End Get
-        End Property
-
         ''' <summary>The number of the permit updated.</summary>
         Public Overrides ReadOnly Property HeaderPermitNumber As String
             Get

@@ -8,6 +8,13 @@ Namespace Global.TradEPermit.UC
         ''' <summary>The declaration the values are read from.</summary>
         Protected MustOverride ReadOnly Property Declared As Declaration
 
+        ''' <summary>The status of the declaration's TradeNet message.</summary>
+        Public ReadOnly Property TradeNetMessageStatus As String
+            Get
+                Return Declared.TradeNetMessage.MessageStatus
+            End Get
+        End Property
+
         ''' <summary>The job number of the header.</summary>
         Public ReadOnly Property HeaderJobNumber As String
             Get

@@ -49,10 +49,6 @@ Namespace Global.TradEPermit.UC
         Public Property CertificateAdditionalInformation4 As String = ""
         ''' <summary>Line 5 of the certificate additional information.</summary>
         Public Property CertificateAdditionalInformation5 As String = ""
-        ''' <summary>The certificate number of an approval.</summary>
-        Public Property CertificateNumber As String = ""
-        ''' <summary>The approval date of a permit.</summary>
-        Public Property PermitApprovalDate As Date = CalnoRixConstant.MinDate
         ''' <summary>The submission date and time.</summary>
         Public Property SubmissionDatetime As Date = CalnoRixConstant.MinDate
         ''' <summary>True when the declaration comes with a certificate of origin.</summary>
@@ -85,11 +81,14 @@ Namespace Global.TradEPermit.UC
         End Sub
 
         ''' <summary>
-        ''' Saves the header as the job's only header row: the job's rows of any message type are
-        ''' replaced by this one under its message type.
+        ''' Saves the header as the job's only declaration header row: the job's rows of any
+        ''' message type but the replies' (STATUS, ERRORM, FEEMSG) are replaced by this one under its
+        ''' message type.
         ''' </summary>
         Public Sub Update_MessageType()
-            DataAccess.Save(Me, TableName, "JobNumber", "CRNumber", "UserID")
+            DataAccess.Execute("DELETE FROM ttec_ted_header WHERE Job_Number = @Job_Number AND CR_Number = @CR_Number AND User_ID = @User_ID AND Message_Type NOT IN ('STATUS', 'ERRORM', 'FEEMSG')",
+                "Job_Number", JobNumber, "CR_Number", CRNumber, "User_ID", UserID)
+            DataAccess.Insert(Me, TableName)
         End Sub
     End Class
 End Namespace

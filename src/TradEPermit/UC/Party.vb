@@ -49,13 +49,6 @@ Namespace Global.TradEPermit.UC
             End Get
         End Property
 
-        ''' <summary>A party is keyed by the job and its type.</summary>
-        Protected Overrides ReadOnly Property KeyProperties As String()
-            Get
-                Return New String() {"JobNumber", "CRNumber", "UserID", "Type"}
-            End Get
-        End Property
-
         Private mstrKey As String = ""
 
         ''' <summary>A party with no values.</summary>
