@@ -186,10 +186,10 @@ Friend Class StandInSession
         Dim intType As Integer = bytData(intPos)
         Dim intLength As Integer
         Select Case intType
-            Case &HE7, &HEF, &HA7, &HAF, &HA5, &HAD
-                ' NVARCHAR, NCHAR, VARCHAR, CHAR (with a collation), VARBINARY, BINARY
+            Case &HE7, &HEF
+                ' NVARCHAR, NCHAR (with a collation)
                 Dim intMax As Integer = BitConverter.ToUInt16(bytData, intPos + 1)
-                intPos += If(intType = &HA5 OrElse intType = &HAD, 3, 8)
+                intPos += 8
                 Dim objValue As New MemoryStream
                 If intMax = &HFFFF Then
                     If BitConverter.ToInt64(bytData, intPos) = -1 Then intPos += 8 : Return DBNull.Value
@@ -208,11 +208,9 @@ Friend Class StandInSession
                     objValue.Write(bytData, intPos, intLength)
                     intPos += intLength
                 End If
-                If intType = &HE7 OrElse intType = &HEF Then Return Encoding.Unicode.GetString(objValue.ToArray())
-                If intType = &HA7 OrElse intType = &HAF Then Return Encoding.GetEncoding(1252).GetString(objValue.ToArray())
-                Return objValue.ToArray()
-            Case &H26, &H68, &H6D, &H6E, &H6F, &H24, &H6A, &H6C
-                ' INTN, BITN, FLTN, MONEYN, DATETIMN, GUID, DECIMALN, NUMERICN: a byte of length
+                Return Encoding.Unicode.GetString(objValue.ToArray())
+            Case &H26, &H68, &H6D, &H6F, &H6A, &H6C
+                ' INTN, BITN, FLTN, DATETIMN, DECIMALN, NUMERICN: a byte of length
                 Dim intScale As Integer = 0
                 If intType = &H6A OrElse intType = &H6C Then
                     intScale = bytData(intPos + 3)
@@ -230,16 +228,8 @@ Friend Class StandInSession
                     Case &H6D
                         If intLength = 4 Then Return BitConverter.ToSingle(bytData, intStart)
                         Return BitConverter.ToDouble(bytData, intStart)
-                    Case &H6E
-                        If intLength = 4 Then Return BitConverter.ToInt32(bytData, intStart) / 10000D
-                        Return ((CLng(BitConverter.ToInt32(bytData, intStart)) << 32) Or BitConverter.ToUInt32(bytData, intStart + 4)) / 10000D
                     Case &H6F
-                        If intLength = 4 Then Return New Date(1900, 1, 1).AddDays(BitConverter.ToUInt16(bytData, intStart)).AddMinutes(BitConverter.ToUInt16(bytData, intStart + 2))
                         Return New Date(1900, 1, 1).AddDays(BitConverter.ToInt32(bytData, intStart)).AddMilliseconds(Math.Floor(BitConverter.ToUInt32(bytData, intStart + 4) / 0.3 + 0.5))
-                    Case &H24
-                        Dim bytGuid(15) As Byte
-                        Array.Copy(bytData, intStart, bytGuid, 0, 16)
-                        Return New Guid(bytGuid)
                 End Select
                 Select Case intLength
                     Case 1 : Return bytData(intStart)
