@@ -4,14 +4,15 @@ Namespace Global.TradEPermit.UC
     ''' number, CR number and user ID.
     ''' </summary>
     Public Class FeeMessageDetail
-        Private Const TableName As String = "ttec_ted_fee_message_detail"
+        Inherits DeclarationPart
 
-        ''' <summary>The job number of the declaration.</summary>
-        Public Property JobNumber As String = ""
-        ''' <summary>The company's CR number.</summary>
-        Public Property CRNumber As String = ""
-        ''' <summary>The user who owns the job.</summary>
-        Public Property UserID As String = ""
+        ''' <summary>The table of the part.</summary>
+        Protected Overrides ReadOnly Property TableName As String
+            Get
+                Return "ttec_ted_fee_message_detail"
+            End Get
+        End Property
+
         ''' <summary>The fee amount.</summary>
         Public Property FeeAmount As Decimal
         ''' <summary>The currency of the fee amount.</summary>
@@ -22,20 +23,5 @@ Namespace Global.TradEPermit.UC
         Public Property FeeRemarks1 As String = ""
         ''' <summary>The second remark.</summary>
         Public Property FeeRemarks2 As String = ""
-
-        ''' <summary>
-        ''' Loads the fee of the job number, CR number and user ID held now; returns False when
-        ''' there is none.
-        ''' </summary>
-        Public Function LoadRecord() As Boolean
-            Return DataAccess.Load(Me, TableName, "JobNumber", "CRNumber", "UserID")
-        End Function
-
-        ''' <summary>
-        ''' Stores the fee under its job number, CR number and user ID, replacing what was stored.
-        ''' </summary>
-        Public Sub Update()
-            DataAccess.Save(Me, TableName, "JobNumber", "CRNumber", "UserID")
-        End Sub
     End Class
 End Namespace

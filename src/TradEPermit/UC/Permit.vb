@@ -6,14 +6,15 @@ Namespace Global.TradEPermit.UC
     ''' ttec_ted_permit keyed by job number, CR number and user ID.
     ''' </summary>
     Public Class Permit
-        Private Const TableName As String = "ttec_ted_permit"
+        Inherits DeclarationPart
 
-        ''' <summary>The job number of the declaration.</summary>
-        Public Property JobNumber As String = ""
-        ''' <summary>The company's CR number.</summary>
-        Public Property CRNumber As String = ""
-        ''' <summary>The user who owns the job.</summary>
-        Public Property UserID As String = ""
+        ''' <summary>The table of the part.</summary>
+        Protected Overrides ReadOnly Property TableName As String
+            Get
+                Return "ttec_ted_permit"
+            End Get
+        End Property
+
         ''' <summary>The permit number.</summary>
         Public Property PermitNumber As String = ""
         ''' <summary>The certificate number.</summary>
@@ -52,19 +53,19 @@ Namespace Global.TradEPermit.UC
         ''' Loads the permit of the job number, CR number and user ID held now and its conditions;
         ''' returns False when the permit has no row.
         ''' </summary>
-        Public Function LoadRecord() As Boolean
+        Public Overrides Function LoadRecord() As Boolean
             CAApprovalConditions.LoadRecord(JobNumber, CRNumber, UserID, "CAA")
             SCApprovalConditions.LoadRecord(JobNumber, CRNumber, UserID, "SCA")
             REApprovalConditions.LoadRecord(JobNumber, CRNumber, UserID, "REA")
-            Return DataAccess.Load(Me, TableName, "JobNumber", "CRNumber", "UserID")
+            Return MyBase.LoadRecord()
         End Function
 
         ''' <summary>
         ''' Stores the permit and its conditions under its job number, CR number and user ID,
         ''' replacing what was stored for them.
         ''' </summary>
-        Public Sub Update()
-            DataAccess.Save(Me, TableName, "JobNumber", "CRNumber", "UserID")
+        Public Overrides Sub Update()
+            MyBase.Update()
             CAApprovalConditions.Update(JobNumber, CRNumber, UserID, "CAA")
             SCApprovalConditions.Update(JobNumber, CRNumber, UserID, "SCA")
             REApprovalConditions.Update(JobNumber, CRNumber, UserID, "REA")

@@ -6,14 +6,22 @@ Namespace Global.TradEPermit.UC
     ''' job number, CR number, user ID and message type.
     ''' </summary>
     Public Class TradeNetMessage
-        Private Const TableName As String = "ttec_ted_tradenet_message"
+        Inherits DeclarationPart
 
-        ''' <summary>The job number of the declaration.</summary>
-        Public Property JobNumber As String = ""
-        ''' <summary>The company's CR number.</summary>
-        Public Property CRNumber As String = ""
-        ''' <summary>The user who owns the job.</summary>
-        Public Property UserID As String = ""
+        ''' <summary>The table of the part.</summary>
+        Protected Overrides ReadOnly Property TableName As String
+            Get
+                Return "ttec_ted_tradenet_message"
+            End Get
+        End Property
+
+        ''' <summary>A message is keyed by the job and its message type.</summary>
+        Protected Overrides ReadOnly Property KeyProperties As String()
+            Get
+                Return New String() {"JobNumber", "CRNumber", "UserID", "MessageType"}
+            End Get
+        End Property
+
         ''' <summary>The message type, e.g. OUTDEC, OUTPMT, STATUS, ERRORM, FEEMSG.</summary>
         Public Property MessageType As String = ""
         ''' <summary>The message status; "R" once the reply is received.</summary>
@@ -51,22 +59,6 @@ Namespace Global.TradEPermit.UC
             UserID = strUserID
             MessageType = strMessageType
             If blnLoad Then LoadRecord()
-        End Sub
-
-        ''' <summary>
-        ''' Loads the row of the job number, CR number, user ID and message type held now; returns
-        ''' False, the message unchanged, when there is none.
-        ''' </summary>
-        Public Function LoadRecord() As Boolean
-            Return DataAccess.Load(Me, TableName, "JobNumber", "CRNumber", "UserID", "MessageType")
-        End Function
-
-        ''' <summary>
-        ''' Stores the message: the row with its job number, CR number, user ID and message type is
-        ''' replaced, or added when there is none.
-        ''' </summary>
-        Public Sub Update()
-            DataAccess.Save(Me, TableName, "JobNumber", "CRNumber", "UserID", "MessageType")
         End Sub
 
         ''' <summary>
