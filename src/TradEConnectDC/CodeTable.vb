@@ -16,11 +16,7 @@ Namespace Global.TradEConnectDC
         ''' </summary>
         Friend Shared Function Load(Of T As Structure)(ByVal strTable As String, ByVal ParamArray objPairs() As Object) As T
             Dim objRecord As ValueType = New T
-            Dim strWhere As String = ""
-            For intIndex As Integer = 0 To objPairs.Length - 2 Step 2
-                strWhere = strWhere & IIf(strWhere = "", " WHERE ", " AND ").ToString() & CStr(objPairs(intIndex)) & " = @" & CStr(objPairs(intIndex))
-            Next
-            Dim dtRecord As DataTable = DataAccess.Query("SELECT * FROM " & strTable & strWhere, objPairs)
+            Dim dtRecord As DataTable = DataAccess.Query("SELECT * FROM " & strTable & DataAccess.WhereClause(objPairs), objPairs)
             If dtRecord.Rows.Count > 0 Then
                 For Each objProperty As PropertyInfo In GetType(T).GetProperties()
                     Dim objValue As Object = dtRecord.Rows(0)(DataAccess.ColumnName(objProperty.Name))

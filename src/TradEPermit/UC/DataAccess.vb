@@ -101,18 +101,26 @@ Namespace Global.TradEPermit.UC
         End Function
 
         ''' <summary>
-        ''' The WHERE clause and its pairs for the given key properties of a record.
+        ''' The column and value pairs of the given key properties of a record.
         ''' </summary>
-        Private Shared Function keyPairs(ByVal objRecord As Object, ByVal strKeyProperties() As String, ByRef strWhere As String) As Object()
+        Private Shared Function keyPairs(ByVal objRecord As Object, ByVal strKeyProperties() As String) As Object()
             Dim lstPairs As New List(Of Object)
-            strWhere = ""
             For Each strKey As String In strKeyProperties
-                Dim strColumn As String = ColumnName(strKey)
-                strWhere = strWhere & IIf(strWhere = "", " WHERE ", " AND ").ToString() & strColumn & " = @" & strColumn
-                lstPairs.Add(strColumn)
+                lstPairs.Add(ColumnName(strKey))
                 lstPairs.Add(objRecord.GetType().GetProperty(strKey).GetValue(objRecord, Nothing))
             Next
             Return lstPairs.ToArray()
+        End Function
+
+        ''' <summary>
+        ''' The WHERE clause of column and value pairs, each column matched to its parameter.
+        ''' </summary>
+        Friend Shared Function WhereClause(ByVal objPairs() As Object) As String
+            Dim strWhere As String = ""
+            For intIndex As Integer = 0 To objPairs.Length - 2 Step 2
+                strWhere = strWhere & IIf(strWhere = "", " WHERE ", " AND ").ToString() & CStr(objPairs(intIndex)) & " = @" & CStr(objPairs(intIndex))
+            Next
+            Return strWhere
         End Function
 
         ''' <summary>
@@ -138,9 +146,8 @@ Namespace Global.TradEPermit.UC
         ''' record unchanged, when the table has no such row.
         ''' </summary>
         Public Shared Function Load(ByVal objRecord As Object, ByVal strTable As String, ByVal ParamArray strKeyProperties() As String) As Boolean
-            Dim strWhere As String = ""
-            Dim objPairs() As Object = keyPairs(objRecord, strKeyProperties, strWhere)
-            Dim dtRecord As DataTable = Query("SELECT * FROM " & strTable & strWhere, objPairs)
+            Dim objPairs() As Object = keyPairs(objRecord, strKeyProperties)
+            Dim dtRecord As DataTable = Query("SELECT * FROM " & strTable & WhereClause(objPairs), objPairs)
             If dtRecord.Rows.Count = 0 Then Return False
             Fill(objRecord, dtRecord.Rows(0))
             Return True
@@ -151,10 +158,7 @@ Namespace Global.TradEPermit.UC
         ''' as new records.
         ''' </summary>
         Public Shared Function LoadAll(Of T As New)(ByVal strTable As String, ByVal strOrderBy As String, ByVal ParamArray objPairs() As Object) As List(Of T)
-            Dim strWhere As String = ""
-            For intIndex As Integer = 0 To objPairs.Length - 2 Step 2
-                strWhere = strWhere & IIf(strWhere = "", " WHERE ", " AND ").ToString() & CStr(objPairs(intIndex)) & " = @" & CStr(objPairs(intIndex))
-            Next
+            Dim strWhere As String = WhereClause(objPairs)
             If strOrderBy <> "" Then strWhere = strWhere & " ORDER BY " & strOrderBy
             Dim lstRecords As New List(Of T)
             For Each rowRecord As DataRow In Query("SELECT * FROM " & strTable & strWhere, objPairs).Rows
@@ -186,20 +190,14 @@ Namespace Global.TradEPermit.UC
         ''' Deletes the rows with the given column values (name and value pairs).
         ''' </summary>
         Public Shared Function Delete(ByVal strTable As String, ByVal ParamArray objPairs() As Object) As Integer
-            Dim strWhere As String = ""
-            For intIndex As Integer = 0 To objPairs.Length - 2 Step 2
-                strWhere = strWhere & IIf(strWhere = "", " WHERE ", " AND ").ToString() & CStr(objPairs(intIndex)) & " = @" & CStr(objPairs(intIndex))
-            Next
-            Return Execute("DELETE FROM " & strTable & strWhere, objPairs)
+            Return Execute("DELETE FROM " & strTable & WhereClause(objPairs), objPairs)
         End Function
 
         ''' <summary>
         ''' Saves a record: the row with the record's key values is replaced by its values now.
         ''' </summary>
         Public Shared Sub Save(ByVal objRecord As Object, ByVal strTable As String, ByVal ParamArray strKeyProperties() As String)
-            Dim strWhere As String = ""
-            Dim objPairs() As Object = keyPairs(objRecord, strKeyProperties, strWhere)
-            Execute("DELETE FROM " & strTable & strWhere, objPairs)
+            Delete(strTable, keyPairs(objRecord, strKeyProperties))
             Insert(objRecord, strTable)
         End Sub
     End Class
