@@ -120,7 +120,7 @@ Public Class FeeMessageXML
                     strPermitNumber = "20" & strPermitNumber
             End Select
 
-            XML.Append("<cbc:IssueDateTime>" & strPermitNumber & Format(objFeeMessage.Permit.CAApprovalDateTime.Month, "00") & Format(objFeeMessage.Permit.CAApprovalDateTime.Day, "00") & Format(objFeeMessage.Permit.CAApprovalDateTime.Minute, "00") & Format(objFeeMessage.Permit.CAApprovalDateTime.Second, "00") & "</cbc:IssueDateTime>")
+            XML.Append("<cbc:IssueDateTime>" & strPermitNumber & Format(objFeeMessage.Permit.CAApprovalDateTime.Month, "00") & Format(objFeeMessage.Permit.CAApprovalDateTime.Day, "00") & Format(objFeeMessage.Permit.CAApprovalDateTime.Hour, "00") & Format(objFeeMessage.Permit.CAApprovalDateTime.Minute, "00") & "</cbc:IssueDateTime>")
             strPermitNumber = Nothing
         End If
         ' No length check is made, so PermitNumber must not be Nothing, or the Replace call
@@ -194,7 +194,7 @@ Public Class FeeMessageXML
         XML.Append("<PermitNumber>" & EscapeXmlText(objFeeMessage.HeaderPermitNumber) & "</PermitNumber>")
         XML.Append("<IssuingAuthorityID>" & EscapeXmlText(objFeeMessage.HeaderIssuingAuthorityID) & "</IssuingAuthorityID>")
         XML.Append("<FeeCurrency>" & EscapeXmlText(objFeeMessage.HeaderFeeCurrency) & "</FeeCurrency>")
-        XML.Append("<FeeAmount>" & String.Format(objFeeMessage.HeaderFeeAmount, "###########.00") & "</FeeAmount>")
+        XML.Append("<FeeAmount>" & Format(objFeeMessage.HeaderFeeAmount, "###########.00") & "</FeeAmount>")
         XML.Append("<FeeDate>" & EscapeXmlText(objFeeMessage.HeaderFeeDate) & "</FeeDate>")
 
         ' Len returns 0 for Nothing, so missing remarks produce an empty element instead of being

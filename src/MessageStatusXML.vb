@@ -144,9 +144,9 @@ Public Class MessageStatusXML
                 End If
                 objStringBuilder.Append("</cac:TradenetMessage>")
             End If
+            objStringBuilder.Append("</cac:MessageStatus>")
         End If
 
-        objStringBuilder.Append("</cac:MessageStatus>")
         Return objStringBuilder.ToString()
     End Function
 

@@ -426,12 +426,12 @@ Public Class MessageXML
         sXML.Append("<cbc:PermitNumber>" & sXMLPart & "</cbc:PermitNumber>")
         'LICENCE
         sXML.Append("<cac:Licence>")
-        ' All licences share a single Licence wrapper, one ReferenceID per licence in list order.
-        ' For example, three licences give three ReferenceID children. SequenceNumber is not
-        ' escaped.
+        ' All licences share a single Licence wrapper, one ReferenceID (the licence number) per
+        ' licence in list order. For example, three licences give three ReferenceID children.
         For Each objFeeMessageLicence As Licence In objFeeMessage.Licence
-            'SequenceNumber
-            sXML.Append("<cbc:ReferenceID>" & objFeeMessageLicence.SequenceNumber & "</cbc:ReferenceID>")
+            'IDNumber
+            sXMLPart = objFeeMessageLicence.IDNumber.Replace("&", "&amp;").Replace("""", "&quot;").Replace("'", "&apos;").Replace("<", "&lt;").Replace(">", "&gt;")
+            sXML.Append("<cbc:ReferenceID>" & sXMLPart & "</cbc:ReferenceID>")
         Next
         If objFeeMessage.Licence.Count < 1 Then
             ' The wrapper is always written, so an empty list still needs one empty ReferenceID

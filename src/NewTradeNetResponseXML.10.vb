@@ -115,14 +115,12 @@ Partial Public Class NewTradeNetResponseXML
                                             Case "cbc:ReasonCode"
                                                 objOutwardUpdatePermit.UpdateOutward.Refund.ReasonCode = xmlNode2.InnerText.Trim
                                             Case "cbc:Reason"
-                                                ' A reason text is kept only while ReasonCode is
-                                                ' still empty. This depends on element order: a
-                                                ' cbc:Reason that appears before cbc:ReasonCode is
-                                                ' stored, while one that appears after a non-empty
-                                                ' code is ignored. Up to four reasons fill Reason1
-                                                ' to Reason4 in order, and any further ones are
+                                                ' A Reason is stored only after a ReasonCode has
+                                                ' been read in the same Refund, so ReasonCode must
+                                                ' come first. Up to four reasons fill Reason1 to
+                                                ' Reason4 in order, and any further ones are
                                                 ' dropped.
-                                                If objOutwardUpdatePermit.UpdateOutward.Refund.ReasonCode = "" Then
+                                                If Not objOutwardUpdatePermit.UpdateOutward.Refund.ReasonCode = "" Then
                                                     If Len(objOutwardUpdatePermit.UpdateOutward.Refund.Reason1) = 0 Then
                                                         objOutwardUpdatePermit.UpdateOutward.Refund.Reason1 = xmlNode2.InnerText.Trim
                                                     ElseIf Len(objOutwardUpdatePermit.UpdateOutward.Refund.Reason2) = 0 Then
@@ -1588,8 +1586,8 @@ Partial Public Class NewTradeNetResponseXML
                                                                     objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCertificate.ItemDescriptions(ns_CertifDesc).ItemNumber = ns_ItemSequence + 1
                                                                     objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCertificate.ItemDescriptions(ns_CertifDesc).DescriptionType = "CDS"
                                                                     For Each xmlNodeI_4 In xmlNodeI_Child_IC
-                                                                        If xmlNodeI_4.Name.Equals("cac:Line") Then
-                                                                            ' Up to five cac:Line elements fill Description1 to
+                                                                        If xmlNodeI_4.Name.Equals("cbc:Line") Then
+                                                                            ' Up to five cbc:Line elements fill Description1 to
                                                                             ' Description5 in order, and a sixth is dropped. A
                                                                             ' line with blank text does not use up a slot.
                                                                             If Len(objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCertificate.ItemDescriptions(ns_CertifDesc).Description1) = 0 Then

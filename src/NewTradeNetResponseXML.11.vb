@@ -135,7 +135,7 @@ Partial Public Class NewTradeNetResponseXML
 
         objReportWriter = New Reports
         ' With job number "J1" the entry reads "Receive Document References : J1/STATUSA".
-        Call objReportWriter.Write_Audit_Trail(strJobNumber, strUserID, "Communication - In-Tray", "Receive Document References : " & strJobNumber & "/" & "STATUSA")
+        Call objReportWriter.Write_Audit_Trail(strCRNumber, strUserID, "Communication - In-Tray", "Receive Document References : " & strJobNumber & "/" & "STATUSA")
         objReportWriter = Nothing
 
         saveApprovalMessage = objTradeNetMessage
@@ -266,7 +266,7 @@ Partial Public Class NewTradeNetResponseXML
 
         objReportWriter = New Reports
         ' With job number "J1" the entry reads "Receive Document References : J1/STATUSR".
-        Call objReportWriter.Write_Audit_Trail(strJobNumber, strUserID, "Communication - In-Tray", "Receive Document References : " & strJobNumber & "/" & "STATUSR")
+        Call objReportWriter.Write_Audit_Trail(strCRNumber, strUserID, "Communication - In-Tray", "Receive Document References : " & strJobNumber & "/" & "STATUSR")
         objReportWriter = Nothing
 
         saveRejectionMessage = objTradeNetMessage
@@ -396,7 +396,7 @@ Partial Public Class NewTradeNetResponseXML
 
         objReportWriter = New Reports
         ' With job number "J1" the entry reads "Receive Document References : J1/ERRORM".
-        Call objReportWriter.Write_Audit_Trail(strJobNumber, strUserID, "Communication - In-Tray", "Receive Document References : " & strJobNumber & "/" & "ERRORM")
+        Call objReportWriter.Write_Audit_Trail(strCRNumber, strUserID, "Communication - In-Tray", "Receive Document References : " & strJobNumber & "/" & "ERRORM")
         objReportWriter = Nothing
 
         saveErrorMessage = objTradeNetMessage

@@ -188,7 +188,7 @@ Partial Public Class NewTradeNetResponseXML
 
         objReports = New Reports
         ' For job J1 the audit text reads "Receive Document References : J1/FEEMSG".
-        objReports.Write_Audit_Trail(strJobNumber, strUserID, "Communication - In-Tray", "Receive Document References : " & strJobNumber & "/FEEMSG")
+        objReports.Write_Audit_Trail(strCRNumber, strUserID, "Communication - In-Tray", "Receive Document References : " & strJobNumber & "/FEEMSG")
         objReports = Nothing
 
         Return objOutboundMessage
@@ -384,7 +384,7 @@ Partial Public Class NewTradeNetResponseXML
         objTradeNet = New TradEPermit.UC.TradeNetMessage(strJobNumber, strCRNumber, strUserID, "CUSEXR", True)
         objTradeNet.MessageType = "CUSEXR"
         objReports = New Reports
-        objReports.Write_Audit_Trail(strJobNumber, strUserID, "Communication - In-Tray", "Receive Document References :CUSEXR")
+        objReports.Write_Audit_Trail(strCRNumber, strUserID, "Communication - In-Tray", "Receive Document References :CUSEXR")
         objReports = Nothing
 
         Return objTradeNet

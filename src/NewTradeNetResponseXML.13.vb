@@ -1056,14 +1056,13 @@ Partial Public Class NewTradeNetResponseXML
         End If
         Dim tradeNetMessage As New TradEPermit.UC.TradeNetMessage(strJobNumber, strCRNumber, strUserID, "CUSCOM", True)
 
-        ' The returned message's job number is replaced with the message reference. The audit
-        ' entry below still logs strJobNumber.
+        ' The returned message's job number is replaced with the message reference.
         tradeNetMessage.JobNumber = cusCom.MessageReference
 
 
         Dim objAuditReports As New CalnoRix.Reports.Reports()
         ' The audit entry is written only when parsing and all saves have succeeded.
-        objAuditReports.Write_Audit_Trail(strJobNumber, strUserID, "Communication - In-Tray", "Receive Document References : CUSCOM")
+        objAuditReports.Write_Audit_Trail(strCRNumber, strUserID, "Communication - In-Tray", "Receive Document References : CUSCOM")
         objAuditReports = Nothing
 
         Return tradeNetMessage

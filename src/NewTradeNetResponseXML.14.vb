@@ -12,7 +12,7 @@ Imports System.Data.SQLite
 Partial Public Class NewTradeNetResponseXML
 
     Public Shared Function saveCUSCOMOutboundMessage(ByVal strUserID As String, ByVal strCommunicationDirectory As String, ByVal strRecvXMLFile As String, Optional ByVal strCompanyRegNumber As String = "", Optional ByRef objRecvMessages As TradEPermit.UC.TradeNetMessages = Nothing) As TradEPermit.UC.TradeNetMessages
-        saveCUSCOMOutboundMessage = New TradEPermit.UC.TradeNetMessages("", "", False)
+        If objRecvMessages Is Nothing Then objRecvMessages = New TradEPermit.UC.TradeNetMessages("", "", False)
         Dim objParty As TradEPermit.UC.Party = Nothing
         Dim strMessageType As String
 

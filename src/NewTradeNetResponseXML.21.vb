@@ -1538,10 +1538,9 @@ Partial Public Class NewTradeNetResponseXML
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCertificate.ItemDescriptions(intItemCertiDescCtr).ItemNumber = intItemCtr + 1
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCertificate.ItemDescriptions(intItemCertiDescCtr).DescriptionType = "CDS"
                                                                     For Each xmlBase7 In xmlBase7Child
-                                                                        ' Lines are matched as cac:Line, not cbc:Line. Up to
-                                                                        ' five fill Description1 to Description5 in order; a
-                                                                        ' sixth is dropped.
-                                                                        If xmlBase7.Name.Equals("cac:Line") Then
+                                                                        ' Up to five cbc:Line elements fill Description1 to
+                                                                        ' Description5 in order; a sixth is dropped.
+                                                                        If xmlBase7.Name.Equals("cbc:Line") Then
                                                                             If Len(objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCertificate.ItemDescriptions(intItemCertiDescCtr).Description1) = 0 Then
                                                                                 objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCertificate.ItemDescriptions(intItemCertiDescCtr).Description1 = xmlBase7.InnerText.Trim()
                                                                             ElseIf Len(objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCertificate.ItemDescriptions(intItemCertiDescCtr).Description2) = 0 Then

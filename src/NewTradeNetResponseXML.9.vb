@@ -270,14 +270,14 @@ Partial Public Class NewTradeNetResponseXML
 																	Case "cbc:FreeText"
 																		objInPaymentUpdatePermit.InPayment.HeaderRemarks.Add(New TradEPermit.UC.HeaderRemarks)
 
-																		objInPaymentUpdatePermit.InPayment.HeaderRemarks(intHBCountR).JobNumber = strJobNumber
-																		objInPaymentUpdatePermit.InPayment.HeaderRemarks(intHBCountR).CRNumber = strCRNumber
-																		objInPaymentUpdatePermit.InPayment.HeaderRemarks(intHBCountR).UserID = strUserID
-																		objInPaymentUpdatePermit.InPayment.HeaderRemarks(intHBCountR).Remarks = xmlNode4.InnerText.Trim
+																		objInPaymentUpdatePermit.InPayment.HeaderRemarks(objInPaymentUpdatePermit.InPayment.HeaderRemarks.Count - 1).JobNumber = strJobNumber
+																		objInPaymentUpdatePermit.InPayment.HeaderRemarks(objInPaymentUpdatePermit.InPayment.HeaderRemarks.Count - 1).CRNumber = strCRNumber
+																		objInPaymentUpdatePermit.InPayment.HeaderRemarks(objInPaymentUpdatePermit.InPayment.HeaderRemarks.Count - 1).UserID = strUserID
+																		objInPaymentUpdatePermit.InPayment.HeaderRemarks(objInPaymentUpdatePermit.InPayment.HeaderRemarks.Count - 1).Remarks = xmlNode4.InnerText.Trim
 
 																		' Remark sequence numbers run from 1 within one
 																		' cac:Remarks block and restart for the next block.
-																		objInPaymentUpdatePermit.InPayment.HeaderRemarks(intHBCountR).SequenceNumber = intSHSeq + 1
+																		objInPaymentUpdatePermit.InPayment.HeaderRemarks(objInPaymentUpdatePermit.InPayment.HeaderRemarks.Count - 1).SequenceNumber = intSHSeq + 1
 																		intSHSeq += 1
 																End Select
 															Next

@@ -1026,10 +1026,12 @@ Public Class PermitXML
                     Dim numlines As Integer = CInt(Int(thisword.Length / LineLength) + 1)
                     For i As Integer = 1 To numlines
                         If i <> numlines Then
-                            sb.Append(word)
+                            sb.Append(thisword.Substring(0, LineLength))
                             list.Add(sb.ToString)
                             sb = New StringBuilder
-                            thisword = thisword.Substring(word.Length, thisword.Length - word.Length)
+                            thisword = thisword.Substring(LineLength, thisword.Length - LineLength)
+                        Else
+                            sb.Append(thisword & " ")
                         End If
                     Next
 

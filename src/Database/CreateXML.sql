@@ -4,10 +4,10 @@
 
 -- The companies, looked up by CR number for the reports.
 CREATE TABLE ttec_party (
-    Company_CR_Number TEXT PRIMARY KEY,
-    Company_Name_1 TEXT,
-    Company_Name_2 TEXT,
-    Company_Name_3 TEXT
+    Company_CR_Number TEXT PRIMARY KEY DEFAULT '',
+    Company_Name_1 TEXT DEFAULT '',
+    Company_Name_2 TEXT DEFAULT '',
+    Company_Name_3 TEXT DEFAULT ''
 );
 
 -- One row per message sent or received.
@@ -17,7 +17,7 @@ CREATE TABLE ttec_ted_tradenet_message (
     User_ID TEXT,
     Message_Type TEXT,
     Message_Status TEXT,
-    Document_Status TEXT,
+    Document_Status TEXT DEFAULT '',
     Date_Created DATETIME,
     Date_Submitted DATETIME,
     Date_Received DATETIME,
@@ -334,10 +334,7 @@ CREATE TABLE ttec_ted_status_message (
     Error_ID TEXT,
     Error_Sequence INTEGER,
     Message_Description_1 TEXT,
-    Message_Description_2 TEXT,
-    Error_Trace_1 TEXT,
-    Error_Trace_2 TEXT,
-    Error_Trace_3 TEXT
+    Message_Description_2 TEXT
 );
 
 -- The error traces of a reply line; Error_ID is the line's Sequence_Number (StatusMessageDetail).
@@ -460,7 +457,7 @@ CREATE TABLE ttec_singapore_place_code_temp (
 CREATE TABLE ttec_singapore_place_code (
     Inhouse_Short_Code TEXT PRIMARY KEY,
     Place_Code TEXT,
-    Place_Description TEXT,
+    Place_Description TEXT DEFAULT '',
     Place_Name_Address_1 TEXT,
     Place_Name_Address_2 TEXT,
     Place_Name_Address_3 TEXT,

@@ -140,11 +140,13 @@ Public Class JobTests
     ''' The declaration report data files of a stored declaration, its permit and update loaded
     ''' back, in the database directory under their names ("Default" the usual one), each with its
     ''' sections in the stated order; the header's declaration type described from the lookup file
-    ''' in the program's folder, the cancellation overload adding the update codes.
+    ''' in the program's folder, a company stored with one name line written with the other two
+    ''' empty, the cancellation overload adding the update codes.
     ''' </summary>
     <Fact>
     Public Sub DeclarationReportDataFiles()
         Dim strFolder As String = TestDatabase.Create()
+        DataAccess.Execute("INSERT INTO ttec_party (Company_CR_Number, Company_Name_1) VALUES (@CR, @Name1)", "CR", "CR1", "Name1", "ONE LINE")
         Dim objStored As New InPayment("J1", "CR1", "U1", "IPTDEC")
         DeclarationTests.store(objStored, "", "")
         objStored.Header.DeclarationType = "GST"
@@ -166,6 +168,7 @@ Public Class JobTests
         Assert.Equal(strDeclaration & " Cancellation", sections(strFolder & "Data.xml"))
         Dim xeRoot As XElement = XElement.Load(strFolder & "Data.xml")
         Assert.Equal("GST payment|84713000|P1", PartWriterTests.Texts(xeRoot, "DeclarationType")(0) & "|" & PartWriterTests.Texts(xeRoot, "ItemHarmonizedSystemCode")(0) & "|" & PartWriterTests.Texts(xeRoot, "PermitNumber")(0))
+        Assert.Equal("ONE LINE||", PartWriterTests.Texts(xeRoot, "DeclaringCompanyName1")(0) & "|" & PartWriterTests.Texts(xeRoot, "DeclaringCompanyName2")(0) & "|" & PartWriterTests.Texts(xeRoot, "DeclaringCompanyName3")(0))
         CreateXML.NewTradeNetDeclarationXML.WriteNewTradeNetDeclarationReport(objD.Header, objD.HeaderRemarks, objD.HeaderCustomsProcedureCodes, objD.Certificate, objD.Cargo, objD.CargoTransportEquipments,
             objD.Transports, objD.Parties, objD.Licences, objD.SupportingDocRefs, objD.Invoices, objD.Items, objD.Summary, objPermit, "CNL", "P1", "P2")
         xeRoot = XElement.Load(strFolder & "Data.xml")

@@ -169,8 +169,10 @@ Public Class MessageWriterTests
         Assert.Equal("C1|J1|U1|P1|IA|SGD", xmlReport.Element("CRNumber").Value & "|" & xmlReport.Element("JobNumber").Value & "|" & xmlReport.Element("UserID").Value & "|" & xmlReport.Element("PermitNumber").Value & "|" & xmlReport.Element("IssuingAuthorityID").Value & "|" & xmlReport.Element("FeeCurrency").Value)
         Assert.Equal("", xmlReport.Element("FeeRemarks1").Value)
         Assert.Equal("r2", xmlReport.Element("FeeRemarks2").Value)
+        Assert.Equal(".50", xmlReport.Element("FeeAmount").Value)
 
         Dim xmlFee As XElement = parse(FeeMessageXML.WriteFeeXML(objFee)).Element(fee + "FeeMessage")
+        Assert.Equal("202403051020", xmlFee.Element(cbc + "IssueDateTime").Value)
         Assert.Equal(New String() {"L1", "L2"}, xmlFee.Element(cac + "Licence").Elements(cbc + "ReferenceID").Select(Function(x) x.Value).ToArray())
         Assert.Equal(".50", xmlFee.Element(cac + "FeeDetail").Element(cbc + "FeeAmount").Value)
         Assert.Equal("SGD", xmlFee.Element(cac + "FeeDetail").Element(cbc + "FeeAmount").Attribute("currencyID").Value)
@@ -310,7 +312,7 @@ Public Class MessageWriterTests
         Dim xmlReport As XElement = parse(CreateXML.MessageXML.WriteErrorMessageReport(objError)).Element("ErrorMessage")
         Assert.Null(xmlReport.Element(cbc + "IssuingAuthorityID"))
         Assert.Equal("ERRORM", xmlReport.Element(cbc + "CommonAccessReference").Value)
-        Assert.Equal(New String() {"E1", "bad", "", "", ""}, xmlReport.Element(cac + "ErrorDetail").Elements().Select(Function(x) x.Value).ToArray())
+        Assert.Equal(New String() {"E1", "bad", "T1", "T2", ""}, xmlReport.Element(cac + "ErrorDetail").Elements().Select(Function(x) x.Value).ToArray())
         Assert.Equal(New String() {"E1", "E2"}, PartWriterTests.Texts(xmlReport, "ErrorCode"))
 
         objError.StatusMessage.Clear()
@@ -319,7 +321,7 @@ Public Class MessageWriterTests
 
     ''' <summary>
     ''' MessageXML's fee report: the permit's issue date and time and number, one ReferenceID per
-    ''' licence (its sequence number), the amount and currency, the remarks; a MinDate fee date and
+    ''' licence (its licence number), the amount and currency, the remarks; a MinDate fee date and
     ''' a zero amount are written empty.
     ''' </summary>
     <Fact>
@@ -328,7 +330,7 @@ Public Class MessageWriterTests
         Dim xmlReport As XElement = parse(CreateXML.MessageXML.WriteFeeMessageReport(objFee)).Element("FeeMessage")
         Assert.NotEqual("", xmlReport.Element(cbc + "IssueDateTime").Value)
         Assert.Equal("P1", xmlReport.Element(cbc + "PermitNumber").Value)
-        Assert.Equal(New String() {"1", "2"}, PartWriterTests.Texts(xmlReport, "ReferenceID"))
+        Assert.Equal(New String() {"L1", "L2"}, PartWriterTests.Texts(xmlReport, "ReferenceID"))
         Assert.Equal("SGD|0.5", xmlReport.Descendants(cbc + "FeeAmount").First().Attribute("currencyID").Value & "|" & xmlReport.Descendants(cbc + "FeeAmount").First().Value)
         Assert.Equal(CStr(New Date(2015, 3, 7)), xmlReport.Element(cbc + "FeeDate").Value)
         Assert.Equal(New String() {"", "r2"}, PartWriterTests.Texts(xmlReport, "FreeText"))
@@ -400,6 +402,7 @@ Public Class MessageWriterTests
 
         xmlStatus = parse(CreateXML.MessageStatusXML.WriteMessageStatus(objD.Header, New Party With {.TelephoneNumber = "123"}, New Transport, New Permit, New TradeNetMessage)).Element(cac + "MessageStatus")
         Assert.Empty(xmlStatus.Element(cac + "DeclarantParty").Elements())
+        Assert.Equal("", CreateXML.MessageStatusXML.WriteMessageStatus(New Header, New Party, New Transport, New Permit, New TradeNetMessage))
     End Sub
 
     ''' <summary>

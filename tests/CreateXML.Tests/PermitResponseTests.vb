@@ -125,6 +125,54 @@ Public Class PermitResponseTests
     End Sub
 
     ''' <summary>
+    ''' A permit received for a declaration resubmitted after a reply keeps the declaration's
+    ''' submission date.
+    ''' </summary>
+    <Fact>
+    Public Sub PermitKeepsTheSubmissionDate()
+        Dim strFolder As String = TestDatabase.Create()
+        Dim objReply As New TradeNetMessage("202403050001", "CR1", "U1", "STATUS", False) With {.MessageStatus = "R"}
+        objReply.Update()
+        Dim objSent As New TradeNetMessage("202403050001", "CR1", "U1", "IPTDEC", False) With {.MessageStatus = "S", .DateSubmitted = New Date(2024, 3, 4, 10, 0, 0)}
+        objSent.Update()
+        WriteResponses(strFolder, PermitMessage("ipt", "InPaymentPermit", "IPTPMT", 1, "PN1"))
+        CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
+
+        Assert.Equal(New Date(2024, 3, 4, 10, 0, 0), New TradeNetMessage("202403050001", "CR1", "U1", "IPTPMT", True).DateSubmitted)
+    End Sub
+
+    ''' <summary>An inward payment update permit keeps each of its header remarks, in order.</summary>
+    <Fact>
+    Public Sub InPaymentUpdatePermitKeepsEachRemark()
+        Dim strFolder As String = TestDatabase.Create()
+        StoreSent("202403050001", "IPTUPT")
+        WriteResponses(strFolder, PermitMessage("ipt", "InPaymentUpdatePermit", "IPTUPT", 1, "PN1").Replace("</ipt:Header>", "<cac:Remarks><cbc:FreeText>REMARK ONE</cbc:FreeText><cbc:FreeText>REMARK TWO</cbc:FreeText></cac:Remarks></ipt:Header>"))
+        CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
+
+        Dim objPermit As Object = loadPermit("202403050001", "IPTUPT")
+        Assert.Equal("REMARK ONE|REMARK TWO", objPermit.InPayment.HeaderRemarks(0).Remarks & "|" & objPermit.InPayment.HeaderRemarks(1).Remarks)
+    End Sub
+
+    ''' <summary>
+    ''' An outward update permit keeps the reasons that follow its refund's reason code, and its
+    ''' item certificate's description lines (cbc:Line, as ItemXML writes them).
+    ''' </summary>
+    <Fact>
+    Public Sub OutwardUpdatePermitKeepsReasonsAndCertificateLines()
+        Dim strFolder As String = TestDatabase.Create()
+        StoreSent("202403050001", "OUTUPT")
+        WriteResponses(strFolder, PermitMessage("out", "OutwardUpdatePermit", "OUTUPT", 1, "PN1", "<out:Item><cac:ItemCertificate><cac:ItemCertificateDescription><cbc:Line>LINE ONE</cbc:Line><cbc:Line>LINE TWO</cbc:Line></cac:ItemCertificateDescription></cac:ItemCertificate></out:Item>").
+            Replace("</cbc:UpdateIndicatorCode>", "</cbc:UpdateIndicatorCode><cac:Refund><cbc:ReasonCode>RC1</cbc:ReasonCode><cbc:Reason>WHY ONE</cbc:Reason><cbc:Reason>WHY TWO</cbc:Reason></cac:Refund>"))
+        CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
+
+        Dim objPermit As Object = loadPermit("202403050001", "OUTUPT")
+        Dim objRefund As Refund = objPermit.UpdateOutward.Refund
+        Assert.Equal("RC1|WHY ONE|WHY TWO", objRefund.ReasonCode & "|" & objRefund.Reason1 & "|" & objRefund.Reason2)
+        Dim objDescription As ItemCertificateDescription = objPermit.Outward.Items(0).ItemCertificate.ItemDescriptions(0)
+        Assert.Equal("LINE ONE|LINE TWO", objDescription.Description1 & "|" & objDescription.Description2)
+    End Sub
+
+    ''' <summary>
     ''' An inward payment permit's item keeps its tariff's preferential code, spelled as the ipt
     ''' messages spell it (InPaymentXML writes it so).
     ''' </summary>

@@ -108,4 +108,10 @@ Public Class PermitXMLTests
         Assert.NotNull(xmlRE.Element(cbc + "REConditionCodeDescription7"))
         Assert.Equal("a<b", xmlReport.Element(cbc + "CAApprovalConditions").Element(cbc + "CAConditionCodeDescription1").Value.Trim())
     End Sub
+
+    ''' <summary>A word longer than the line is cut into whole lines, every character kept in order.</summary>
+    <Fact>
+    Public Sub WrapTextCutsALongWord()
+        Assert.Equal(New Object() {"hello abcd", "efghijklmn", "opqrstuvwx", "yz end "}, PermitXML.WrapText("hello abcdefghijklmnopqrstuvwxyz end", 10).ToArray())
+    End Sub
 End Class

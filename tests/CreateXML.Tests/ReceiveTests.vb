@@ -24,7 +24,7 @@ Public Class ReceiveTests
 
     ''' <summary>A TradenetResponse that declares the prefixes, around the OutboundMessage content.</summary>
     Private Shared Function response(ByVal strContent As String) As String
-        Return "<TradenetResponse xmlns:cbc=""urn:cbc"" xmlns:cac=""urn:cac"" xmlns:app=""urn:app"" xmlns:rej=""urn:rej"" xmlns:err=""urn:err"" xmlns:fee=""urn:fee"" xmlns:cux=""urn:cux"" xmlns:com=""urn:com"" xmlns:ipt=""urn:ipt"">" &
+        Return "<TradenetResponse xmlns:cbc=""urn:cbc"" xmlns:cac=""urn:cac"" xmlns:app=""urn:app"" xmlns:rej=""urn:rej"" xmlns:err=""urn:err"" xmlns:fee=""urn:fee"" xmlns:cux=""urn:cux"" xmlns:com=""urn:com"" xmlns:ipt=""urn:ipt"" xmlns:out=""urn:out"">" &
             "<cbc:RecipientID>R1</cbc:RecipientID><OutboundMessage>" & strContent & "</OutboundMessage></TradenetResponse>"
     End Function
 
@@ -146,6 +146,29 @@ Public Class ReceiveTests
         Assert.Equal(New Date(2024, 3, 31, 23, 59, 59), objRates(0).EndDate)
     End Sub
 
+    ''' <summary>
+    ''' The replies' audit trail entries are stored under the company's CR number: an approval, a
+    ''' rejection, an error, a fee, exchange rates and code tables received for CR1.
+    ''' </summary>
+    <Fact>
+    Public Sub RepliesAuditedUnderTheCompany()
+        Dim strFolder As String = TestDatabase.Create()
+        IO.File.WriteAllText(strFolder & "recv.xml", response("<app:ApprovalMessage>" & mstrUCR & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference></app:ApprovalMessage>") &
+            response("<rej:RejectionMessage>" & mstrUCR.Replace(">1<", ">2<") & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference></rej:RejectionMessage>") &
+            response("<err:ErrorMessage>" & mstrUCR.Replace(">1<", ">3<") & "<cbc:CommonAccessReference>ERRORM</cbc:CommonAccessReference></err:ErrorMessage>") &
+            response("<fee:FeeMessage>" & mstrUCR.Replace(">1<", ">4<") & "<cbc:PermitNumber>P4</cbc:PermitNumber></fee:FeeMessage>") &
+            response("<cux:CustomsExchangeRate><cac:EffectivePeriod><cbc:StartDate>20240301</cbc:StartDate><cbc:EndDate>20240331</cbc:EndDate></cac:EffectivePeriod></cux:CustomsExchangeRate>") &
+            response(commonCode("<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & record("ADD", "ZZ", "ZEDLAND"))))
+        CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder, "CR1")
+
+        Dim lstActions As New List(Of String)
+        For Each rowEntry As DataRow In DataAccess.Query("SELECT Action FROM ttec_audit_trail WHERE CR_Number = @CR_Number", "CR_Number", "CR1").Rows
+            lstActions.Add(rowEntry("Action").ToString())
+        Next
+        Assert.Equal(New String() {"Receive Document References : 202403050001/STATUSA", "Receive Document References : 202403050002/STATUSR", "Receive Document References : 202403050003/ERRORM",
+            "Receive Document References : 202403050004/FEEMSG", "Receive Document References :CUSEXR", "Receive Document References : CUSCOM"}, lstActions.ToArray())
+    End Sub
+
     ''' <summary>The code-table message of the records given (table name, then records).</summary>
     Private Shared Function commonCode(ByVal strRecords As String) As String
         Return "<com:CustomsCommonCode><cbc:MessageReference>CC1</cbc:MessageReference><cbc:ReleaseNumber>R2</cbc:ReleaseNumber><cbc:ReleaseDate>20240301</cbc:ReleaseDate>" &
@@ -175,13 +198,12 @@ Public Class ReceiveTests
 
     ''' <summary>
     ''' Writes a file of the code-table message of the records given, receives it with
-    ''' saveCUSCOMOutboundMessage, then applies the staged rows in effect.
+    ''' saveCUSCOMOutboundMessage, called without a list of its own, then applies the staged rows
+    ''' in effect; returns the messages it saved.
     ''' </summary>
     Private Shared Function receiveCusCom(ByVal strFolder As String, ByVal strRecords As String) As TradeNetMessages
-        Dim objMessages As New TradeNetMessages("", "", False)
         IO.File.WriteAllText(strFolder & "cuscom.xml", response(commonCode(strRecords)))
-        CreateXML.NewTradeNetResponseXML.saveCUSCOMOutboundMessage("U1", strFolder, strFolder & "cuscom.xml", "CR1", objMessages)
-        Return objMessages
+        Return CreateXML.NewTradeNetResponseXML.saveCUSCOMOutboundMessage("U1", strFolder, strFolder & "cuscom.xml", "CR1")
     End Function
 
     ''' <summary>
@@ -239,10 +261,10 @@ Public Class ReceiveTests
     End Sub
 
     ''' <summary>
-    ''' The archive round trip: an inward payment permit, an approval, an error reply,
-    ''' a fee and a rejection (jobs 1 to 5 of 5 March 2024) received, archived by
-    ''' WriteNewTradeNetArchieve one file a job, and the files read back by saveArchiveOutboundMessage
-    ''' into an empty database, dates and times kept.
+    ''' The archive round trip: an inward payment permit, an approval, an error reply, a fee, a
+    ''' rejection and an outward update permit with an item certificate's line (jobs 1 to 6 of 5 March
+    ''' 2024) received, archived by WriteNewTradeNetArchieve one file a job, and the files read back
+    ''' by saveArchiveOutboundMessage into an empty database, dates and times kept.
     ''' </summary>
     <Fact>
     Public Sub ArchiveIsReadBack()
@@ -259,9 +281,10 @@ Public Class ReceiveTests
             response("<fee:FeeMessage>" & mstrUCR.Replace(">1<", ">4<") & "<cbc:IssueDateTime>202403041230</cbc:IssueDateTime><cbc:PermitNumber>P4</cbc:PermitNumber>" &
             "<cac:FeeDetail><cbc:FeeAmount currencyID=""SGD"">0.5</cbc:FeeAmount><cbc:FeeDate>20150307</cbc:FeeDate></cac:FeeDetail></fee:FeeMessage>") &
             response("<rej:RejectionMessage>" & mstrUCR.Replace(">1<", ">5<") & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>REJ</cbc:StatusType>" &
-            "<cac:RejectionDetail><cbc:ErrorID>R9</cbc:ErrorID><cbc:ErrorDescription>d1</cbc:ErrorDescription></cac:RejectionDetail></rej:RejectionMessage>"))
+            "<cac:RejectionDetail><cbc:ErrorID>R9</cbc:ErrorID><cbc:ErrorDescription>d1</cbc:ErrorDescription></cac:RejectionDetail></rej:RejectionMessage>") &
+            response(PermitResponseTests.PermitMessage("out", "OutwardUpdatePermit", "OUTUPT", 6, "PN6", "<out:Item><cac:ItemCertificate><cac:ItemCertificateDescription><cbc:Line>LINE ONE</cbc:Line></cac:ItemCertificateDescription></cac:ItemCertificate></out:Item>")))
         Dim objReceived As TradeNetMessages = CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
-        Assert.Equal(5, objReceived.Count)
+        Assert.Equal(6, objReceived.Count)
         ' An afternoon time, which a 12-hour clock would not keep.
         For Each objMessage As TradeNetMessage In objReceived
             objMessage.DateReceived = New Date(2024, 3, 5, 17, 4, 0)
@@ -277,7 +300,7 @@ Public Class ReceiveTests
             Next
         Next
         objRestored.Sort()
-        Assert.Equal(New String() {"202403050001 IPTPMT", "202403050002 STATUS", "202403050003 ERRORM", "202403050004 FEEMSG", "202403050005 STATUS"}, objRestored.ToArray())
+        Assert.Equal(New String() {"202403050001 IPTPMT", "202403050002 STATUS", "202403050003 ERRORM", "202403050004 FEEMSG", "202403050005 STATUS", "202403050006 OUTUPT"}, objRestored.ToArray())
         Dim objPermit As New InPaymentPermit("202403050001", "CR1", "U1", "IPTPMT")
         objPermit.LoadRecord("202403050001", "CR1", "U1", "IPTPMT")
         Assert.Equal("PN1 IMPORTER R", objPermit.HeaderPermitNumber & " " & objPermit.HeaderImporterName & " " & objPermit.TradeNetMessageStatus)
@@ -297,5 +320,8 @@ Public Class ReceiveTests
         Dim objRejection As New RejectionMessage("202403050005", "CR1", "U1", "STATUS")
         objRejection.LoadRecord("202403050005", "CR1", "U1", "STATUS", "R")
         Assert.Equal("REJ R9 d1", objRejection.StatusHeader.StatusType & " " & objRejection.StatusMessage(0).ErrorID & " " & objRejection.StatusMessage(0).MessageDescription1)
+        Dim objOutward As New OutwardUpdatePermit("202403050006", "CR1", "U1")
+        objOutward.LoadRecord("202403050006", "CR1", "U1")
+        Assert.Equal("LINE ONE", objOutward.Outward.Items(0).ItemCertificate.ItemDescriptions(0).Description1)
     End Sub
 End Class

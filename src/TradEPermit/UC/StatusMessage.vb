@@ -25,12 +25,24 @@ Namespace Global.TradEPermit.UC
         Public Property MessageDescription1 As String = ""
         ''' <summary>The second description.</summary>
         Public Property MessageDescription2 As String = ""
-        ''' <summary>The first error trace.</summary>
-        Public Property ErrorTrace1 As String = ""
-        ''' <summary>The second error trace.</summary>
-        Public Property ErrorTrace2 As String = ""
-        ''' <summary>The third error trace.</summary>
-        Public Property ErrorTrace3 As String = ""
+        ''' <summary>The first error trace: that of StatusMessageDetails(0), or "".</summary>
+        Public ReadOnly Property ErrorTrace1 As String
+            Get
+                Return If(StatusMessageDetails.Count > 0, StatusMessageDetails(0).ErrorTrace, "")
+            End Get
+        End Property
+        ''' <summary>The second error trace: that of StatusMessageDetails(1), or "".</summary>
+        Public ReadOnly Property ErrorTrace2 As String
+            Get
+                Return If(StatusMessageDetails.Count > 1, StatusMessageDetails(1).ErrorTrace, "")
+            End Get
+        End Property
+        ''' <summary>The third error trace: that of StatusMessageDetails(2), or "".</summary>
+        Public ReadOnly Property ErrorTrace3 As String
+            Get
+                Return If(StatusMessageDetails.Count > 2, StatusMessageDetails(2).ErrorTrace, "")
+            End Get
+        End Property
         ''' <summary>The error traces of an error line.</summary>
         Public Property StatusMessageDetails As New StatusMessageDetails
     End Class

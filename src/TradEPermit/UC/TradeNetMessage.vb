@@ -44,10 +44,15 @@ Namespace Global.TradEPermit.UC
         End Sub
 
         ''' <summary>
-        ''' The message of a job with no type yet; blnLoad True loads the row with these keys now.
+        ''' The message of a job whatever its type; blnLoad True loads now the job's message submitted
+        ''' last (its declaration's, as a reply is not submitted), so a reply keeps its DateSubmitted.
         ''' </summary>
         Public Sub New(ByVal strJobNumber As String, ByVal strCRNumber As String, ByVal strUserID As String, ByVal blnLoad As Boolean)
-            Me.New(strJobNumber, strCRNumber, strUserID, "", blnLoad)
+            Me.New(strJobNumber, strCRNumber, strUserID, "", False)
+            If Not blnLoad Then Return
+            Dim objPairs() As Object = {"Job_Number", strJobNumber, "CR_Number", strCRNumber, "User_ID", strUserID}
+            Dim dtMessages As DataTable = DataAccess.Query("SELECT * FROM " & TableName & DataAccess.WhereClause(objPairs) & " ORDER BY Date_Submitted DESC", objPairs)
+            If dtMessages.Rows.Count > 0 Then DataAccess.Fill(Me, dtMessages.Rows(0))
         End Sub
 
         ''' <summary>
