@@ -28,23 +28,28 @@ Namespace Global.TradEPermit.UC
         ''' <summary>The first error trace: that of StatusMessageDetails(0), or "".</summary>
         Public ReadOnly Property ErrorTrace1 As String
             Get
-                Return If(StatusMessageDetails.Count > 0, StatusMessageDetails(0).ErrorTrace, "")
+                Return errorTrace(0)
             End Get
         End Property
         ''' <summary>The second error trace: that of StatusMessageDetails(1), or "".</summary>
         Public ReadOnly Property ErrorTrace2 As String
             Get
-                Return If(StatusMessageDetails.Count > 1, StatusMessageDetails(1).ErrorTrace, "")
+                Return errorTrace(1)
             End Get
         End Property
         ''' <summary>The third error trace: that of StatusMessageDetails(2), or "".</summary>
         Public ReadOnly Property ErrorTrace3 As String
             Get
-                Return If(StatusMessageDetails.Count > 2, StatusMessageDetails(2).ErrorTrace, "")
+                Return errorTrace(2)
             End Get
         End Property
         ''' <summary>The error traces of an error line.</summary>
         Public Property StatusMessageDetails As New StatusMessageDetails
+
+        ''' <summary>The text of the line's trace at the index, or "" when it has fewer traces.</summary>
+        Private Function errorTrace(ByVal intIndex As Integer) As String
+            Return If(StatusMessageDetails.Count > intIndex, StatusMessageDetails(intIndex).ErrorTrace, "")
+        End Function
     End Class
 
     ''' <summary>
