@@ -1441,21 +1441,21 @@ Partial Public Class NewTradeNetResponseXML
                                                                     End If
                                                                 Case "cac:AdditionalCASCIdentification"
                                                                     If k_SDF < 50 Then
+                                                                        objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals.Add(New UC.ItemCASCProductAdditional)
+                                                                        objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).JobNumber = strJobNumber
+                                                                        objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).CRNumber = strCRNumber
+                                                                        objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).UserID = strUserID
+                                                                        objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).ItemNumber = ns_ItemSequence + 1
+                                                                        objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).SequenceNumber = ns_ItemCASC + 1
+                                                                        objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).AdditionalSequenceNumber = k_SDF + 1
+                                                                        ' This copies the product code read earlier in the
+                                                                        ' same cac:CASCProduct. It reflects only a
+                                                                        ' cbc:CASCProductCode that precedes this element in
+                                                                        ' the document.
+                                                                        objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).CASCProductCode = objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).CASCProductCode.Trim
                                                                         For Each xmlNodeCASC In xmlNodeI_Child_3
                                                                             xmlNodeCASC_Child = xmlNodeCASC.ChildNodes
                                                                             strNodeName = xmlNodeCASC.Name
-                                                                            objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals.Add(New UC.ItemCASCProductAdditional)
-                                                                            objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).JobNumber = strJobNumber
-                                                                            objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).CRNumber = strCRNumber
-                                                                            objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).UserID = strUserID
-                                                                            objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).ItemNumber = ns_ItemSequence + 1
-                                                                            objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).SequenceNumber = ns_ItemCASC + 1
-                                                                            objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).AdditionalSequenceNumber = k_SDF + 1
-                                                                            ' This copies the product code read earlier in the
-                                                                            ' same cac:CASCProduct. It reflects only a
-                                                                            ' cbc:CASCProductCode that precedes this element in
-                                                                            ' the document.
-                                                                            objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).CASCProductCode = objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).CASCProductCode.Trim
                                                                             If xmlNodeCASC.Name <> "#text" Then
                                                                                 Select Case xmlNodeCASC.Name
                                                                                     Case "cbc:CASCCodeOne"
@@ -1473,11 +1473,10 @@ Partial Public Class NewTradeNetResponseXML
                                                                     For Each xmlNodeCASC In xmlNodeI_Child_3
                                                                         strNodeName = xmlNodeCASC.Name
                                                                         If strNodeName.Equals("cbc:EndUseLine") Then
-                                                                            If Len(objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).EndUseDescription1) <= 0 Then
-                                                                                objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF).EndUseDescription1 = xmlNodeCASC.InnerText.Trim
+                                                                            If Len(objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF - 1).EndUseDescription1) <= 0 Then
+                                                                                objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).ItemCASCProductAdditionals(k_SDF - 1).EndUseDescription1 = xmlNodeCASC.InnerText.Trim
                                                                             End If
                                                                         End If
-                                                                        k_SDF = k_SDF + 1
                                                                     Next
                                                             End Select
                                                         Next

@@ -1505,22 +1505,22 @@ Partial Public Class NewTradeNetResponseXML
                                                                                                     End If
                                                                                                 Case "cac:AdditionalCASCIdentification"
                                                                                                     If numOfCASCAdd < 50 Then
+                                                                                                        objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals.Add(New ItemCASCProductAdditional)
+                                                                                                        objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).JobNumber = strJobNumber
+                                                                                                        objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).CRNumber = strCRNumber
+                                                                                                        objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).UserID = strUserID
+                                                                                                        objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).ItemNumber = numOfItem + 1
+                                                                                                        objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).SequenceNumber = numOfCASCProduct + 1
+                                                                                                        objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).AdditionalSequenceNumber = numOfCASCAdd + 1
+                                                                                                        ' The parent's CASCProductCode is copied into each
+                                                                                                        ' additional entry. cbc:CASCProductCode has to come
+                                                                                                        ' before cac:AdditionalCASCIdentification inside
+                                                                                                        ' cac:CASCProduct for the code to be carried over.
+                                                                                                        objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).CASCProductCode = objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).CASCProductCode.Trim()
+
                                                                                                         For Each xmlNodeInner4 In xmlChildNodes3
                                                                                                             xmlChildNodes4 = xmlNodeInner4.ChildNodes
                                                                                                             xmlNodeName = xmlNodeInner4.Name
-
-                                                                                                            objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals.Add(New ItemCASCProductAdditional)
-                                                                                                            objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).JobNumber = strJobNumber
-                                                                                                            objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).CRNumber = strCRNumber
-                                                                                                            objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).UserID = strUserID
-                                                                                                            objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).ItemNumber = numOfItem + 1
-                                                                                                            objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).SequenceNumber = numOfCASCProduct + 1
-                                                                                                            objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).AdditionalSequenceNumber = numOfCASCAdd + 1
-                                                                                                            ' The parent's CASCProductCode is copied into each
-                                                                                                            ' additional entry. cbc:CASCProductCode has to come
-                                                                                                            ' before cac:AdditionalCASCIdentification inside
-                                                                                                            ' cac:CASCProduct for the code to be carried over.
-                                                                                                            objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).CASCProductCode = objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).CASCProductCode.Trim()
 
                                                                                                             Select Case xmlNodeName
                                                                                                                 Case "#text"
@@ -1541,17 +1541,16 @@ Partial Public Class NewTradeNetResponseXML
                                                                                                     End If
                                                                                                 Case "cac:EndUseDescription"
                                                                                                     For Each xmlNodeInner4 In xmlChildNodes3
-                                                                                                        xmlNodeName = xmlNodeInner2.Name
+                                                                                                        xmlNodeName = xmlNodeInner4.Name
 
                                                                                                         Select Case xmlNodeName
                                                                                                             Case "cbc:EndUseLine"
                                                                                                                 'AM17
-                                                                                                                If (Len(objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).EndUseDescription1) <= 0) Then
-                                                                                                                    objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd).EndUseDescription1 = xmlNodeInner4.InnerText.Trim()
+                                                                                                                If (Len(objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd - 1).EndUseDescription1) <= 0) Then
+                                                                                                                    objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).ItemCASCProductAdditionals(numOfCASCAdd - 1).EndUseDescription1 = xmlNodeInner4.InnerText.Trim()
                                                                                                                 End If
 
                                                                                                         End Select
-                                                                                                        numOfCASCAdd = numOfCASCAdd + 1
                                                                                                     Next
                                                                                             End Select
 

@@ -1763,12 +1763,11 @@ Partial Public Class NewTradeNetResponseXML
                                                                                     strInfoType = xmlNd4.Name
                                                                                     If strInfoType.Equals("cbc:EndUseLine") Then
 
-                                                                                        If Len(objItemCASCProduct.ItemCASCProductAdditionals(intCASCAddNum).EndUseDescription1) <= 0 Then
-                                                                                            objItemCASCProduct.ItemCASCProductAdditionals(intCASCAddNum).EndUseDescription1 = xmlNd4.InnerText.Trim
+                                                                                        If Len(objItemCASCProduct.ItemCASCProductAdditionals(intCASCAddNum - 1).EndUseDescription1) <= 0 Then
+                                                                                            objItemCASCProduct.ItemCASCProductAdditionals(intCASCAddNum - 1).EndUseDescription1 = xmlNd4.InnerText.Trim
 
                                                                                         End If
                                                                                     End If
-                                                                                    intCASCAddNum = intCASCAddNum + 1
                                                                                 Next
                                                                         End Select
 

@@ -1465,22 +1465,22 @@ Partial Public Class NewTradeNetResponseXML
                                                                     Case "cac:AdditionalCASCIdentification"
                                                                         If intCtr2 < 50 Then
                                                                             Dim objBase2 As XmlNode
+                                                                            objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals.Add(New TradEPermit.UC.ItemCASCProductAdditional)
+                                                                            objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).JobNumber = strJobNumber
+                                                                            objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).CRNumber = strCRNumber
+                                                                            objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).UserID = strUserID
+                                                                            objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).ItemNumber = intCtr6 + 1
+                                                                            objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).SequenceNumber = intCtr1 + 1
+                                                                            objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).AdditionalSequenceNumber = intCtr2 + 1
+                                                                            ' The code is copied from the parent product as read
+                                                                            ' so far. The additional rows only carry it when
+                                                                            ' cbc:CASCProductCode comes before
+                                                                            ' cac:AdditionalCASCIdentification in the product
+                                                                            ' element.
+                                                                            objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).CASCProductCode = objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).CASCProductCode.Trim
+
                                                                             For Each objBase2 In xmlBase3
                                                                                 xmlBase4 = objBase2.ChildNodes
-
-                                                                                objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals.Add(New TradEPermit.UC.ItemCASCProductAdditional)
-                                                                                objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).JobNumber = strJobNumber
-                                                                                objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).CRNumber = strCRNumber
-                                                                                objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).UserID = strUserID
-                                                                                objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).ItemNumber = intCtr6 + 1
-                                                                                objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).SequenceNumber = intCtr1 + 1
-                                                                                objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).AdditionalSequenceNumber = intCtr2 + 1
-                                                                                ' The code is copied from the parent product as read
-                                                                                ' so far. The additional rows only carry it when
-                                                                                ' cbc:CASCProductCode comes before
-                                                                                ' cac:AdditionalCASCIdentification in the product
-                                                                                ' element.
-                                                                                objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).CASCProductCode = objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).CASCProductCode.Trim
 
                                                                                 Select Case objBase2.Name
                                                                                     Case "cbc:CASCCodeOne"
@@ -1499,12 +1499,11 @@ Partial Public Class NewTradeNetResponseXML
                                                                         For Each objBase2 In xmlBase3
                                                                             Select Case objBase2.Name
                                                                                 Case "cbc:EndUseLine"
-                                                                                    If Len(objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).EndUseDescription1) <= 0 Then
-                                                                                        objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2).EndUseDescription1 = objBase2.InnerText.Trim
+                                                                                    If Len(objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2 - 1).EndUseDescription1) <= 0 Then
+                                                                                        objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).ItemCASCProductAdditionals(intCtr2 - 1).EndUseDescription1 = objBase2.InnerText.Trim
                                                                                     End If
                                                                             End Select
                                                                         Next
-                                                                        intCtr2 += 1
                                                                 End Select
                                                             Next
                                                             intCtr1 += 1

@@ -1356,23 +1356,23 @@ Partial Public Class NewTradeNetResponseXML
                                                                                     ' product, so the limit applies to each product
                                                                                     ' separately.
                                                                                     If intResultsCounter2 < 50 Then
+                                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals.Add(New TradEPermit.UC.ItemCASCProductAdditional())
+                                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).JobNumber = strJobNumber
+                                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).CRNumber = strCRNumber
+                                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).UserID = strUserID
+                                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).ItemNumber = intResultsCounter10 + 1
+                                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).SequenceNumber = intResultsCounter1 + 1
+                                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).AdditionalSequenceNumber = intResultsCounter2 + 1
+                                                                                        ' The product code is copied from what has been read
+                                                                                        ' into this CASC product so far. cbc:CASCProductCode
+                                                                                        ' must therefore come before
+                                                                                        ' cac:AdditionalCASCIdentification inside
+                                                                                        ' cac:CASCProduct for the additional rows to carry
+                                                                                        ' it.
+                                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).CASCProductCode = objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).CASCProductCode.Trim()
                                                                                         For Each xmlNode4 As XmlNode In xmlNodeList3
                                                                                             xmlNodeList4 = xmlNode4.ChildNodes
                                                                                             strHdr = xmlNode4.Name
-                                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals.Add(New TradEPermit.UC.ItemCASCProductAdditional())
-                                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).JobNumber = strJobNumber
-                                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).CRNumber = strCRNumber
-                                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).UserID = strUserID
-                                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).ItemNumber = intResultsCounter10 + 1
-                                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).SequenceNumber = intResultsCounter1 + 1
-                                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).AdditionalSequenceNumber = intResultsCounter2 + 1
-                                                                                            ' The product code is copied from what has been read
-                                                                                            ' into this CASC product so far. cbc:CASCProductCode
-                                                                                            ' must therefore come before
-                                                                                            ' cac:AdditionalCASCIdentification inside
-                                                                                            ' cac:CASCProduct for the additional rows to carry
-                                                                                            ' it.
-                                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).CASCProductCode = objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).CASCProductCode.Trim()
                                                                                             If strHdr <> "#text" Then
                                                                                                 Select Case strHdr
                                                                                                     Case "cbc:CASCCodeOne"
@@ -1389,10 +1389,9 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 Case "cac:EndUseDescription"
                                                                                     For Each xmlNode4 As XmlNode In xmlNodeList3
                                                                                         strHdr = xmlNode4.Name
-                                                                                        If strHdr.Equals("cbc:EndUseLine") AndAlso Len(objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).EndUseDescription1) <= 0 Then
-                                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2).EndUseDescription1 = xmlNode4.InnerText.Trim()
+                                                                                        If strHdr.Equals("cbc:EndUseLine") AndAlso Len(objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2 - 1).EndUseDescription1) <= 0 Then
+                                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).ItemCASCProductAdditionals(intResultsCounter2 - 1).EndUseDescription1 = xmlNode4.InnerText.Trim()
                                                                                         End If
-                                                                                        intResultsCounter2 += 1
                                                                                     Next
                                                                             End Select
                                                                         End If

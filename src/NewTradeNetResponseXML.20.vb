@@ -1196,8 +1196,8 @@ Partial Public Class NewTradeNetResponseXML
                                                                         objValue = Trim(element4.Name)
                                                                         Select Case Trim(element4.Name)
                                                                             Case "cbc:EndUseLine"
-                                                                                If Len(objInPaymentUpdatePermit.InPayment.Items(intItemCount).ItemCASCProducts(intCASCProductCount).ItemCASCProductAdditionals(intCASCProductAdditionalCount).EndUseDescription1) <= 0 Then
-                                                                                    objInPaymentUpdatePermit.InPayment.Items(intItemCount).ItemCASCProducts(intCASCProductCount).ItemCASCProductAdditionals(intCASCProductAdditionalCount).EndUseDescription1 = Trim(element4.InnerText)
+                                                                                If Len(objInPaymentUpdatePermit.InPayment.Items(intItemCount).ItemCASCProducts(intCASCProductCount).ItemCASCProductAdditionals(intCASCProductAdditionalCount - 1).EndUseDescription1) <= 0 Then
+                                                                                    objInPaymentUpdatePermit.InPayment.Items(intItemCount).ItemCASCProducts(intCASCProductCount).ItemCASCProductAdditionals(intCASCProductAdditionalCount - 1).EndUseDescription1 = Trim(element4.InnerText)
                                                                                 End If
                                                                         End Select
                                                                     Next

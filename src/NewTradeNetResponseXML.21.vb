@@ -84,13 +84,11 @@ Partial Public Class NewTradeNetResponseXML
                                             Case "cbc:ReasonCode"
                                                 objOutwardUpdatePermit.UpdateOutward.Refund.ReasonCode = xmlBase5.InnerText.Trim()
                                             Case "cbc:Reason"
-                                                ' Free-text reasons are kept only while no reason
-                                                ' code has been read. A cbc:Reason that follows
-                                                ' cbc:ReasonCode in the same Refund is dropped. A
-                                                ' Nothing string also compares equal to "" here. Up
-                                                ' to four reasons fill Reason1 to Reason4 in order;
-                                                ' a fifth is ignored.
-                                                If objOutwardUpdatePermit.UpdateOutward.Refund.ReasonCode = "" Then
+                                                ' A Reason is stored only after a ReasonCode has
+                                                ' been read in the same Refund, so ReasonCode must
+                                                ' come first. Up to four reasons fill Reason1 to
+                                                ' Reason4 in order; a fifth is ignored.
+                                                If Not objOutwardUpdatePermit.UpdateOutward.Refund.ReasonCode = "" Then
                                                     If Len(objOutwardUpdatePermit.UpdateOutward.Refund.Reason1) = 0 Then
                                                         objOutwardUpdatePermit.UpdateOutward.Refund.Reason1 = xmlBase5.InnerText.Trim()
                                                     ElseIf Len(objOutwardUpdatePermit.UpdateOutward.Refund.Reason2) = 0 Then
@@ -1393,22 +1391,22 @@ Partial Public Class NewTradeNetResponseXML
                                                                     End If
                                                                 Case "cac:AdditionalCASCIdentification"
                                                                     If intSCProductAdditionalCtr < 50 Then
+                                                                        objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals.Add(New ItemCASCProductAdditional())
+                                                                        objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).JobNumber = strJobNumber
+                                                                        objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).CRNumber = strCRNumber
+                                                                        objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).UserID = strUserID
+                                                                        objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).ItemNumber = intItemCtr + 1
+                                                                        objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).SequenceNumber = intSCProductCtr + 1
+                                                                        objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).AdditionalSequenceNumber = intSCProductAdditionalCtr + 1
+                                                                        ' The product code is copied from what has been read
+                                                                        ' so far for this CASC product, so
+                                                                        ' cbc:CASCProductCode must come before
+                                                                        ' cac:AdditionalCASCIdentification. Trim is called
+                                                                        ' on the copied value.
+                                                                        objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).CASCProductCode = objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).CASCProductCode.Trim()
                                                                         For Each xmlBase7 In xmlBase7Child
                                                                             xmlBase8Child = xmlBase7.ChildNodes
                                                                             strMsgTag = xmlBase7.Name
-                                                                            objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals.Add(New ItemCASCProductAdditional())
-                                                                            objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).JobNumber = strJobNumber
-                                                                            objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).CRNumber = strCRNumber
-                                                                            objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).UserID = strUserID
-                                                                            objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).ItemNumber = intItemCtr + 1
-                                                                            objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).SequenceNumber = intSCProductCtr + 1
-                                                                            objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).AdditionalSequenceNumber = intSCProductAdditionalCtr + 1
-                                                                            ' The product code is copied from what has been read
-                                                                            ' so far for this CASC product, so
-                                                                            ' cbc:CASCProductCode must come before
-                                                                            ' cac:AdditionalCASCIdentification. Trim is called
-                                                                            ' on the copied value.
-                                                                            objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).CASCProductCode = objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).CASCProductCode.Trim()
                                                                             Select Case strMsgTag
                                                                                 Case "cbc:CASCCodeOne"
                                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).CASCCodeOne = xmlBase7.InnerText.Trim()
@@ -1424,11 +1422,10 @@ Partial Public Class NewTradeNetResponseXML
                                                                     For Each xmlBase7 In xmlBase7Child
                                                                         xmlBase8Child = xmlBase7.ChildNodes
                                                                         If xmlBase7.Name.Equals("cbc:EndUseLine") Then
-                                                                            If Len(objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).EndUseDescription1) <= 0 Then
-                                                                                objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr).EndUseDescription1 = xmlBase7.InnerText.Trim()
+                                                                            If Len(objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr - 1).EndUseDescription1) <= 0 Then
+                                                                                objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).ItemCASCProductAdditionals(intSCProductAdditionalCtr - 1).EndUseDescription1 = xmlBase7.InnerText.Trim()
                                                                             End If
                                                                         End If
-                                                                        intSCProductAdditionalCtr += 1
                                                                     Next
                                                             End Select
                                                         Next

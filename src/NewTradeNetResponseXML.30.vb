@@ -1659,11 +1659,10 @@ Partial Public Class NewTradeNetResponseXML
                                                                                         xmlBaseTag = xmlItemHPCPC1.Name
 
                                                                                         If xmlBaseTag.Equals("cbc:EndUseLine") Then
-                                                                                            If Len(objItemCASCProduct.ItemCASCProductAdditionals(intHPCPC).EndUseDescription1) <= 0 Then
-                                                                                                objItemCASCProduct.ItemCASCProductAdditionals(intHPCPC).EndUseDescription1 = xmlItemHPCPC1.InnerText.Trim
+                                                                                            If Len(objItemCASCProduct.ItemCASCProductAdditionals(intHPCPC - 1).EndUseDescription1) <= 0 Then
+                                                                                                objItemCASCProduct.ItemCASCProductAdditionals(intHPCPC - 1).EndUseDescription1 = xmlItemHPCPC1.InnerText.Trim
                                                                                             End If
                                                                                         End If
-                                                                                        intHPCPC = intHPCPC + 1
                                                                                     Next
                                                                             End Select
                                                                         End If

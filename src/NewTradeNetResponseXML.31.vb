@@ -1263,17 +1263,17 @@ Partial Public Class NewTradeNetResponseXML
                                                                         End If
                                                                     Case "cac:AdditionalCASCIdentification"
                                                                         If addCISCount < 50 Then
+                                                                            objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals.Add(New TradEPermit.UC.ItemCASCProductAdditional())
+                                                                            objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).JobNumber = strJobNumber
+                                                                            objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).CRNumber = strCRNumber
+                                                                            objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).UserID = strUserID
+                                                                            objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).ItemNumber = indexItem + 1
+                                                                            objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).SequenceNumber = subItemIndex + 1
+                                                                            objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).AdditionalSequenceNumber = addCISCount + 1
+                                                                            objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).CASCProductCode = objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).CASCProductCode.Trim
                                                                             For Each node5 As XmlNode In childNodes4
                                                                                 childNodes5 = node5.ChildNodes
 
-                                                                                objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals.Add(New TradEPermit.UC.ItemCASCProductAdditional())
-                                                                                objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).JobNumber = strJobNumber
-                                                                                objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).CRNumber = strCRNumber
-                                                                                objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).UserID = strUserID
-                                                                                objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).ItemNumber = indexItem + 1
-                                                                                objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).SequenceNumber = subItemIndex + 1
-                                                                                objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).AdditionalSequenceNumber = addCISCount + 1
-                                                                                objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).CASCProductCode = objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).CASCProductCode.Trim
                                                                                 If node5.Name <> "#text" Then
                                                                                     Select Case node5.Name
                                                                                         Case "cbc:CASCCodeOne"
@@ -1291,12 +1291,10 @@ Partial Public Class NewTradeNetResponseXML
                                                                         For Each node5 As XmlNode In childNodes4
                                                                             Select Case node5.Name
                                                                                 Case "cbc:EndUseLine"
-                                                                                    If Len(objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).EndUseDescription1) <= 0 Then
-                                                                                        objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).EndUseDescription1 = node5.InnerText.Trim
+                                                                                    If Len(objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount - 1).EndUseDescription1) <= 0 Then
+                                                                                        objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount - 1).EndUseDescription1 = node5.InnerText.Trim
                                                                                     End If
                                                                             End Select
-
-                                                                            addCISCount = addCISCount + 1
                                                                         Next
                                                                 End Select
                                                             Next

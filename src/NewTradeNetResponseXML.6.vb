@@ -1304,16 +1304,16 @@ Partial Public Class NewTradeNetResponseXML
 
                                                                 Case "cac:AdditionalCASCIdentification"
                                                                     If intItemCASCProductAdditionalRecCount < 5 Then
+                                                                        objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Add(New TradEPermit.UC.ItemCASCProductAdditional)
+                                                                        objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).JobNumber = strJobNumber
+                                                                        objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).CRNumber = strCRNumber
+                                                                        objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).UserID = strUserID
+                                                                        objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).ItemNumber = intItemRecCount + 1
+                                                                        objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).SequenceNumber = intItemCASCProductRecCount + 1
+                                                                        objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).AdditionalSequenceNumber = intItemCASCProductAdditionalRecCount + 1
+                                                                        objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).CASCProductCode = objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).CASCProductCode.Trim
                                                                         For Each xmlNode6 As Xml.XmlNode In xmlNodeList5
                                                                             Dim xmlNodeList6 As System.Xml.XmlNodeList = xmlNode6.ChildNodes
-                                                                            objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Add(New TradEPermit.UC.ItemCASCProductAdditional)
-                                                                            objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).JobNumber = strJobNumber
-                                                                            objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).CRNumber = strCRNumber
-                                                                            objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).UserID = strUserID
-                                                                            objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).ItemNumber = intItemRecCount + 1
-                                                                            objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).SequenceNumber = intItemCASCProductRecCount + 1
-                                                                            objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).AdditionalSequenceNumber = intItemCASCProductAdditionalRecCount + 1
-                                                                            objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).CASCProductCode = objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).CASCProductCode.Trim
                                                                             Select Case xmlNode6.Name
                                                                                 Case "cbc:CASCCodeOne"
                                                                                     objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).CASCCodeOne = xmlNode6.InnerText.Trim
@@ -1328,12 +1328,11 @@ Partial Public Class NewTradeNetResponseXML
                                                                 Case "cac:EndUseDescription"
                                                                     For Each xmlNode6 As Xml.XmlNode In xmlNodeList5
                                                                         If xmlNode6.Name.Equals("cbc:EndUseLine") Then
-                                                                            If Len(objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).EndUseDescription1) <= 0 Then
-                                                                                objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount).EndUseDescription1 = xmlNode6.InnerText.Trim
+                                                                            If Len(objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount - 1).EndUseDescription1) <= 0 Then
+                                                                                objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).ItemCASCProductAdditionals.Item(intItemCASCProductAdditionalRecCount - 1).EndUseDescription1 = xmlNode6.InnerText.Trim
                                                                             End If
                                                                         End If
                                                                     Next
-                                                                    intItemCASCProductAdditionalRecCount += 1
 
                                                             End Select
                                                         Next

@@ -1349,21 +1349,21 @@ Partial Public Class NewTradeNetResponseXML
                                                                     ' At most 50 additional identifications are read for
                                                                     ' a product, counted by addCISCount.
                                                                     If addCISCount < 50 Then
+                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals.Add(New TradEPermit.UC.ItemCASCProductAdditional())
+                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).JobNumber = strJobNumber
+                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).CRNumber = strCRNumber
+                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).UserID = strUserID
+                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).ItemNumber = indexItem + 1
+                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).SequenceNumber = subItemIndex + 1
+                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).AdditionalSequenceNumber = addCISCount + 1
+                                                                        ' Copies the product code read so far.
+                                                                        ' CASCProductCode must come before
+                                                                        ' AdditionalCASCIdentification within the product
+                                                                        ' for the copy to hold that product's code.
+                                                                        objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).CASCProductCode = objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).CASCProductCode.Trim
                                                                         For Each node5 As XmlNode In childNodes4
                                                                             childNodes5 = node5.ChildNodes
 
-                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals.Add(New TradEPermit.UC.ItemCASCProductAdditional())
-                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).JobNumber = strJobNumber
-                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).CRNumber = strCRNumber
-                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).UserID = strUserID
-                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).ItemNumber = indexItem + 1
-                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).SequenceNumber = subItemIndex + 1
-                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).AdditionalSequenceNumber = addCISCount + 1
-                                                                            ' Copies the product code read so far.
-                                                                            ' CASCProductCode must come before
-                                                                            ' AdditionalCASCIdentification within the product
-                                                                            ' for the copy to hold that product's code.
-                                                                            objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).CASCProductCode = objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).CASCProductCode.Trim
                                                                             If node5.Name <> "#text" Then
                                                                                 Select Case node5.Name
                                                                                     Case "cbc:CASCCodeOne"
@@ -1381,12 +1381,10 @@ Partial Public Class NewTradeNetResponseXML
                                                                     For Each node5 As XmlNode In childNodes4
                                                                         Select Case node5.Name
                                                                             Case "cbc:EndUseLine"
-                                                                                If Len(objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).EndUseDescription1) <= 0 Then
-                                                                                    objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount).EndUseDescription1 = node5.InnerText.Trim
+                                                                                If Len(objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount - 1).EndUseDescription1) <= 0 Then
+                                                                                    objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).ItemCASCProductAdditionals(addCISCount - 1).EndUseDescription1 = node5.InnerText.Trim
                                                                                 End If
                                                                         End Select
-
-                                                                        addCISCount = addCISCount + 1
                                                                     Next
                                                             End Select
                                                         Next

@@ -1317,8 +1317,8 @@ Partial Public Class NewTradeNetResponseXML
 																					For Each xmlNode5 As System.Xml.XmlNode In nList5
 																						strNodeName = xmlNode5.Name
 																						If strNodeName.Equals("cbc:EndUseLine") Then
-																							If Len(objInPaymentUpdatePermit.InPayment.Items(intHBCountII).ItemCASCProducts(intHBCountR).ItemCASCProductAdditionals(intHBCountCP).EndUseDescription1) <= 0 Then
-																								objInPaymentUpdatePermit.InPayment.Items(intHBCountII).ItemCASCProducts(intHBCountR).ItemCASCProductAdditionals(intHBCountCP).EndUseDescription1 = xmlNode5.InnerText.Trim
+																							If Len(objInPaymentUpdatePermit.InPayment.Items(intHBCountII).ItemCASCProducts(intHBCountR).ItemCASCProductAdditionals(intHBCountCP - 1).EndUseDescription1) <= 0 Then
+																								objInPaymentUpdatePermit.InPayment.Items(intHBCountII).ItemCASCProducts(intHBCountR).ItemCASCProductAdditionals(intHBCountCP - 1).EndUseDescription1 = xmlNode5.InnerText.Trim
 																							End If
 																						End If
 																					Next

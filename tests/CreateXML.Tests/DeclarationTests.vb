@@ -248,7 +248,8 @@ Public Class DeclarationTests
 
     ''' <summary>
     ''' A received inward payment permit is saved whole by its reader: the approved declaration
-    ''' into the job's rows (the job is the reference date and sequence), and its permit.
+    ''' into the job's rows (the job is the reference date and sequence), with its item's CASC
+    ''' product, and its permit.
     ''' </summary>
     <Fact>
     Public Sub InPaymentPermitResponseSavedWhole()
@@ -258,7 +259,7 @@ Public Class DeclarationTests
         IO.File.WriteAllText(strFolder & "recv.xml", "<TradenetResponse xmlns:cbc=""urn:cbc"" xmlns:cac=""urn:cac"" xmlns:ipt=""urn:ipt""><cbc:RecipientID>R1</cbc:RecipientID>" &
             "<OutboundMessage><ipt:InPaymentPermit><ipt:Declaration><ipt:Header><cbc:CommonAccessReference>IPTPMT</cbc:CommonAccessReference>" &
             "<cac:UniqueReferenceNumber><cbc:ID>CR1</cbc:ID><cbc:Date>20240305</cbc:Date><cbc:SequenceNumeric>1</cbc:SequenceNumeric></cac:UniqueReferenceNumber></ipt:Header>" &
-            "<ipt:Party><cac:ImporterParty><cac:PartyName><cbc:Name>IMPORTER</cbc:Name></cac:PartyName></cac:ImporterParty></ipt:Party></ipt:Declaration>" &
+            "<ipt:Party><cac:ImporterParty><cac:PartyName><cbc:Name>IMPORTER</cbc:Name></cac:PartyName></cac:ImporterParty></ipt:Party><ipt:Item>" & PermitResponseTests.CASCProductElement & "</ipt:Item></ipt:Declaration>" &
             "<cac:Permit><cbc:PermitNumber>PN1</cbc:PermitNumber></cac:Permit></ipt:InPaymentPermit></OutboundMessage></TradenetResponse>")
         CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
 
@@ -267,5 +268,6 @@ Public Class DeclarationTests
         Assert.Equal("PN1", objPermit.HeaderPermitNumber)
         Assert.Equal("IMPORTER", objPermit.HeaderImporterName)
         Assert.Equal("R", objPermit.TradeNetMessageStatus)
+        Assert.Equal("K1 K2 K3 FOR RESEARCH USE|", PermitResponseTests.StoredCASCAdditionals("202403050001"))
     End Sub
 End Class

@@ -32,6 +32,26 @@ Public Class PermitResponseTests
     End Function
 
     ''' <summary>
+    ''' A CASC product with one additional identification and the end-use line after it, as
+    ''' ItemXML writes them.
+    ''' </summary>
+    Friend Const CASCProductElement As String = "<cac:CASCProduct><cbc:CASCProductCode>CP9</cbc:CASCProductCode><cbc:CASCProductQuantity unitCode=""KGM"">5</cbc:CASCProductQuantity>" &
+        "<cac:AdditionalCASCIdentification><cbc:CASCCodeOne>K1</cbc:CASCCodeOne><cbc:CASCCodeTwo>K2</cbc:CASCCodeTwo><cbc:CASCCodeThree>K3</cbc:CASCCodeThree></cac:AdditionalCASCIdentification>" &
+        "<cac:EndUseDescription><cbc:EndUseLine>FOR RESEARCH USE</cbc:EndUseLine></cac:EndUseDescription></cac:CASCProduct>"
+
+    ''' <summary>
+    ''' The job's stored additional CASC identifications: three codes and end-use line, one
+    ''' entry each.
+    ''' </summary>
+    Friend Shared Function StoredCASCAdditionals(ByVal strJobNumber As String) As String
+        Dim strRows As String = ""
+        For Each rowEntry As DataRow In DataAccess.Query("SELECT * FROM ttec_ted_item_casc_product_additional WHERE Job_Number = @Job_Number", "Job_Number", strJobNumber).Rows
+            strRows &= rowEntry("CASC_Code_One").ToString() & " " & rowEntry("CASC_Code_Two").ToString() & " " & rowEntry("CASC_Code_Three").ToString() & " " & rowEntry("End_Use_Description_1").ToString() & "|"
+        Next
+        Return strRows
+    End Function
+
+    ''' <summary>
     ''' Stores the job's sent message of the type (status "S"), as the sender leaves it.
     ''' </summary>
     Friend Shared Sub StoreSent(ByVal strJobNumber As String, ByVal strMessageType As String)
@@ -61,7 +81,8 @@ Public Class PermitResponseTests
     ''' <summary>
     ''' Each permit kind is saved whole by its reader: the declaration under its message type
     ''' with the importer, the permit number, an update permit's update part, and the sent
-    ''' message marked received ("R") and returned. (IPTPMT: DeclarationTests.)
+    ''' message marked received ("R") and returned, and an item's CASC product with its one
+    ''' additional identification and end-use line. (IPTPMT: DeclarationTests.)
     ''' </summary>
     <Theory>
     <InlineData("inp", "InNonPaymentPermit", "INPPMT")>
@@ -74,7 +95,7 @@ Public Class PermitResponseTests
     Public Sub PermitResponseSavedWhole(ByVal strPrefix As String, ByVal strElement As String, ByVal strMessageType As String)
         Dim strFolder As String = TestDatabase.Create()
         StoreSent("202403050001", strMessageType)
-        WriteResponses(strFolder, PermitMessage(strPrefix, strElement, strMessageType, 1, "PN1"))
+        WriteResponses(strFolder, PermitMessage(strPrefix, strElement, strMessageType, 1, "PN1", "<" & strPrefix & ":Item>" & CASCProductElement & "</" & strPrefix & ":Item>"))
         Dim objMessages As TradeNetMessages = CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
 
         Assert.Equal(1, objMessages.Count)
@@ -83,6 +104,7 @@ Public Class PermitResponseTests
         Assert.Equal("PN1", objPermit.HeaderPermitNumber)
         Assert.Equal("IMPORTER", objPermit.HeaderImporterName)
         Assert.Equal("R", objPermit.TradeNetMessageStatus)
+        Assert.Equal("K1 K2 K3 FOR RESEARCH USE|", StoredCASCAdditionals("202403050001"))
         If strMessageType.EndsWith("UPT") Then
             Dim objUpdate As New Update("202403050001", "CR1", "U1", True)
             Assert.Equal("PRG", objUpdate.UpdateIndicatorCode)

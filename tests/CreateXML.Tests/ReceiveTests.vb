@@ -262,8 +262,8 @@ Public Class ReceiveTests
 
     ''' <summary>
     ''' The archive round trip: an inward payment permit, an approval, an error reply, a fee, a
-    ''' rejection and an outward update permit with an item certificate's line (jobs 1 to 6 of 5 March
-    ''' 2024) received, archived by WriteNewTradeNetArchieve one file a job, and the files read back
+    ''' rejection and an outward update permit with an item certificate's line and refund reasons
+    ''' (jobs 1 to 6 of 5 March 2024), both permits' items with a CASC product, received, archived by WriteNewTradeNetArchieve one file a job, and the files read back
     ''' by saveArchiveOutboundMessage into an empty database, dates and times kept.
     ''' </summary>
     <Fact>
@@ -272,7 +272,7 @@ Public Class ReceiveTests
         IO.File.WriteAllText(strFolder & "recv.xml", response("<ipt:InPaymentPermit><ipt:Declaration><ipt:Header><cbc:CommonAccessReference>IPTPMT</cbc:CommonAccessReference>" & mstrUCR &
             "</ipt:Header><ipt:Party><cac:ImporterParty><cac:PartyName><cbc:Name>IMPORTER</cbc:Name></cac:PartyName></cac:ImporterParty></ipt:Party>" &
             "<ipt:Item><cbc:ItemHarmonizedSystemCode>84713000</cbc:ItemHarmonizedSystemCode><cac:TransactionValue><cac:OptionalItemCharge><cbc:Amount currencyID=""SGD"">2.5</cbc:Amount></cac:OptionalItemCharge></cac:TransactionValue>" &
-            "<cac:Tariff><cbc:PreferentialCode>PC1</cbc:PreferentialCode></cac:Tariff></ipt:Item></ipt:Declaration>" &
+            "<cac:Tariff><cbc:PreferentialCode>PC1</cbc:PreferentialCode></cac:Tariff>" & PermitResponseTests.CASCProductElement & "</ipt:Item></ipt:Declaration>" &
             "<cac:Permit><cbc:PermitNumber>PN1</cbc:PermitNumber></cac:Permit></ipt:InPaymentPermit>") &
             response("<app:ApprovalMessage>" & mstrUCR.Replace(">1<", ">2<") & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>APR</cbc:StatusType><cbc:PermitNumber>P2</cbc:PermitNumber>" &
             "<cac:ApprovalCondition><cbc:ConditionCode>C1</cbc:ConditionCode><cbc:FreeText>a</cbc:FreeText></cac:ApprovalCondition></app:ApprovalMessage>") &
@@ -282,7 +282,8 @@ Public Class ReceiveTests
             "<cac:FeeDetail><cbc:FeeAmount currencyID=""SGD"">0.5</cbc:FeeAmount><cbc:FeeDate>20150307</cbc:FeeDate></cac:FeeDetail></fee:FeeMessage>") &
             response("<rej:RejectionMessage>" & mstrUCR.Replace(">1<", ">5<") & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>REJ</cbc:StatusType>" &
             "<cac:RejectionDetail><cbc:ErrorID>R9</cbc:ErrorID><cbc:ErrorDescription>d1</cbc:ErrorDescription></cac:RejectionDetail></rej:RejectionMessage>") &
-            response(PermitResponseTests.PermitMessage("out", "OutwardUpdatePermit", "OUTUPT", 6, "PN6", "<out:Item><cac:ItemCertificate><cac:ItemCertificateDescription><cbc:Line>LINE ONE</cbc:Line></cac:ItemCertificateDescription></cac:ItemCertificate></out:Item>")))
+            response(PermitResponseTests.PermitMessage("out", "OutwardUpdatePermit", "OUTUPT", 6, "PN6", "<out:Item><cac:ItemCertificate><cac:ItemCertificateDescription><cbc:Line>LINE ONE</cbc:Line></cac:ItemCertificateDescription></cac:ItemCertificate>" & PermitResponseTests.CASCProductElement & "</out:Item>").
+            Replace("</cbc:UpdateIndicatorCode>", "</cbc:UpdateIndicatorCode><cac:Refund><cbc:ReasonCode>RC1</cbc:ReasonCode><cbc:Reason>WHY ONE</cbc:Reason><cbc:Reason>WHY TWO</cbc:Reason></cac:Refund>")))
         Dim objReceived As TradeNetMessages = CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
         Assert.Equal(6, objReceived.Count)
         ' An afternoon time, which a 12-hour clock would not keep.
@@ -305,6 +306,7 @@ Public Class ReceiveTests
         objPermit.LoadRecord("202403050001", "CR1", "U1", "IPTPMT")
         Assert.Equal("PN1 IMPORTER R", objPermit.HeaderPermitNumber & " " & objPermit.HeaderImporterName & " " & objPermit.TradeNetMessageStatus)
         Assert.Equal("PC1 2.5", objPermit.InPayment.Items(0).PreferentialCode & " " & objPermit.InPayment.Items(0).OptionalItemChargeAmount)
+        Assert.Equal("K1 K2 K3 FOR RESEARCH USE|", PermitResponseTests.StoredCASCAdditionals("202403050001"))
         Dim objApproval As New ApprovalMessage("202403050002", "CR1", "U1", "STATUS")
         objApproval.LoadRecord("202403050002", "CR1", "U1", "STATUS", "A")
         Assert.Equal("P2 a", objApproval.StatusHeader.PermitNumber & " " & objApproval.StatusMessages(0).MessageDescription1)
@@ -323,5 +325,7 @@ Public Class ReceiveTests
         Dim objOutward As New OutwardUpdatePermit("202403050006", "CR1", "U1")
         objOutward.LoadRecord("202403050006", "CR1", "U1")
         Assert.Equal("LINE ONE", objOutward.Outward.Items(0).ItemCertificate.ItemDescriptions(0).Description1)
+        Assert.Equal("RC1|WHY ONE|WHY TWO", objOutward.UpdateOutward.Refund.ReasonCode & "|" & objOutward.UpdateOutward.Refund.Reason1 & "|" & objOutward.UpdateOutward.Refund.Reason2)
+        Assert.Equal("K1 K2 K3 FOR RESEARCH USE|", PermitResponseTests.StoredCASCAdditionals("202403050006"))
     End Sub
 End Class
