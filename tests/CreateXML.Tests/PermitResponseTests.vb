@@ -39,6 +39,9 @@ Public Class PermitResponseTests
         "<cac:AdditionalCASCIdentification><cbc:CASCCodeOne>K1</cbc:CASCCodeOne><cbc:CASCCodeTwo>K2</cbc:CASCCodeTwo><cbc:CASCCodeThree>K3</cbc:CASCCodeThree></cac:AdditionalCASCIdentification>" &
         "<cac:EndUseDescription><cbc:EndUseLine>FOR RESEARCH USE</cbc:EndUseLine></cac:EndUseDescription></cac:CASCProduct>"
 
+    ''' <summary>An update's refund: a reason code and the two reasons after it, as UpdateXML writes them.</summary>
+    Friend Const RefundElement As String = "<cac:Refund><cbc:ReasonCode>RC1</cbc:ReasonCode><cbc:Reason>WHY ONE</cbc:Reason><cbc:Reason>WHY TWO</cbc:Reason></cac:Refund>"
+
     ''' <summary>
     ''' The job's stored additional CASC identifications: three codes and end-use line, one
     ''' entry each.
@@ -184,7 +187,7 @@ Public Class PermitResponseTests
         Dim strFolder As String = TestDatabase.Create()
         StoreSent("202403050001", "OUTUPT")
         WriteResponses(strFolder, PermitMessage("out", "OutwardUpdatePermit", "OUTUPT", 1, "PN1", "<out:Item><cac:ItemCertificate><cac:ItemCertificateDescription><cbc:Line>LINE ONE</cbc:Line><cbc:Line>LINE TWO</cbc:Line></cac:ItemCertificateDescription></cac:ItemCertificate></out:Item>").
-            Replace("</cbc:UpdateIndicatorCode>", "</cbc:UpdateIndicatorCode><cac:Refund><cbc:ReasonCode>RC1</cbc:ReasonCode><cbc:Reason>WHY ONE</cbc:Reason><cbc:Reason>WHY TWO</cbc:Reason></cac:Refund>"))
+            Replace("</cbc:UpdateIndicatorCode>", "</cbc:UpdateIndicatorCode>" & RefundElement))
         CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
 
         Dim objPermit As Object = loadPermit("202403050001", "OUTUPT")

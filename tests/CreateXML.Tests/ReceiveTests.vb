@@ -263,7 +263,8 @@ Public Class ReceiveTests
     ''' <summary>
     ''' The archive round trip: an inward payment permit, an approval, an error reply, a fee, a
     ''' rejection and an outward update permit with an item certificate's line and refund reasons
-    ''' (jobs 1 to 6 of 5 March 2024), both permits' items with a CASC product, received, archived by WriteNewTradeNetArchieve one file a job, and the files read back
+    ''' (jobs 1 to 6 of 5 March 2024), both permits' items with a CASC product, received,
+    ''' archived by WriteNewTradeNetArchieve one file a job, and the files read back
     ''' by saveArchiveOutboundMessage into an empty database, dates and times kept.
     ''' </summary>
     <Fact>
@@ -283,7 +284,7 @@ Public Class ReceiveTests
             response("<rej:RejectionMessage>" & mstrUCR.Replace(">1<", ">5<") & "<cbc:CommonAccessReference>STATUS</cbc:CommonAccessReference><cbc:StatusType>REJ</cbc:StatusType>" &
             "<cac:RejectionDetail><cbc:ErrorID>R9</cbc:ErrorID><cbc:ErrorDescription>d1</cbc:ErrorDescription></cac:RejectionDetail></rej:RejectionMessage>") &
             response(PermitResponseTests.PermitMessage("out", "OutwardUpdatePermit", "OUTUPT", 6, "PN6", "<out:Item><cac:ItemCertificate><cac:ItemCertificateDescription><cbc:Line>LINE ONE</cbc:Line></cac:ItemCertificateDescription></cac:ItemCertificate>" & PermitResponseTests.CASCProductElement & "</out:Item>").
-            Replace("</cbc:UpdateIndicatorCode>", "</cbc:UpdateIndicatorCode><cac:Refund><cbc:ReasonCode>RC1</cbc:ReasonCode><cbc:Reason>WHY ONE</cbc:Reason><cbc:Reason>WHY TWO</cbc:Reason></cac:Refund>")))
+            Replace("</cbc:UpdateIndicatorCode>", "</cbc:UpdateIndicatorCode>" & PermitResponseTests.RefundElement)))
         Dim objReceived As TradeNetMessages = CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
         Assert.Equal(6, objReceived.Count)
         ' An afternoon time, which a 12-hour clock would not keep.
