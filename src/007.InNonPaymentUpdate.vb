@@ -17,9 +17,8 @@ Public Class InNonPaymentUpdateXML
         sbXML.Append("<" & strNamespace & ":Declaration>")
         sbXML.Append(HeaderXML.WriteHeader(objInNonPaymentUpdate.InNonPayment.Header, objInNonPaymentUpdate.InNonPayment.HeaderRemarks, objInNonPaymentUpdate.InNonPayment.HeaderCustomsProcedureCodes, strNamespace))
         sbXML.Append(CargoXML.WriteCargo(objInNonPaymentUpdate.InNonPayment.Cargo, objInNonPaymentUpdate.InNonPayment.CargoTransportEquipments, strNamespace, objInNonPaymentUpdate.InNonPayment.Header.DeclarationType))
-        ' Only the in-transport output decides whether transport is written. When it is empty,
-        ' out-transport is dropped too, even if it has content.
-        If Len(TransportXML.WriteInTransport(objInNonPaymentUpdate.InNonPayment.Transports, strNamespace)) > 0 Then
+        ' Transport is written when either the in-transport or the out-transport output has content.
+        If Len(TransportXML.WriteInTransport(objInNonPaymentUpdate.InNonPayment.Transports, strNamespace)) > 0 OrElse Len(TransportXML.WriteOutTransport(objInNonPaymentUpdate.InNonPayment.Transports, strNamespace)) > 0 Then
             sbXML.Append(TransportXML.WriteTransportHeader(strNamespace))
             sbXML.Append(TransportXML.WriteInTransport(objInNonPaymentUpdate.InNonPayment.Transports, strNamespace))
             sbXML.Append(TransportXML.WriteOutTransport(objInNonPaymentUpdate.InNonPayment.Transports, strNamespace))
