@@ -257,6 +257,10 @@ Public Class CargoXML
         Return strReturnArr
     End Function
 
+    Private Shared Function UnescapeXml(ByVal strInput As String) As String
+        Return strInput.Replace("&gt;", ">").Replace("&lt;", "<").Replace("&apos;", "'").Replace("&quot;", """").Replace("&amp;", "&")
+    End Function
+
     ''' <summary>
     ''' Function to write Cargo information in XML for Report generation
     ''' </summary>
@@ -277,6 +281,7 @@ Public Class CargoXML
         Dim strDBType As String = CalnoRixRegReader.getDatabaseType()
 
         Dim objStringBuilder As New System.Text.StringBuilder
+        Try
         Select Case strDBType
             Case "SQLEXPRESS"
                 strConn = CalnoRixRegReader.getConnString(strDBType, "")
@@ -354,15 +359,17 @@ Public Class CargoXML
             strPlaceDesc = ""
         End If
 
-        ' When ReleaseLocationNameAddress is empty, strString still holds the escaped short code,
-        ' so that code is what gets split into the name lines below.
+        ' When ReleaseLocationNameAddress is empty, the looked-up place description is what
+        ' gets split into the name lines below.
         If Len(objCargo.ReleaseLocationNameAddress) > 0 Then
             strString = objCargo.ReleaseLocationNameAddress
+        Else
+            strString = UnescapeXml(strPlaceDesc)
         End If
 
         Dim iCntrRelLoc As Integer = 0
-        ' When both the name and the short code are empty, the eight numbered tags are still
-        ' written, all empty.
+        ' When both the name and the place description are empty, the eight numbered tags are
+        ' still written, all empty.
         If strString.Equals("") Then
             For iCntrRelLoc = 1 To 8
                 objStringBuilder.Append("<cbc:ReleaseLocationName" & iCntrRelLoc & "></cbc:ReleaseLocationName" & iCntrRelLoc & ">")
@@ -441,10 +448,12 @@ Public Class CargoXML
                 objSqlConn2.Close()
         End Select
 
-        ' This is the same fallback as for the release name: with no name, the escaped receipt
-        ' short code is split instead.
+        ' This is the same fallback as for the release name: with no name, the receipt place
+        ' description is split instead.
         If Len(objCargo.ReceiptLocationNameAddress) > 0 Then
             strString = objCargo.ReceiptLocationNameAddress
+        Else
+            strString = UnescapeXml(strPlaceDesc)
         End If
 
         Dim iLocCntr As Integer = 0
@@ -565,6 +574,12 @@ Public Class CargoXML
             objStringBuilder.Append("<cbc:SealID></cbc:SealID>")
             objStringBuilder.Append("</cbc:TransportEquipment>")
         End If
+        Finally
+            If objSqlCommand IsNot Nothing Then objSqlCommand.Dispose()
+            If objSqlConn IsNot Nothing Then objSqlConn.Dispose()
+            If objSqlCommand2 IsNot Nothing Then objSqlCommand2.Dispose()
+            If objSqlConn2 IsNot Nothing Then objSqlConn2.Dispose()
+        End Try
 
         Return objStringBuilder.ToString
     End Function
