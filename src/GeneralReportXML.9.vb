@@ -107,7 +107,7 @@ Partial Public Class GeneralReportXml
             cmdTP.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
             ' This query reuses the same parameter as Company Name 1. A missing row gives an empty
             ' CompanyName2 element.
-            strCompanyName = CStr(cmdTP.ExecuteScalar)
+            strCompanyName = TryCast(cmdTP.ExecuteScalar, String)
             If Not strCompanyName Is Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace("""", "&quot;")
@@ -123,7 +123,7 @@ Partial Public Class GeneralReportXml
             cmdTP.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
             ' This query reuses the same parameter again. A missing row gives an empty
             ' CompanyName3 element.
-            strCompanyName = CStr(cmdTP.ExecuteScalar)
+            strCompanyName = TryCast(cmdTP.ExecuteScalar, String)
             If Not strCompanyName Is Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace("""", "&quot;")
@@ -358,11 +358,11 @@ Partial Public Class GeneralReportXml
                 ' reads only the leading numeric part and returns 0 for an empty or non-numeric
                 ' string, so an amount it cannot read adds nothing. For example, "12.50" plus "3"
                 ' gives "15.5".
-                strTotalCustomsDuty = (Val(strTotalCustomsDuty) + Val(objPermit.HeaderTotalCustomsDutyAmount)).ToString
-                strTotalExciseDuty = (Val(strTotalExciseDuty) + Val(objPermit.HeaderTotalExciseDutyAmount)).ToString
-                strTotalCIFFOB = (Val(strTotalCIFFOB) + Val(objPermit.HeaderTotalCIFFOB)).ToString
-                strTotalGST = (Val(strTotalGST) + Val(objPermit.HeaderTotalGST)).ToString
-                strTotalAmountPaid = (Val(strTotalAmountPaid) + Val(objPermit.HeaderTotalAmountPaid)).ToString
+                strTotalCustomsDuty = (Val(strTotalCustomsDuty) + Val(objPermit.HeaderTotalCustomsDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotalExciseDuty = (Val(strTotalExciseDuty) + Val(objPermit.HeaderTotalExciseDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotalCIFFOB = (Val(strTotalCIFFOB) + Val(objPermit.HeaderTotalCIFFOB)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotalGST = (Val(strTotalGST) + Val(objPermit.HeaderTotalGST)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotalAmountPaid = (Val(strTotalAmountPaid) + Val(objPermit.HeaderTotalAmountPaid)).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 ' The running totals are updated before the element closes. The per-permit values
                 ' above are unaffected, because only the totals change here.
                 dscStringBuilder.Append("</TradeNetMessage>")
