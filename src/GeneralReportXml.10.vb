@@ -102,7 +102,7 @@ Partial Public Class GeneralReportXml
             End If
             ' The CR number parameter added above is reused here, so only the column changes.
             cmd.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CRNumber"
-            strCompanyName = cmd.ExecuteScalar
+            strCompanyName = TryCast(cmd.ExecuteScalar, String)
             If (Not strCompanyName Is Nothing) Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace(Chr(34), "&quot;")
@@ -114,7 +114,7 @@ Partial Public Class GeneralReportXml
                 strXML.Append("<CompanyName2></CompanyName2>")
             End If
             cmd.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CRNumber"
-            strCompanyName = cmd.ExecuteScalar
+            strCompanyName = TryCast(cmd.ExecuteScalar, String)
             If (Not strCompanyName Is Nothing) Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace(Chr(34), "&quot;")
@@ -506,11 +506,11 @@ Partial Public Class GeneralReportXml
                     ' The parameter added in the first lookup is reused for this and the next
                     ' query.
                     cmdSS.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CRNumber"
-                    strCompanyName = cmdSS.ExecuteScalar
+                    strCompanyName = TryCast(cmdSS.ExecuteScalar, String)
 
                 Case "SQLite"
                     cmdSL.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CRNumber"
-                    strCompanyName = cmdSL.ExecuteScalar
+                    strCompanyName = TryCast(cmdSL.ExecuteScalar, String)
 
             End Select
 
@@ -529,11 +529,11 @@ Partial Public Class GeneralReportXml
             Select Case strDatabaseType
                 Case "SQLEXPRESS"
                     cmdSS.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CRNumber"
-                    strCompanyName = cmdSS.ExecuteScalar
+                    strCompanyName = TryCast(cmdSS.ExecuteScalar, String)
 
                 Case "SQLite"
                     cmdSL.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CRNumber"
-                    strCompanyName = cmdSL.ExecuteScalar
+                    strCompanyName = TryCast(cmdSL.ExecuteScalar, String)
 
             End Select
 
@@ -549,8 +549,8 @@ Partial Public Class GeneralReportXml
             End If
 
 
-            ' strUserID must not be Nothing. It is escaped here, although the per-entry UserID
-            ' values in the body are not.
+            ' strUserID must not be Nothing. It is escaped here, as are the per-entry UserID
+            ' values in the body.
             strParse = strUserID.Replace("&", "&amp;").Trim
             strParse = strParse.Replace(Chr(34), "&quot;")
             strParse = strParse.Replace(Chr(39), "&apos;")
@@ -567,18 +567,17 @@ Partial Public Class GeneralReportXml
 
 
                 strXML.Append("<AuditTrail>")
-                ' Audit entry fields are appended without entity escaping. A function name or
-                ' action containing "&" or "<" would produce invalid XML.
-                strXML.Append("<UserID>" & objAuditTrail.UserID & "</UserID>")
-                strXML.Append("<FunctionName>" & objAuditTrail.FunctionName & "</FunctionName>")
-                strXML.Append("<Action>" & objAuditTrail.Action & "</Action>")
+                ' User ID, function name and action are entity-escaped before being appended.
+                strXML.Append("<UserID>" & System.Security.SecurityElement.Escape(objAuditTrail.UserID) & "</UserID>")
+                strXML.Append("<FunctionName>" & System.Security.SecurityElement.Escape(objAuditTrail.FunctionName) & "</FunctionName>")
+                strXML.Append("<Action>" & System.Security.SecurityElement.Escape(objAuditTrail.Action) & "</Action>")
                 ' ExecutionDateTime is written in whatever text form the value converts to. No
                 ' fixed date format is applied here.
                 strXML.Append("<ExecutionDateTime>" & objAuditTrail.ExecutionDateTime & "</ExecutionDateTime></AuditTrail>")
 
             Next
 
-            If strXML.ToString.IndexOf("<UserID>") < 1 Then
+            If strXML.ToString.IndexOf("<AuditTrail>") < 0 Then
                 strXML.Append("<AuditTrail><UserID></UserID><ExecutionDateTime></ExecutionDateTime><FunctionName></FunctionName><Action></Action></AuditTrail>")
             End If
 
@@ -606,9 +605,9 @@ Partial Public Class GeneralReportXml
             ' above.
             Select Case strDatabaseType
                 Case "SQLEXPRESS"
-                    connSS.Close()
+                    If connSS IsNot Nothing Then connSS.Close()
                 Case "SQLite"
-                    connSL.Close()
+                    If connSL IsNot Nothing Then connSL.Close()
             End Select
             objAuditTrails = Nothing
         End Try
