@@ -114,17 +114,18 @@ Partial Public Class GeneralReportXml
 
             'Start Write Out To xml
             Dim stb As New StringBuilder
-            ' Each value is concatenated into the markup as it stands. The file always holds
+            ' Values that may hold markup characters are escaped before they are concatenated
+            ' into the markup. The file always holds
             ' exactly one UpdateReport inside UpdateReports, in this element order.
             stb.Append("<UpdateReports><UpdateReport>")
-            stb.Append("<JobNumber>" & strJobNumber & "</JobNumber>")
+            stb.Append("<JobNumber>" & System.Security.SecurityElement.Escape(strJobNumber) & "</JobNumber>")
             stb.Append("<MessageType>" & strMessageType & "</MessageType>")
-            stb.Append("<DeclarationType>" & strPermitDeclarationType & "</DeclarationType>")
+            stb.Append("<DeclarationType>" & System.Security.SecurityElement.Escape(strPermitDeclarationType) & "</DeclarationType>")
             stb.Append("<ApprovalDate>" & strApprovalDate & "</ApprovalDate>")
             stb.Append("<PermitNo>" & strPermitNumber & "</PermitNo>")
             stb.Append("<Status>" & strPermitStatus & "</Status>")
             stb.Append("<Update>" & strUpdate & "</Update>")
-            stb.Append("<ReferenceFrom>" & strReferenceFrom & "</ReferenceFrom>")
+            stb.Append("<ReferenceFrom>" & System.Security.SecurityElement.Escape(strReferenceFrom) & "</ReferenceFrom>")
             stb.Append("<TOTCustomsDuty>" & strTotCustomsDuty & "</TOTCustomsDuty>")
             stb.Append("<TOTExciseDutyAmt>" & strTotExciseDuty & "</TOTExciseDutyAmt>")
             stb.Append("<TOTGSTAmt>" & strTotGST & "</TOTGSTAmt>")
@@ -148,6 +149,7 @@ Partial Public Class GeneralReportXml
             objFiles.Close()
 
         Catch ex As Exception
+            Throw
         Finally
 
         End Try
