@@ -180,13 +180,13 @@ Partial Public Class GeneralReportXml
                     SqlCommand.Parameters.AddWithValue("@CompanyCRNumber", If(strCompanyCRNumber, ""))
                     ' strCompanyName1 is reused for the second name line. It is overwritten by
                     ' this query before the Nothing check, so no value carries over from name 1.
-                    strCompanyName1 = SqlCommand.ExecuteScalar
+                    strCompanyName1 = TryCast(SqlCommand.ExecuteScalar, String)
 
                 Case "SQLite"
                     sqliteCmd.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
                     sqliteCmd.Parameters.Clear()
                     sqliteCmd.Parameters.AddWithValue("@CompanyCRNumber", If(strCompanyCRNumber, ""))
-                    strCompanyName1 = sqliteCmd.ExecuteScalar
+                    strCompanyName1 = TryCast(sqliteCmd.ExecuteScalar, String)
 
             End Select
 
@@ -211,13 +211,13 @@ Partial Public Class GeneralReportXml
                     SqlCommand.Parameters.AddWithValue("@CompanyCRNumber", If(strCompanyCRNumber, ""))
                     ' Third reuse of strCompanyName1. The value read here is the only one the
                     ' check below sees.
-                    strCompanyName1 = SqlCommand.ExecuteScalar
+                    strCompanyName1 = TryCast(SqlCommand.ExecuteScalar, String)
 
                 Case "SQLite"
                     sqliteCmd.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
                     sqliteCmd.Parameters.Clear()
                     sqliteCmd.Parameters.AddWithValue("@CompanyCRNumber", If(strCompanyCRNumber, ""))
-                    strCompanyName1 = sqliteCmd.ExecuteScalar
+                    strCompanyName1 = TryCast(sqliteCmd.ExecuteScalar, String)
 
             End Select
 
@@ -265,6 +265,7 @@ Partial Public Class GeneralReportXml
                     Case "IPTUPD"
 
                         strDocumentStatus = ""
+                        strStatus = "Not Approved"
 
                         ' The same job number, CR number and user ID go to the constructor and to
                         ' LoadRecord below, together with the message type.
@@ -745,6 +746,7 @@ Partial Public Class GeneralReportXml
                     Case "INPUPD"
 
                         strDocumentStatus = ""
+                        strStatus = "Not Approved"
 
                         ' INPUPD follows the IPTUPD layout, with InNonPayment in place of
                         ' InPayment for the declaration, status and totals.
@@ -1165,6 +1167,7 @@ Partial Public Class GeneralReportXml
                     Case "OUTUPD"
 
                         strDocumentStatus = ""
+                        strStatus = "Not Approved"
 
                         ' OUTUPD follows the other UPD types, using the Outward record for the
                         ' declaration, status and totals.
@@ -1580,6 +1583,7 @@ Partial Public Class GeneralReportXml
                     Case "TNPUPD"
 
                         strDocumentStatus = ""
+                        strStatus = "Not Approved"
 
                         ' TNPUPD follows the other UPD types, using the TranshipmentMovement
                         ' record.
