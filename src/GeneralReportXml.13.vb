@@ -323,7 +323,7 @@ Partial Public Class GeneralReportXml
                         strSubServiceID = strSubServiceID.Replace(">", "&gt;")
 
                         sbOut.Append("<DeclarationType>" & strSubServiceID.Trim & "</DeclarationType>")
-                        sbOut.Append("<UpdateIndicator>" & strUpdateIndicatorStatus.Trim & " </UpdateIndicator>")
+                        sbOut.Append("<UpdateIndicator>" & strUpdateIndicatorStatus.Trim & "</UpdateIndicator>")
                         sbOut.Append("<ApprovalDate>" & objInPaymentUpdatePermit.HeaderApprovalDate & "</ApprovalDate>")
                         sbOut.Append("<PermitNo>" & objInPaymentUpdatePermit.HeaderPermitNumber & "</PermitNo>")
                         sbOut.Append("<Status>" & strStatus.Trim & "</Status>")
@@ -1453,7 +1453,13 @@ Partial Public Class GeneralReportXml
                         sbOut.Append("<InTrayReport>")
 
                         sbOut.Append("<JobNumber>" & objApprovalMessage.HeaderJobNumber & "</JobNumber>")
-                        sbOut.Append("<UserID>" & objApprovalMessage.HeaderUserID & "</UserID>")
+                        strServiceID = objApprovalMessage.HeaderUserID.Replace("&", "&amp;").Trim
+                        strServiceID = strServiceID.Replace("""", "&quot;")
+                        strServiceID = strServiceID.Replace("'", "&apos;")
+                        strServiceID = strServiceID.Replace("<", "&lt;")
+                        strServiceID = strServiceID.Replace(">", "&gt;")
+
+                        sbOut.Append("<UserID>" & strServiceID.Trim & "</UserID>")
                         sbOut.Append("<MessageType>" & strMessageType.Trim & "</MessageType>")
                         sbOut.Append("<DeclarationType>" & "" & "</DeclarationType>")
                         sbOut.Append("<UpdateIndicator>" & "" & "</UpdateIndicator>")
