@@ -176,10 +176,11 @@ Partial Public Class GeneralReportXml
             End If
             ' A StreamWriter given only a path writes UTF-8 without a byte order mark, which
             ' matches the encoding named in the declaration.
-            Dim objStreamWriter As New StreamWriter(strSaveLocation)
-            objStreamWriter.Write(objMessageXml)
-            ' Close flushes the buffered text; the file is complete only after this line returns.
-            objStreamWriter.Close()
+            Using objStreamWriter As New StreamWriter(strSaveLocation)
+                objStreamWriter.Write(objMessageXml)
+                ' Close flushes the buffered text; the file is complete only after this line returns.
+                objStreamWriter.Close()
+            End Using
         Catch ex As Exception
             ' Any failure is passed on to the caller, including a NullReferenceException from a
             ' missing header field. The file is written only after the loop has finished, so a
