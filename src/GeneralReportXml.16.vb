@@ -416,9 +416,8 @@ Partial Public Class GeneralReportXml
                 ' PermitApprovalDate. Both come from the linked Permit, so every fee message must
                 ' have one.
                 builder.Append("<ApprovalDate>" & objFeeMessage.Permit.PermitApprovalDateTime & "</ApprovalDate>")
-                ' Unlike the other in-tray reports, the permit element here is named PermitNumber
-                ' rather than PermitNo.
-                Builder.Append("<PermitNumber>" & objFeeMessage.HeaderPermitNumber & "</PermitNumber>")
+                ' As in the other in-tray reports, the permit element here is named PermitNo.
+                Builder.Append("<PermitNo>" & objFeeMessage.HeaderPermitNumber & "</PermitNo>")
                 Builder.Append("<Status>" & strStatus.Trim() & "</Status>")
 
                 Builder.Append("<DateReceived>" & objFeeMessage.Permit.PermitApprovalDate & "</DateReceived>")
