@@ -480,7 +480,7 @@ Partial Public Class GeneralReportXml
             ' The same parameter and connection serve this query. Each name column is read in its
             ' own round trip.
             sqlCmd.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = sqlCmd.ExecuteScalar
+            strCompanyName = TryCast(sqlCmd.ExecuteScalar, String)
             If Not strCompanyName Is Nothing Then
                 'Escape Char for '&' when come across special char
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim()
@@ -494,7 +494,7 @@ Partial Public Class GeneralReportXml
                 sbContent.Append("<CompanyName2></CompanyName2>")
             End If
             sqlCmd.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = sqlCmd.ExecuteScalar
+            strCompanyName = TryCast(sqlCmd.ExecuteScalar, String)
             If Not strCompanyName Is Nothing Then
                 'Escape Char for '&' when come across special char
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim()
@@ -625,7 +625,7 @@ Partial Public Class GeneralReportXml
                 sbContent.Append("<CompanyName1></CompanyName1>")
             End If
             sqlCmd.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = sqlCmd.ExecuteScalar
+            strCompanyName = TryCast(sqlCmd.ExecuteScalar, String)
             If Not strCompanyName Is Nothing Then
                 'Escape Char for '&' when come across special char
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim()
@@ -639,7 +639,7 @@ Partial Public Class GeneralReportXml
                 sbContent.Append("<CompanyName2></CompanyName2>")
             End If
             sqlCmd.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = sqlCmd.ExecuteScalar
+            strCompanyName = TryCast(sqlCmd.ExecuteScalar, String)
             If Not strCompanyName Is Nothing Then
                 'Escape Char for '&' when come across special char
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim()
