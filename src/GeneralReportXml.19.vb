@@ -56,15 +56,15 @@ Partial Public Class GeneralReportXml
         ' is absent, the user sees a configuration message and the method returns at once. In that
         ' case no database connection is opened and no record is loaded. The file must also hold a
         ' root element. Every case loads the file and appends to DocumentElement. A file that
-        ' exists but has no root fails at Load, and the entry is dropped through the empty Catch.
+        ' exists but has no root fails at Load, and the entry is dropped and reported by the Catch.
         If File.Exists(strRegPath) Then
         Else
             MessageBox.Show("Please Check Configuration.", "No Reply/Status")
             Exit Sub
         End If
 
-        ' All database and file work sits inside this Try. The Catch does nothing, so any
-        ' exception ends the call without a message to the user. That covers a failed Open, a
+        ' All database and file work sits inside this Try. The Catch shows the error, so any
+        ' exception ends the call with a message to the user. That covers a failed Open, a
         ' failed record load, an unreadable file and a missing root element. Each case calls Save
         ' only after its whole entry is built in memory. A failure at any point before Save
         ' therefore leaves the file exactly as it was.
@@ -1824,10 +1824,12 @@ Partial Public Class GeneralReportXml
                     objFeeMessage = Nothing
             End Select
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "No Reply/Status")
         Finally
             ' These lines run whether the case succeeded, failed or matched nothing. When a case
             ' succeeded, xmlDoc has already been written by Save, so dropping the reference loses
             ' nothing.
+            sqlConnect.Dispose()
             sqlConnect = Nothing
             xmlDoc = Nothing
             ' objTradeNetMessage is passed ByVal. Clearing it here affects only this method's copy
