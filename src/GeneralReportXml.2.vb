@@ -68,7 +68,7 @@ Partial Public Class GeneralReportXml
             sqlComm.CommandText = "SELECT Company_Name_1 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
             ' ExecuteScalar returns Nothing when no party row matches the CR number, and that case
             ' writes an empty CompanyName1 element.
-            strCompanyName = sqlComm.ExecuteScalar
+            strCompanyName = Convert.ToString(sqlComm.ExecuteScalar)
             If strCompanyName IsNot Nothing Then
                 ' The ampersand has to be replaced before the other four characters. If it came
                 ' later, the "&" inside the entities added for quotes and angle brackets would be
@@ -86,7 +86,7 @@ Partial Public Class GeneralReportXml
             ' Same lookup as above for the second name line, with the same empty element when no
             ' row matches.
             sqlComm.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = sqlComm.ExecuteScalar
+            strCompanyName = Convert.ToString(sqlComm.ExecuteScalar)
             If strCompanyName IsNot Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace("""", "&quot;")
@@ -99,7 +99,7 @@ Partial Public Class GeneralReportXml
             End If
             ' Same lookup for the third name line.
             sqlComm.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = sqlComm.ExecuteScalar
+            strCompanyName = Convert.ToString(sqlComm.ExecuteScalar)
             If Not strCompanyName Is Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace("""", "&quot;")
@@ -291,11 +291,11 @@ Partial Public Class GeneralReportXml
                 ' Val reads the leading number of a string and treats an empty string as 0, so a
                 ' permit with a blank amount adds nothing. For example, "12.5" plus "3.25" stores
                 ' "15.75".
-                strTotalCustomsDutyAmount = (Val(strTotalCustomsDutyAmount) + Val(objInPaymentPermit.HeaderTotalCustomsDutyAmount)).ToString
-                strTotalExciseDutyAmount = (Val(strTotalExciseDutyAmount) + Val(objInPaymentPermit.HeaderTotalExciseDutyAmount)).ToString
-                strTotalCiffobAmount = (Val(strTotalCiffobAmount) + Val(objInPaymentPermit.HeaderTotalCIFFOB)).ToString
-                strTotalGstAmount = (Val(strTotalGstAmount) + Val(objInPaymentPermit.HeaderTotalGST)).ToString
-                strTotalAmountPaid = (Val(strTotalAmountPaid) + Val(objInPaymentPermit.HeaderTotalAmountPaid)).ToString
+                strTotalCustomsDutyAmount = (Val(strTotalCustomsDutyAmount) + Val(objInPaymentPermit.HeaderTotalCustomsDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotalExciseDutyAmount = (Val(strTotalExciseDutyAmount) + Val(objInPaymentPermit.HeaderTotalExciseDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotalCiffobAmount = (Val(strTotalCiffobAmount) + Val(objInPaymentPermit.HeaderTotalCIFFOB)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotalGstAmount = (Val(strTotalGstAmount) + Val(objInPaymentPermit.HeaderTotalGST)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotalAmountPaid = (Val(strTotalAmountPaid) + Val(objInPaymentPermit.HeaderTotalAmountPaid)).ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 sb.Append("</TradeNetMessage>")
             Next
@@ -319,10 +319,11 @@ Partial Public Class GeneralReportXml
             strXmlFile = CalnoRixRegReader.getDatabaseDirectory() & "SubmittedDeclarationReport.xml"
             If File.Exists(strXmlFile) Then File.Delete(strXmlFile)
             ' create xml file
-            Dim xmlFile As New StreamWriter(strXmlFile)
-            ' Write receives the StringBuilder itself, and its text is produced through ToString.
-            xmlFile.Write(sb)
-            xmlFile.Close()
+            Using xmlFile As New StreamWriter(strXmlFile)
+                ' Write receives the StringBuilder itself, and its text is produced through ToString.
+                xmlFile.Write(sb)
+                xmlFile.Close()
+            End Using
 
 
         Catch ex As Exception
