@@ -151,9 +151,12 @@ Partial Public Class GeneralReportXml
         ' declaration at the top. On .NET Framework 4.5, Write(sbSQL) takes the Object
         ' overload and writes the builder's ToString() text.
         Dim wrFile As StreamWriter = New StreamWriter(strPath)
-        wrFile.Write(sbSQL)
-        'close the stream
-        wrFile.Close()
+        Try
+            wrFile.Write(sbSQL)
+        Finally
+            'close the stream
+            wrFile.Close()
+        End Try
 
     End Sub
 #End Region
