@@ -20,8 +20,8 @@ Partial Public Class GeneralReportXml
         Dim xmlbuilder As New System.Text.StringBuilder
         Dim strLine As String = ""
         ' The running totals are kept as text and re-read with Val after each permit. Val always
-        ' reads "." as the decimal point, so the sums carry over correctly only while the current
-        ' culture's ToString also writes ".".
+        ' reads "." as the decimal point, so the sums are written back with the invariant
+        ' culture, which also writes ".".
         Dim strTotal1 As String = "0.00"
         Dim strTotal2 As String = "0.00"
         Dim strTotal3 As String = "0.00"
@@ -91,7 +91,7 @@ Partial Public Class GeneralReportXml
             End If
 
             cmd.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName1 = cmd.ExecuteScalar
+            strCompanyName1 = Convert.ToString(cmd.ExecuteScalar)
 
             If Not strCompanyName1 Is Nothing Then
                 strCompanyName1 = strCompanyName1.Replace("&", "&amp;").Trim
@@ -105,7 +105,7 @@ Partial Public Class GeneralReportXml
             End If
 
             cmd.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName1 = cmd.ExecuteScalar
+            strCompanyName1 = Convert.ToString(cmd.ExecuteScalar)
 
             If Not strCompanyName1 Is Nothing Then
                 strCompanyName1 = strCompanyName1.Replace("&", "&amp;").Trim
@@ -310,11 +310,11 @@ Partial Public Class GeneralReportXml
                 ' Val reads up to the first character it cannot parse and returns 0 for an empty
                 ' string. For example, "1,234.50" adds 1 and "" adds 0. The totals accumulate as
                 ' Double.
-                strTotal1 = (Val(strTotal1) + Val(objTempPermit.HeaderTotalCustomsDutyAmount)).ToString
-                strTotal2 = (Val(strTotal2) + Val(objTempPermit.HeaderTotalExciseDutyAmount)).ToString
-                strTotal3 = (Val(strTotal3) + Val(objTempPermit.HeaderTotalCIFFOB)).ToString
-                strTotal5 = (Val(strTotal5) + Val(objTempPermit.HeaderTotalGST)).ToString
-                strTotal6 = (Val(strTotal6) + Val(objTempPermit.HeaderTotalAmountPaid)).ToString
+                strTotal1 = (Val(strTotal1) + Val(objTempPermit.HeaderTotalCustomsDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotal2 = (Val(strTotal2) + Val(objTempPermit.HeaderTotalExciseDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotal3 = (Val(strTotal3) + Val(objTempPermit.HeaderTotalCIFFOB)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotal5 = (Val(strTotal5) + Val(objTempPermit.HeaderTotalGST)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotal6 = (Val(strTotal6) + Val(objTempPermit.HeaderTotalAmountPaid)).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 xmlbuilder.Append("</TradeNetMessage>")
 
             Next
