@@ -92,7 +92,7 @@ Partial Public Class GeneralReportXml
             ' This query uses the same @CRNumber parameter as the first one. The three name
             ' columns are fetched separately, so each can be missing independently.
             cmdSelect.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CRNumber"
-            strTextHolder = cmdSelect.ExecuteScalar()
+            strTextHolder = TryCast(cmdSelect.ExecuteScalar(), String)
             If strTextHolder IsNot Nothing Then
                 strTextHolder = strTextHolder.Replace("&", "&amp;").Trim
                 strTextHolder = strTextHolder.Replace("""", "&quot;")
@@ -105,7 +105,7 @@ Partial Public Class GeneralReportXml
             End If
 
             cmdSelect.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CRNumber"
-            strTextHolder = cmdSelect.ExecuteScalar()
+            strTextHolder = TryCast(cmdSelect.ExecuteScalar(), String)
             If strTextHolder IsNot Nothing Then
                 strTextHolder = strTextHolder.Replace("&", "&amp;").Trim
                 strTextHolder = strTextHolder.Replace("""", "&quot;")
@@ -328,11 +328,11 @@ Partial Public Class GeneralReportXml
                 ' reads only the leading numeric part and always uses "." as the decimal point. An
                 ' empty or non-numeric amount counts as 0, and "12.50abc" counts as 12.5. For
                 ' example, "0.00" plus "12.50" gives 12.5, stored as "12.5".
-                strGrandTotalCustomsDutyAmount = (Val(strGrandTotalCustomsDutyAmount) + Val(obj.HeaderTotalCustomsDutyAmount)).ToString
-                strGrandTotalExciseDutyAmount = (Val(strGrandTotalExciseDutyAmount) + Val(obj.HeaderTotalExciseDutyAmount)).ToString
-                strGrandTotalCIFFOBAmount = (Val(strGrandTotalCIFFOBAmount) + Val(obj.HeaderTotalCIFFOB)).ToString
-                strGrandTotalGSTAmount = (Val(strGrandTotalGSTAmount) + Val(obj.HeaderTotalGST)).ToString
-                strGrandTotalAmountPaid = (Val(strGrandTotalAmountPaid) + Val(obj.HeaderTotalAmountPaid)).ToString
+                strGrandTotalCustomsDutyAmount = (Val(strGrandTotalCustomsDutyAmount) + Val(obj.HeaderTotalCustomsDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strGrandTotalExciseDutyAmount = (Val(strGrandTotalExciseDutyAmount) + Val(obj.HeaderTotalExciseDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strGrandTotalCIFFOBAmount = (Val(strGrandTotalCIFFOBAmount) + Val(obj.HeaderTotalCIFFOB)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strGrandTotalGSTAmount = (Val(strGrandTotalGSTAmount) + Val(obj.HeaderTotalGST)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strGrandTotalAmountPaid = (Val(strGrandTotalAmountPaid) + Val(obj.HeaderTotalAmountPaid)).ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 sbXml.Append("</TradeNetMessage>")
             Next
