@@ -120,7 +120,7 @@ Partial Public Class GeneralReportXml
 
             sqlCom.CommandText = "SELECT Company_Name_2 FROM ttec_party " & _
                       "WHERE Company_CR_Number = @CompanyCRNumber"
-            strName = sqlCom.ExecuteScalar
+            strName = Convert.ToString(sqlCom.ExecuteScalar)
 
             If Not strName Is Nothing Then
                 strName = strName.Replace("&", "&amp;").Trim
@@ -136,7 +136,7 @@ Partial Public Class GeneralReportXml
 
             sqlCom.CommandText = "SELECT Company_Name_3 FROM ttec_party " & _
                                    "WHERE Company_CR_Number = @CompanyCRNumber"
-            strName = sqlCom.ExecuteScalar
+            strName = Convert.ToString(sqlCom.ExecuteScalar)
 
             If Not strName Is Nothing Then
                 strName = strName.Replace("&", "&amp;").Trim
@@ -362,11 +362,11 @@ Partial Public Class GeneralReportXml
                 ' Val reads only the leading numeric part of its input and gives 0 when there
                 ' is none, so an empty or non-numeric amount adds nothing. For example,
                 ' "12.50" plus "7.5" gives 20.
-                strGrandTotalCusDutyAmt = (Val(strGrandTotalCusDutyAmt) + Val(objInPayment.HeaderTotalCustomsDutyAmount)).ToString
-                strGrandTotalExeDutyAmt = (Val(strGrandTotalExeDutyAmt) + Val(objInPayment.HeaderTotalExciseDutyAmount)).ToString
-                strGrandTotalCIFFOBAmt = (Val(strGrandTotalCIFFOBAmt) + Val(objInPayment.HeaderTotalCIFFOB)).ToString
-                strGrandTotalGSTAmt = (Val(strGrandTotalGSTAmt) + Val(objInPayment.HeaderTotalGST)).ToString
-                strGrandTotalAmtPaid = (Val(strGrandTotalAmtPaid) + Val(objInPayment.HeaderTotalAmountPaid)).ToString
+                strGrandTotalCusDutyAmt = (Val(strGrandTotalCusDutyAmt) + Val(objInPayment.HeaderTotalCustomsDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strGrandTotalExeDutyAmt = (Val(strGrandTotalExeDutyAmt) + Val(objInPayment.HeaderTotalExciseDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strGrandTotalCIFFOBAmt = (Val(strGrandTotalCIFFOBAmt) + Val(objInPayment.HeaderTotalCIFFOB)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strGrandTotalGSTAmt = (Val(strGrandTotalGSTAmt) + Val(objInPayment.HeaderTotalGST)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strGrandTotalAmtPaid = (Val(strGrandTotalAmtPaid) + Val(objInPayment.HeaderTotalAmountPaid)).ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 strSBReport.Append("</TradeNetMessage>")
 
