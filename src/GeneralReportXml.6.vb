@@ -93,7 +93,7 @@ Partial Public Class GeneralReportXml
                 strBuilder.Append("<CompanyName1></CompanyName1>")
             End If
             commandEnquiry.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strPartyName = commandEnquiry.ExecuteScalar
+            strPartyName = Convert.ToString(commandEnquiry.ExecuteScalar)
             If strPartyName IsNot Nothing Then
                 strPartyName = strPartyName.Replace("&", "&amp;").Trim()
                 strPartyName = strPartyName.Replace("""", "&quot;")
@@ -105,7 +105,7 @@ Partial Public Class GeneralReportXml
                 strBuilder.Append("<CompanyName2></CompanyName2>")
             End If
             commandEnquiry.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strPartyName = commandEnquiry.ExecuteScalar
+            strPartyName = Convert.ToString(commandEnquiry.ExecuteScalar)
             If strPartyName IsNot Nothing Then
                 strPartyName = strPartyName.Replace("&", "&amp;").Trim()
                 strPartyName = strPartyName.Replace("""", "&quot;")
@@ -295,11 +295,11 @@ Partial Public Class GeneralReportXml
                 ' or period, and gives 0 for empty or non-numeric text. So Val("12.50") +
                 ' Val("") adds 12.5, while "1,234.00" counts as 1. Amounts must be plain
                 ' digits with an optional period.
-                grandtotCustomsDutyAmount = (Val(grandtotCustomsDutyAmount) + Val(objInPaymentPermit.HeaderTotalCustomsDutyAmount)).ToString
-                grandtotExciseDutyAmount = (Val(grandtotExciseDutyAmount) + Val(objInPaymentPermit.HeaderTotalExciseDutyAmount)).ToString
-                grandTotCIFFOBAmount = (Val(grandTotCIFFOBAmount) + Val(objInPaymentPermit.HeaderTotalCIFFOB)).ToString
-                grandTotGSTAmount = (Val(grandTotGSTAmount) + Val(objInPaymentPermit.HeaderTotalGST)).ToString
-                grandTotAmountPaid = (Val(grandTotAmountPaid) + Val(objInPaymentPermit.HeaderTotalAmountPaid)).ToString
+                grandtotCustomsDutyAmount = (Val(grandtotCustomsDutyAmount) + Val(objInPaymentPermit.HeaderTotalCustomsDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                grandtotExciseDutyAmount = (Val(grandtotExciseDutyAmount) + Val(objInPaymentPermit.HeaderTotalExciseDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                grandTotCIFFOBAmount = (Val(grandTotCIFFOBAmount) + Val(objInPaymentPermit.HeaderTotalCIFFOB)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                grandTotGSTAmount = (Val(grandTotGSTAmount) + Val(objInPaymentPermit.HeaderTotalGST)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                grandTotAmountPaid = (Val(grandTotAmountPaid) + Val(objInPaymentPermit.HeaderTotalAmountPaid)).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strBuilder.Append("</TradeNetMessage>")
             Next
 
