@@ -95,7 +95,7 @@ Partial Public Class GeneralReportXml
 
             '-- Company Name 2
             sqlCommand.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strImpoterName = sqlCommand.ExecuteScalar
+            strImpoterName = Convert.ToString(sqlCommand.ExecuteScalar)
             If (Not strImpoterName Is Nothing) Then
                 strImpoterName = strImpoterName.Replace("&", "&amp;").Trim
                 strImpoterName = strImpoterName.Replace(Chr(34), "&quot;")
@@ -109,7 +109,7 @@ Partial Public Class GeneralReportXml
 
             '-- Company Name 3
             sqlCommand.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strImpoterName = sqlCommand.ExecuteScalar
+            strImpoterName = Convert.ToString(sqlCommand.ExecuteScalar)
             If (Not strImpoterName Is Nothing) Then
                 strImpoterName = strImpoterName.Replace("&", "&amp;").Trim
                 strImpoterName = strImpoterName.Replace(Chr(34), "&quot;")
