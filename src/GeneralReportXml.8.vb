@@ -114,7 +114,7 @@ Partial Public Class GeneralReportXml
             End If
             ' Same parameter, second name column. Nothing again gives an empty element.
             sqlDatabaseCommand.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = CStr(sqlDatabaseCommand.ExecuteScalar())
+            strCompanyName = TryCast(sqlDatabaseCommand.ExecuteScalar(), String)
             If Not strCompanyName Is Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim()
                 strCompanyName = strCompanyName.Replace("""", "&quot;")
@@ -327,18 +327,18 @@ Partial Public Class GeneralReportXml
                 objDocStringBuilder.Append("<CertificateNumber>" + objPaymentPermit.HeaderCertificateNumber + "</CertificateNumber>")
 
                 'Totals
-                strTotalCustomsDutyAmount = (Val(strTotalCustomsDutyAmount) + Val(objPaymentPermit.HeaderTotalCustomsDutyAmount)).ToString()
+                strTotalCustomsDutyAmount = (Val(strTotalCustomsDutyAmount) + Val(objPaymentPermit.HeaderTotalCustomsDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 ' Val reads the leading number with "." as the decimal point in every culture and
                 ' returns 0 for empty or non-numeric text. A value such as "1,200.00" stops at the
                 ' comma and counts as 1. Example: a running total of "12.5" plus a permit amount
                 ' of "7.50" stores "20".
-                strTotalExciseDutyAmount = (Val(strTotalExciseDutyAmount) + Val(objPaymentPermit.HeaderTotalExciseDutyAmount)).ToString()
+                strTotalExciseDutyAmount = (Val(strTotalExciseDutyAmount) + Val(objPaymentPermit.HeaderTotalExciseDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 ' CIF/FOB total, summed the same way.
-                strTotalCIFFOB = (Val(strTotalCIFFOB) + Val(objPaymentPermit.HeaderTotalCIFFOB)).ToString()
+                strTotalCIFFOB = (Val(strTotalCIFFOB) + Val(objPaymentPermit.HeaderTotalCIFFOB)).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 ' GST total, summed the same way.
-                strTotalGST = (Val(strTotalGST) + Val(objPaymentPermit.HeaderTotalGST)).ToString()
+                strTotalGST = (Val(strTotalGST) + Val(objPaymentPermit.HeaderTotalGST)).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 ' Amount paid total, summed the same way.
-                strTotalAmountPaid = (Val(strTotalAmountPaid) + Val(objPaymentPermit.HeaderTotalAmountPaid)).ToString()
+                strTotalAmountPaid = (Val(strTotalAmountPaid) + Val(objPaymentPermit.HeaderTotalAmountPaid)).ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 objDocStringBuilder.Append("</TradeNetMessage>")
             Next
