@@ -117,7 +117,7 @@ Partial Public Class GeneralReportXml
             End If
 
             objSqlCommand.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = objSqlCommand.ExecuteScalar
+            strCompanyName = Convert.ToString(objSqlCommand.ExecuteScalar)
             If strCompanyName IsNot Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace("""", "&quot;")
@@ -129,7 +129,7 @@ Partial Public Class GeneralReportXml
                 strXml.Append("<CompanyName2></CompanyName2>")
             End If
             objSqlCommand.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = objSqlCommand.ExecuteScalar
+            strCompanyName = Convert.ToString(objSqlCommand.ExecuteScalar)
             If strCompanyName IsNot Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace("""", "&quot;")
@@ -256,16 +256,16 @@ Partial Public Class GeneralReportXml
                 strXml.Append("<DeclarationType>" & objInPaymentPermit.HeaderDeclarationType & "</DeclarationType>")
 
                 '------Grand Total-------'
-                strTotalCustomsDutyAmount = Val(strTotalCustomsDutyAmount) + Val(objInPaymentPermit.HeaderTotalCustomsDutyAmount)
+                strTotalCustomsDutyAmount = (Val(strTotalCustomsDutyAmount) + Val(objInPaymentPermit.HeaderTotalCustomsDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 ' Each running total is kept as a string and parsed again with Val on every
                 ' pass. Val reads "." as the decimal point whatever the culture. It stops at
                 ' the first character it cannot read, so Val("1,234.50") is 1, and an empty or
                 ' non-numeric amount counts as 0. For example, "10.50" plus "2.25" gives
                 ' 12.75.
-                strTotalExciseDutyAmount = Val(strTotalExciseDutyAmount) + Val(objInPaymentPermit.HeaderTotalExciseDutyAmount)
-                strTotalFOBCIFAmount = Val(strTotalFOBCIFAmount) + Val(objInPaymentPermit.HeaderTotalCIFFOB)
-                strTotalGSTAmount = Val(strTotalGSTAmount) + Val(objInPaymentPermit.HeaderTotalGST)
-                strTotalAmountPaid = Val(strTotalAmountPaid) + Val(objInPaymentPermit.HeaderTotalAmountPaid)
+                strTotalExciseDutyAmount = (Val(strTotalExciseDutyAmount) + Val(objInPaymentPermit.HeaderTotalExciseDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotalFOBCIFAmount = (Val(strTotalFOBCIFAmount) + Val(objInPaymentPermit.HeaderTotalCIFFOB)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotalGSTAmount = (Val(strTotalGSTAmount) + Val(objInPaymentPermit.HeaderTotalGST)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotalAmountPaid = (Val(strTotalAmountPaid) + Val(objInPaymentPermit.HeaderTotalAmountPaid)).ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 strXml.Append("</TradeNetMessage>")
             Next
@@ -408,7 +408,7 @@ Partial Public Class GeneralReportXml
             End If
 
             objSqlCommand.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = objSqlCommand.ExecuteScalar
+            strCompanyName = Convert.ToString(objSqlCommand.ExecuteScalar)
             If strCompanyName IsNot Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace("""", "&quot;")
@@ -420,7 +420,7 @@ Partial Public Class GeneralReportXml
                 strXml.Append("<CompanyName2></CompanyName2>")
             End If
             objSqlCommand.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = objSqlCommand.ExecuteScalar
+            strCompanyName = Convert.ToString(objSqlCommand.ExecuteScalar)
             If strCompanyName IsNot Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace("""", "&quot;")
@@ -538,13 +538,13 @@ Partial Public Class GeneralReportXml
                 strXml.Append("<DeclarationType>" & objInPaymentUpdatePermit.HeaderDeclarationType & "</DeclarationType>")
 
                 '------Grand Total-------'
-                strTotalCustomsDutyAmount = Val(strTotalCustomsDutyAmount) + Val(objInPaymentUpdatePermit.HeaderTotalCustomsDutyAmount)
+                strTotalCustomsDutyAmount = (Val(strTotalCustomsDutyAmount) + Val(objInPaymentUpdatePermit.HeaderTotalCustomsDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 ' Val reads "." as the decimal point and stops at the first character it
                 ' cannot read. An empty or non-numeric amount adds 0.
-                strTotalExciseDutyAmount = Val(strTotalExciseDutyAmount) + Val(objInPaymentUpdatePermit.HeaderTotalExciseDutyAmount)
-                strTotalFOBCIFAmount = Val(strTotalFOBCIFAmount) + Val(objInPaymentUpdatePermit.HeaderTotalCIFFOB)
-                strTotalGSTAmount = Val(strTotalGSTAmount) + Val(objInPaymentUpdatePermit.HeaderTotalGST)
-                strTotalAmountPaid = Val(strTotalAmountPaid) + Val(objInPaymentUpdatePermit.HeaderTotalAmountPaid)
+                strTotalExciseDutyAmount = (Val(strTotalExciseDutyAmount) + Val(objInPaymentUpdatePermit.HeaderTotalExciseDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotalFOBCIFAmount = (Val(strTotalFOBCIFAmount) + Val(objInPaymentUpdatePermit.HeaderTotalCIFFOB)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotalGSTAmount = (Val(strTotalGSTAmount) + Val(objInPaymentUpdatePermit.HeaderTotalGST)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strTotalAmountPaid = (Val(strTotalAmountPaid) + Val(objInPaymentUpdatePermit.HeaderTotalAmountPaid)).ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 strXml.Append("</TradeNetMessage>")
             Next
