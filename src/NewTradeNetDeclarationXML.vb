@@ -313,11 +313,11 @@ Public Class NewTradeNetDeclarationXML
 
         Dim sb As New System.Text.StringBuilder
 
-        ' Unlike the submission files, these date parts are not padded. Month 3, day 4, hour 9 and
-        ' minute 5 come out as single digits, so the length of this value changes with the time.
+        ' As in the submission files, month, day, hour and minute are each padded to two digits,
+        ' so the value always has 12 characters.
         ' In report files instanceIdentifier is always 0.
         sb.Append("<?xml version=""1.0"" encoding=""UTF-8""?>" & _
-"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & System.DateTime.Now.Month & System.DateTime.Now.Day & System.DateTime.Now.Hour & System.DateTime.Now.Minute & """ instanceIdentifier=""" & 0 & """>")
+"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & Format(System.DateTime.Now.Month, "00") & Format(System.DateTime.Now.Day, "00") & Format(System.DateTime.Now.Hour, "00") & Format(System.DateTime.Now.Minute, "00") & """ instanceIdentifier=""" & 0 & """>")
 
         sb.Append("<InboundMessage>")
         ' Sections are written in a fixed order: header, certificate, cargo, transport, parties,
@@ -407,7 +407,7 @@ Public Class NewTradeNetDeclarationXML
         Dim sb As New System.Text.StringBuilder
 
         sb.Append("<?xml version=""1.0"" encoding=""UTF-8""?>" & _
-"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & System.DateTime.Now.Month & System.DateTime.Now.Day & System.DateTime.Now.Hour & System.DateTime.Now.Minute & """ instanceIdentifier=""" & 0 & """>")
+"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & Format(System.DateTime.Now.Month, "00") & Format(System.DateTime.Now.Day, "00") & Format(System.DateTime.Now.Hour, "00") & Format(System.DateTime.Now.Minute, "00") & """ instanceIdentifier=""" & 0 & """>")
 
         sb.Append("<InboundMessage>")
 
@@ -487,7 +487,7 @@ Public Class NewTradeNetDeclarationXML
         Dim sb As New System.Text.StringBuilder
 
         sb.Append("<?xml version=""1.0"" encoding=""UTF-8""?>" & _
-"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & System.DateTime.Now.Month & System.DateTime.Now.Day & System.DateTime.Now.Hour & System.DateTime.Now.Minute & """ instanceIdentifier=""" & 0 & """>")
+"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & Format(System.DateTime.Now.Month, "00") & Format(System.DateTime.Now.Day, "00") & Format(System.DateTime.Now.Hour, "00") & Format(System.DateTime.Now.Minute, "00") & """ instanceIdentifier=""" & 0 & """>")
 
         sb.Append("<InboundMessage>")
 
@@ -560,7 +560,7 @@ Public Class NewTradeNetDeclarationXML
         Dim sb As New System.Text.StringBuilder
 
         sb.Append("<?xml version=""1.0"" encoding=""UTF-8""?>" & _
-"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & System.DateTime.Now.Month & System.DateTime.Now.Day & System.DateTime.Now.Hour & System.DateTime.Now.Minute & """ instanceIdentifier=""" & 0 & """>")
+"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & Format(System.DateTime.Now.Month, "00") & Format(System.DateTime.Now.Day, "00") & Format(System.DateTime.Now.Hour, "00") & Format(System.DateTime.Now.Minute, "00") & """ instanceIdentifier=""" & 0 & """>")
 
         sb.Append("<InboundMessage>")
         sb.Append(HeaderXML.WriteHeaderReport(objHeader, objHeaderRemarks, objHeaderCustomsProcedureCodes))
@@ -631,7 +631,7 @@ Public Class NewTradeNetDeclarationXML
         Dim sb As New System.Text.StringBuilder
 
         sb.Append("<?xml version=""1.0"" encoding=""UTF-8""?>" & _
-"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & System.DateTime.Now.Month & System.DateTime.Now.Day & System.DateTime.Now.Hour & System.DateTime.Now.Minute & """ instanceIdentifier=""" & 0 & """>")
+"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & Format(System.DateTime.Now.Month, "00") & Format(System.DateTime.Now.Day, "00") & Format(System.DateTime.Now.Hour, "00") & Format(System.DateTime.Now.Minute, "00") & """ instanceIdentifier=""" & 0 & """>")
 
         sb.Append("<InboundMessage>")
 
@@ -693,7 +693,7 @@ Public Class NewTradeNetDeclarationXML
         Dim sb As New System.Text.StringBuilder
 
         sb.Append("<?xml version=""1.0"" encoding=""UTF-8""?>" & _
-"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & System.DateTime.Now.Month & System.DateTime.Now.Day & System.DateTime.Now.Hour & System.DateTime.Now.Minute & """ instanceIdentifier=""" & 0 & """>")
+"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & Format(System.DateTime.Now.Month, "00") & Format(System.DateTime.Now.Day, "00") & Format(System.DateTime.Now.Hour, "00") & Format(System.DateTime.Now.Minute, "00") & """ instanceIdentifier=""" & 0 & """>")
 
         sb.Append("<RefundMessage>")
         ' The refund header is written with a new, empty remarks collection, not with any remarks
@@ -741,7 +741,7 @@ Public Class NewTradeNetDeclarationXML
         Dim sb As New System.Text.StringBuilder
 
         sb.Append("<?xml version=""1.0"" encoding=""UTF-8""?>" & _
-"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & System.DateTime.Now.Month & System.DateTime.Now.Day & System.DateTime.Now.Hour & System.DateTime.Now.Minute & """ instanceIdentifier=""" & 0 & """>")
+"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & Format(System.DateTime.Now.Month, "00") & Format(System.DateTime.Now.Day, "00") & Format(System.DateTime.Now.Hour, "00") & Format(System.DateTime.Now.Minute, "00") & """ instanceIdentifier=""" & 0 & """>")
 
         sb.Append("<RefundMessage>")
         sb.Append(HeaderXML.WriteHeaderReport01(objHeader, New TradEPermit.UC.HeaderRemarksS))
@@ -1005,7 +1005,7 @@ Public Class NewTradeNetDeclarationXML
         Dim sb As New System.Text.StringBuilder
 
         sb.Append("<?xml version=""1.0"" encoding=""UTF-8""?>" & _
-"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & System.DateTime.Now.Month & System.DateTime.Now.Day & System.DateTime.Now.Hour & System.DateTime.Now.Minute & """ instanceIdentifier=""" & 0 & """>")
+"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & Format(System.DateTime.Now.Month, "00") & Format(System.DateTime.Now.Day, "00") & Format(System.DateTime.Now.Hour, "00") & Format(System.DateTime.Now.Minute, "00") & """ instanceIdentifier=""" & 0 & """>")
 
         ' The file holds only the root element and an empty InboundMessage; no declaration data is
         ' written into it.
@@ -1054,7 +1054,7 @@ Public Class NewTradeNetDeclarationXML
         Dim sb As New System.Text.StringBuilder
 
         sb.Append("<?xml version=""1.0"" encoding=""UTF-8""?>" & _
-"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & System.DateTime.Now.Month & System.DateTime.Now.Day & System.DateTime.Now.Hour & System.DateTime.Now.Minute & """ instanceIdentifier=""" & 0 & """>")
+"<TradenetDeclaration xmlns=""urn:crimsonlogic:tn:schema:xsd:TradenetDeclaration"" xmlns:cbc=""urn:crimsonlogic:tn:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:crimsonlogic:tn:schema:xsd:CommonAggregateComponents-2"" xmlns:inp=""urn:crimsonlogic:tn:schema:xsd:InNonPayment"" xmlns:ipt=""urn:crimsonlogic:tn:schema:xsd:InPayment"" xmlns:out=""urn:crimsonlogic:tn:schema:xsd:OutwardDeclaration"" xmlns:tnp=""urn:crimsonlogic:tn:schema:xsd:TranshipmentMovement"" xmlns:coo=""urn:crimsonlogic:tn:schema:xsd:CertificateOfOrigin"" dateTime=""" & System.DateTime.Now.Year & Format(System.DateTime.Now.Month, "00") & Format(System.DateTime.Now.Day, "00") & Format(System.DateTime.Now.Hour, "00") & Format(System.DateTime.Now.Minute, "00") & """ instanceIdentifier=""" & 0 & """>")
 
         sb.Append("<InboundMessage>")
 
