@@ -248,7 +248,7 @@ Partial Public Class NewTradeNetResponseXML
                                                         ' isEffective is never cleared in the per-record
                                                         ' reset. Once any record sets it, the restart prompt
                                                         ' is shown after the whole message has been saved.
-                                                        If effectivedate = Date.Now() Then
+                                                        If effectivedate.Date <= Date.Today Then
                                                             isEffective = True
                                                         End If
                                                     Case "cbc:ExpiryDate"
