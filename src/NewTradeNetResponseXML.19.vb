@@ -214,7 +214,7 @@ Partial Public Class NewTradeNetResponseXML
                                                 objCertificateOfOriginApproval.CertificateOfOrigin.Certificate.CurrencyCode = xmlNodeGrandChild1.InnerText.Trim
 
                                             Case "cbc:AdditionalCertificateDetails"
-                                                If intCtrCtfDesc < 5 Then
+                                                If ctrCertDet < 5 Then
                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Certificate.CertificateDetailsOthers.Add(New UC.CertificateDetailsOthers)
                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Certificate.CertificateDetailsOthers(objCertificateOfOriginApproval.CertificateOfOrigin.Certificate.CertificateDetailsOthers.Count - 1).JobNumber = strJobNumber
                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Certificate.CertificateDetailsOthers(objCertificateOfOriginApproval.CertificateOfOrigin.Certificate.CertificateDetailsOthers.Count - 1).CRNumber = strCRNumber
@@ -230,7 +230,7 @@ Partial Public Class NewTradeNetResponseXML
                                                 End If
 
                                             Case "cbc:TransportDetails"
-                                                If intCtrMarks < 5 Then
+                                                If ctrTrans < 5 Then
                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Certificate.CertificateDetailsOthers.Add(New UC.CertificateDetailsOthers)
                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Certificate.CertificateDetailsOthers(objCertificateOfOriginApproval.CertificateOfOrigin.Certificate.CertificateDetailsOthers.Count - 1).JobNumber = strJobNumber
                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Certificate.CertificateDetailsOthers(objCertificateOfOriginApproval.CertificateOfOrigin.Certificate.CertificateDetailsOthers.Count - 1).CRNumber = strCRNumber
@@ -305,6 +305,7 @@ Partial Public Class NewTradeNetResponseXML
                                                             objCertificateOfOriginApproval.CertificateOfOrigin.Transports(intCtrApproval).FinalDestinationCountry = xmlNodeGrandChild2.InnerText.Trim
                                                     End Select
                                                 Next
+                                                intCtrApproval = intCtrApproval + 1
 
                                         End Select
                                     Next
@@ -352,9 +353,9 @@ Partial Public Class NewTradeNetResponseXML
                                                             Next
                                                         Case "cbc:Telephone"
                                                             objParty.TelephoneNumber = xmlNodeGrandChild2.InnerText.Trim
-                                                            objCertificateOfOriginApproval.CertificateOfOrigin.Parties.Add(objParty)
                                                     End Select
                                                 Next
+                                                objCertificateOfOriginApproval.CertificateOfOrigin.Parties.Add(objParty)
 
                                             Case "cac:DeclaringAgentParty"
                                                 objParty = New UC.Party(strJobNumber & strCRNumber & strUserID & "AE")
@@ -398,7 +399,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                             If Len(xmlNodeGrandChild3.InnerText.Trim) > 50 Then
                                                                                 objParty.PartyName2 = Mid(xmlNodeGrandChild3.InnerText.Trim, 51, 50)
                                                                             Else
-                                                                                objParty.PartyName2 = Mid(xmlNodeGrandChild3.InnerText.Trim, 51, 50)
+                                                                                objParty.PartyName2 = xmlNodeGrandChild3.InnerText.Trim
                                                                             End If
                                                                         End If
 
@@ -451,7 +452,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                             If Len(xmlNodeGrandChild3.InnerText.Trim) > 50 Then
                                                                                 objParty.PartyName2 = Mid(xmlNodeGrandChild3.InnerText.Trim, 51, 50)
                                                                             Else
-                                                                                objParty.PartyName2 = Mid(xmlNodeGrandChild3.InnerText.Trim, 51, 50)
+                                                                                objParty.PartyName2 = xmlNodeGrandChild3.InnerText.Trim
                                                                             End If
 
                                                                         End If
@@ -501,7 +502,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                             If Len(xmlNodeGrandChild3.InnerText.Trim) > 50 Then
                                                                                 objParty.PartyName2 = Mid(xmlNodeGrandChild3.InnerText.Trim, 51, 50)
                                                                             Else
-                                                                                objParty.PartyName2 = Mid(xmlNodeGrandChild3.InnerText.Trim, 51, 50)
+                                                                                objParty.PartyName2 = xmlNodeGrandChild3.InnerText.Trim
                                                                             End If
 
                                                                         End If
@@ -629,7 +630,8 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 objParty.PartyName2 = Mid(xmlNodeGrandChild3.InnerText.Trim, 36, 35)
                                                                             ElseIf Len(xmlNodeGrandChild3.InnerText.Trim) > 35 Then
                                                                                 objParty.PartyName2 = Mid(xmlNodeGrandChild3.InnerText.Trim, 36, 35)
-
+                                                                            Else
+                                                                                objParty.PartyName2 = xmlNodeGrandChild3.InnerText.Trim
                                                                             End If
                                                                         End If
                                                                 End Select
@@ -694,7 +696,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                             Select Case strNodeName
                                                                                 Case "#text"
                                                                                 Case "cbc:ID"
-                                                                                    objParty.PartyCRNumber = xmlNodeGrandChild3.InnerText.Trim
+                                                                                    objParty.PartyCRNumber = xmlNodeGrandChild4.InnerText.Trim
                                                                             End Select
                                                                         Next
 
@@ -823,7 +825,7 @@ Partial Public Class NewTradeNetResponseXML
                                                     ' The unit is stored only when unitCode is the first
                                                     ' attribute of the element. If unitCode comes after
                                                     ' another attribute, ItemUOM stays unset.
-                                                    If xmlNodeGrandChild1.Attributes(0).Name = "unitCode" Then
+                                                    If xmlNodeGrandChild1.Attributes.Count > 0 AndAlso xmlNodeGrandChild1.Attributes(0).Name = "unitCode" Then
                                                         objCertificateOfOriginApproval.CertificateOfOrigin.Items(intCtrItems).ItemUOM = xmlNodeGrandChild1.Attributes(0).Value
                                                     End If
 
@@ -851,9 +853,9 @@ Partial Public Class NewTradeNetResponseXML
                                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Items(intCtrItems).ItemMarksAndNumbers(intCtrMarks).ItemNumber = intCtrItems + 1
                                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Items(intCtrItems).ItemMarksAndNumbers(intCtrMarks).SequenceNumber = intCtrMarks + 1
                                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Items(intCtrItems).ItemMarksAndNumbers(intCtrMarks).MarksAndNumbers = xmlNodeGrandChild2.InnerText.Trim
+                                                                    intCtrMarks = intCtrMarks + 1
                                                             End Select
                                                         Next
-                                                        intCtrMarks = intCtrMarks + 1
                                                     End If
                                                 Case "cac:ItemCertificate"
 
@@ -864,7 +866,7 @@ Partial Public Class NewTradeNetResponseXML
                                                             Case "#text"
                                                             Case "cbc:ItemCertificateQuantity"
                                                                 objCertificateOfOriginApproval.CertificateOfOrigin.Items(intCtrItems).ItemCertificate.ItemCertificateQuantity = Convert.ToDouble(xmlNodeGrandChild2.InnerText.Trim)
-                                                                If xmlNodeGrandChild2.Attributes(0).Name = "unitCode" Then
+                                                                If xmlNodeGrandChild2.Attributes.Count > 0 AndAlso xmlNodeGrandChild2.Attributes(0).Name = "unitCode" Then
                                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Items(intCtrItems).ItemCertificate.ItemCertificateUOM = xmlNodeGrandChild2.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:ItemValue"
@@ -911,7 +913,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                 objCertificateOfOriginApproval.CertificateOfOrigin.Items(intCtrItems).ItemCertificate.TextileCategoryCode = xmlNodeGrandChild2.InnerText.Trim
                                                             Case "cbc:TextileQuotaQuantity"
                                                                 objCertificateOfOriginApproval.CertificateOfOrigin.Items(intCtrItems).ItemCertificate.TextileQuotaQuantity = Convert.ToDouble(xmlNodeGrandChild2.InnerText.Trim)
-                                                                If xmlNodeGrandChild2.Attributes(0).Name = "unitCode" Then
+                                                                If xmlNodeGrandChild2.Attributes.Count > 0 AndAlso xmlNodeGrandChild2.Attributes(0).Name = "unitCode" Then
                                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Items(intCtrItems).ItemCertificate.TextileQuotaUOM = xmlNodeGrandChild2.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:ItemInvoiceNumber"
@@ -972,13 +974,13 @@ Partial Public Class NewTradeNetResponseXML
                                                 objCertificateOfOriginApproval.CertificateOfOrigin.Summary.TotalOuterPackValue = Convert.ToDouble(xmlNodeGrandChild1.InnerText.Trim)
                                                 ' As with the item quantity, the unit is read only
                                                 ' when unitCode is the first attribute.
-                                                If xmlNodeGrandChild1.Attributes(0).Name = "unitCode" Then
+                                                If xmlNodeGrandChild1.Attributes.Count > 0 AndAlso xmlNodeGrandChild1.Attributes(0).Name = "unitCode" Then
                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Summary.TotalOuterPackUOM = xmlNodeGrandChild1.Attributes(0).Value
                                                 End If
 
                                             Case "cbc:TotalGrossWeight"
                                                 objCertificateOfOriginApproval.CertificateOfOrigin.Summary.TotalGrossWeightValue = Convert.ToDouble(xmlNodeGrandChild1.InnerText.Trim)
-                                                If xmlNodeGrandChild1.Attributes(0).Name = "unitCode" Then
+                                                If xmlNodeGrandChild1.Attributes.Count > 0 AndAlso xmlNodeGrandChild1.Attributes(0).Name = "unitCode" Then
                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Summary.TotalGrossWeightUOM = xmlNodeGrandChild1.Attributes(0).Value
                                                 End If
 
