@@ -217,9 +217,10 @@ Partial Public Class NewTradeNetResponseXML
 
         Try
             result = SR.ReadToEnd()
-            ' Entity references other than &amp; are turned into literal characters on the whole
-            ' text before splitting. &amp; is left as it is, so it still parses as an entity.
-            result = result.Replace("&quot;", """").Replace("&apos;", "'").Replace("&lt;", "<").Replace("&gt;", ">").Replace("&#37;", "%").Trim
+            ' Entity references other than &amp;, &lt; and &gt; are turned into literal characters
+            ' on the whole text before splitting. &amp;, &lt; and &gt; are left as they are, so they
+            ' still parse as entities.
+            result = result.Replace("&quot;", """").Replace("&apos;", "'").Replace("&#37;", "%").Trim
 
             SR.Close()
         Catch ex As Exception
@@ -349,8 +350,8 @@ Partial Public Class NewTradeNetResponseXML
     ''' </summary>
     Private Shared Function PerformCUSCOMUpdates() As Boolean
         Dim timeUCR As DateTime = Now
-        Dim dateFrom As New DateTime(timeUCR.Year, Now.Month, Now.Day, 0, 0, 0)
-        Dim dateTo As New DateTime(Now.Year, Now.Month, Now.Day, 23, 59, 59)
+        Dim dateFrom As New DateTime(timeUCR.Year, timeUCR.Month, timeUCR.Day, 0, 0, 0)
+        Dim dateTo As New DateTime(timeUCR.Year, timeUCR.Month, timeUCR.Day, 23, 59, 59)
 
         PerformUpdateCASCCode(dateFrom, dateTo)
         PerformUpdateHSCode(dateFrom, dateTo)
