@@ -256,9 +256,9 @@ Partial Public Class NewTradeNetResponseXML
                                 End Select
 
                                 ' Reached for every row that was not skipped. The delete matches
-                                ' on the two keys only. It therefore also removes staged rows for
-                                ' the same pair that were not in this batch, such as one whose
-                                ' EffectiveDate is on or after mdteDateTo. A later duplicate in
+                                ' on the two keys and the same EffectiveDate window as the select,
+                                ' so staged rows for the same pair whose EffectiveDate is on or
+                                ' after mdteDateTo stay for a later run. A later duplicate in
                                 ' this batch is still processed from the DataSet, and its own
                                 ' delete then affects no rows.
                                 objConn.Open()
@@ -266,7 +266,8 @@ Partial Public Class NewTradeNetResponseXML
                                 With objCmd
                                     .Connection = objConn
                                     .CommandTimeout = 120
-                                    .CommandText = "DELETE FROM TTEC_CASC_PRODUCT_CODE_LINK_HS_TEMP WHERE Inhouse_Short_Code = @Inhouse_Short_Code AND CASC_Product_Code = @CASC_Product_Code"
+                                    .CommandText = "DELETE FROM TTEC_CASC_PRODUCT_CODE_LINK_HS_TEMP WHERE Inhouse_Short_Code = @Inhouse_Short_Code AND CASC_Product_Code = @CASC_Product_Code AND EffectiveDate < @Date_To"
+                                    .Parameters.AddWithValue("@Date_To", mdteDateTo)
                                     .Parameters.AddWithValue("@Inhouse_Short_Code", Convert.ToString(objDS.Tables(0).Rows(mintCtr).Item("Inhouse_Short_Code")).Trim())
                                     .Parameters.AddWithValue("@CASC_Product_Code", Convert.ToString(objDS.Tables(0).Rows(mintCtr).Item("CASC_Product_Code")).Trim())
                                     .ExecuteNonQuery()
@@ -276,7 +277,9 @@ Partial Public Class NewTradeNetResponseXML
                             Next
                         End If
                     End If
+                    PerformUpdateCASCCode = True
                 Catch ex As Exception
+                    objConn.Close()
                     ' Outside the Administrators role the exception is swallowed and nothing is
                     ' logged or shown. Rows handled before the failure are already applied and
                     ' removed from staging. The rest stay for the next run.
