@@ -121,14 +121,13 @@ Partial Public Class NewTradeNetResponseXML
                                                 struDetail.DutyRateDescription = Convert.ToString(.Item("Duty_Rate_Description"))
                                                 struDetail.DutyRateUOM = Convert.ToString(.Item("Duty_Rate_UOM"))
                                                 struDetail.DutyRateType = Convert.ToString(.Item("Duty_Rate_Type"))
-                                                ' In an ADD the rate columns have no null check, so
-                                                ' a null rate throws and stops the run here. The UPD
-                                                ' branch maps null rates to 0.0 instead.
-                                                struDetail.DutyRate1Full = Convert.ToDouble(.Item("Duty_Rate_1_Full"))
-                                                struDetail.DutyRate2Excise = Convert.ToDouble(.Item("Duty_Rate_2_Excise"))
-                                                struDetail.DutyRate3 = Convert.ToDouble(.Item("Duty_Rate_3"))
-                                                struDetail.OtherTaxRate = Convert.ToDouble(.Item("Other_Tax_Rate"))
-                                                struDetail.PreferentialRate = Convert.ToDouble(.Item("Preferential_Rate"))
+                                                ' In an ADD a null rate is stored as 0.0, as the UPD
+                                                ' branch does.
+                                                struDetail.DutyRate1Full = If(IsDBNull(.Item("Duty_Rate_1_Full")), 0.0, Convert.ToDouble(.Item("Duty_Rate_1_Full")))
+                                                struDetail.DutyRate2Excise = If(IsDBNull(.Item("Duty_Rate_2_Excise")), 0.0, Convert.ToDouble(.Item("Duty_Rate_2_Excise")))
+                                                struDetail.DutyRate3 = If(IsDBNull(.Item("Duty_Rate_3")), 0.0, Convert.ToDouble(.Item("Duty_Rate_3")))
+                                                struDetail.OtherTaxRate = If(IsDBNull(.Item("Other_Tax_Rate")), 0.0, Convert.ToDouble(.Item("Other_Tax_Rate")))
+                                                struDetail.PreferentialRate = If(IsDBNull(.Item("Preferential_Rate")), 0.0, Convert.ToDouble(.Item("Preferential_Rate")))
 
                                                 If Convert.ToString(.Item("PO_Import_Indicator")) = "0" Then
                                                     struDetail.POImportIndicator = False
@@ -428,14 +427,15 @@ Partial Public Class NewTradeNetResponseXML
                                 With cmdDB
                                     .Connection = cnDB
                                     .CommandTimeout = 120 'seconds
-                                    ' The delete matches on short code alone. It therefore also
-                                    ' removes other staging rows with the same code, including
-                                    ' rows later in this snapshot (which are still processed from
-                                    ' memory) and rows effective on or after mdteDateTo that were
-                                    ' never loaded.
+                                    ' The delete matches on short code and the load cutoff. It
+                                    ' therefore also removes other loaded staging rows with the
+                                    ' same code, including rows later in this snapshot (which are
+                                    ' still processed from memory), but keeps rows effective on or
+                                    ' after mdteDateTo.
                                     .CommandText = "DELETE FROM ttec_harmonise_system_code_temp " & _
-                                                    "WHERE Inhouse_Short_Code = @Inhouse_Short_Code"
+                                                    "WHERE Inhouse_Short_Code = @Inhouse_Short_Code AND EffectiveDate < @Date_To"
                                     .Parameters.AddWithValue("@Inhouse_Short_Code", Convert.ToString(dstDB.Tables(0).Rows(lngCtr).Item("Inhouse_Short_Code")).Trim)
+                                    .Parameters.AddWithValue("@Date_To", mdteDateTo)
                                     .ExecuteNonQuery()
                                 End With
                                 cnDB.Close()
@@ -446,6 +446,7 @@ Continuing_Loop:
                             Next
                         End If
                     End If
+                    PerformUpdateHSCode = True
                 Catch ex As Exception
                     ' The exception is logged only when the current Windows user is in the
                     ' Administrator role; otherwise it is dropped with no trace. In both cases the
@@ -453,6 +454,8 @@ Continuing_Loop:
                     If My.User.IsInRole(ApplicationServices.BuiltInRole.Administrator) Then
                         CalnoRixExceptionEvent.LogNoPrompt(ex)
                     End If
+                Finally
+                    cnDB.Dispose()
                 End Try
 
         End Select
