@@ -242,12 +242,14 @@ Partial Public Class NewTradeNetResponseXML
                                 With msqlCmdAccess
                                     .Connection = msqlConAccess
                                     .CommandTimeout = 120
-                                    ' The match is on country code only. All staging rows for this
-                                    ' code are removed at once, including any dated on or after
-                                    ' the cut-off. Later in-memory rows with the same code are
+                                    ' The match is on country code and the same cut-off as the
+                                    ' read. All staging rows for this code dated before the cut-off
+                                    ' are removed at once; rows dated on or after it stay for a
+                                    ' later run. Later in-memory rows with the same code are
                                     ' still processed, but their delete finds nothing.
-                                    .CommandText = "DELETE FROM ttec_country_code_temp WHERE Country_Code = @Country_Code"
+                                    .CommandText = "DELETE FROM ttec_country_code_temp WHERE Country_Code = @Country_Code AND EffectiveDate < @Date_To"
                                     .Parameters.AddWithValue("@Country_Code", Convert.ToString(mdstDataSet.Tables(0).Rows(mintCounter).Item("Country_Code")).Trim)
+                                    .Parameters.AddWithValue("@Date_To", mdteDateTo)
                                     .ExecuteNonQuery()
                                 End With
                                 msqlConAccess.Close()
@@ -264,6 +266,7 @@ Partial Public Class NewTradeNetResponseXML
                     ' and removed from staging, and later rows stay pending. The error is logged
                     ' only for an administrator; for other users it passes without notice.
                     If My.User.IsInRole(ApplicationServices.BuiltInRole.Administrator) Then CalnoRixExceptionEvent.LogNoPrompt(ex)
+                    msqlConAccess.Dispose()
 
                 End Try
 
@@ -473,6 +476,7 @@ Partial Public Class NewTradeNetResponseXML
                     ' As for country codes, the first error stops the loop, leaving the remaining
                     ' rows in staging. The error is logged only when the user is an administrator.
                     If My.User.IsInRole(ApplicationServices.BuiltInRole.Administrator) Then CalnoRixExceptionEvent.LogNoPrompt(ex)
+                    msqlConAccess.Dispose()
 
                 End Try
 
