@@ -55,9 +55,9 @@ Partial Public Class NewTradeNetResponseXML
                         .Connection = objSqlConn
                         .CommandTimeout = 120
                         ' The comparison is strict, so a row effective exactly at mdteDateTo
-                        ' waits for a later run. There is no ORDER BY, so several staged rows
-                        ' for one code are applied in whatever order the server returns them.
-                        .CommandText = "SELECT * FROM ttec_international_port_code_temp WHERE EffectiveDate < @Date_To"
+                        ' waits for a later run. Rows are ordered by EffectiveDate, so several
+                        ' staged rows for one code are applied oldest first.
+                        .CommandText = "SELECT * FROM ttec_international_port_code_temp WHERE EffectiveDate < @Date_To ORDER BY EffectiveDate"
                         .Parameters.AddWithValue("@Date_To", mdteDateTo)
                     End With
                     objSqlDataAdapter.Fill(objDataSet)
@@ -244,8 +244,8 @@ Partial Public Class NewTradeNetResponseXML
                                     Case "DEL"
                                         objInternationalPortDC.Delete(Convert.ToString(objDataSet.Tables(0).Rows(i)("Port_Code")).Trim)
                                 End Select
-                                ' This delete matches on Port_Code only, so every staged row
-                                ' with that code is removed, including ones not yet effective.
+                                ' This delete matches on Port_Code and EffectiveDate before
+                                ' mdteDateTo, so staged rows not yet effective are kept.
                                 ' Later rows for the same code already in objDataSet are still
                                 ' processed in this loop.
                                 objSqlConn.Open()
@@ -253,7 +253,8 @@ Partial Public Class NewTradeNetResponseXML
                                 With objSqlCommand
                                     .Connection = objSqlConn
                                     .CommandTimeout = 120
-                                    .CommandText = "DELETE FROM ttec_international_port_code_temp WHERE Port_Code = @Port_Code"
+                                    .CommandText = "DELETE FROM ttec_international_port_code_temp WHERE Port_Code = @Port_Code AND EffectiveDate < @Date_To"
+                                    .Parameters.AddWithValue("@Date_To", mdteDateTo)
                                     .Parameters.AddWithValue("@Port_Code", Convert.ToString(objDataSet.Tables(0).Rows(i)("Port_Code")).Trim)
                                     .ExecuteNonQuery()
                                 End With
@@ -268,6 +269,7 @@ Partial Public Class NewTradeNetResponseXML
                     ' Any exception ends the loop. Rows handled before it stay applied and
                     ' removed from staging, and the failing row stays staged. The error is
                     ' logged only when the user is not an administrator.
+                    blnProceed = False
                     If My.User.IsInRole(ApplicationServices.BuiltInRole.Administrator) Then
                         'Do nothing
                     Else
@@ -277,7 +279,7 @@ Partial Public Class NewTradeNetResponseXML
 
         End Select
 
-        ' This is True on every path, including after a caught exception.
+        ' This is False after a caught exception and True otherwise.
         Return blnProceed
     End Function
 
@@ -322,9 +324,9 @@ Partial Public Class NewTradeNetResponseXML
                     With objSqlCommand
                         .Connection = objSqlConn
                         .CommandTimeout = 120
-                        ' The comparison is strict and there is no ORDER BY, as with the port
-                        ' staging query.
-                        .CommandText = "SELECT * FROM ttec_singapore_place_code_temp WHERE EffectiveDate < @Date_To"
+                        ' The comparison is strict and rows are ordered by EffectiveDate, as
+                        ' with the port staging query.
+                        .CommandText = "SELECT * FROM ttec_singapore_place_code_temp WHERE EffectiveDate < @Date_To ORDER BY EffectiveDate"
                         .Parameters.AddWithValue("@Date_To", mdteDateTo)
                     End With
                     objSqlDataAdapter.Fill(objDataSet)
@@ -483,15 +485,16 @@ Partial Public Class NewTradeNetResponseXML
                                         objSingaporePlaceDC.Delete(Convert.ToString(objDataSet.Tables(0).Rows(i)("Inhouse_Short_Code")).Trim)
                                 End Select
 
-                                ' The staging delete matches on Inhouse_Short_Code alone and
-                                ' removes every staged row with that code, whatever its
-                                ' EffectiveDate.
+                                ' The staging delete matches on Inhouse_Short_Code and removes
+                                ' only staged rows with that code whose EffectiveDate is
+                                ' before mdteDateTo.
                                 objSqlConn.Open()
                                 objSqlCommand = New SqlClient.SqlCommand
                                 With objSqlCommand
                                     .Connection = objSqlConn
                                     .CommandTimeout = 120
-                                    .CommandText = "DELETE FROM ttec_singapore_place_code_temp WHERE Inhouse_Short_Code = @Inhouse_Short_Code"
+                                    .CommandText = "DELETE FROM ttec_singapore_place_code_temp WHERE Inhouse_Short_Code = @Inhouse_Short_Code AND EffectiveDate < @Date_To"
+                                    .Parameters.AddWithValue("@Date_To", mdteDateTo)
                                     .Parameters.AddWithValue("@Inhouse_Short_Code", Convert.ToString(objDataSet.Tables(0).Rows(i)("Inhouse_Short_Code")).Trim)
                                     .ExecuteNonQuery()
                                 End With
@@ -506,6 +509,7 @@ Partial Public Class NewTradeNetResponseXML
                     ' An exception stops the remaining rows. Rows handled before it are
                     ' already applied and unstaged. Logging happens only for users outside the
                     ' Administrator role.
+                    blnProceed = False
                     If My.User.IsInRole(ApplicationServices.BuiltInRole.Administrator) Then
                         'Do nothing
                     Else
@@ -515,7 +519,7 @@ Partial Public Class NewTradeNetResponseXML
 
         End Select
 
-        ' This is True on every path, so it does not signal whether any row failed.
+        ' This is False after a caught exception, so it signals that a row failed.
         Return blnProceed
 
     End Function
