@@ -37,11 +37,12 @@ Partial Public Class NewTradeNetResponseXML
                     ' Fill creates the table even when no row matches. That is why the row count
                     ' is checked as well as the table count.
                     adapterTradeNetMessage.Fill(dtTradeNetMessage)
+                Catch oSQLExcept As SqlClient.SqlException
+
+                Finally
                     connApp.Close()
                     cmdTradeNetMessage.Dispose()
                     adapterTradeNetMessage.Dispose()
-                Catch oSQLExcept As SqlClient.SqlException
-
                 End Try
             Case "SQLite"
                 Dim strConnString As String = CalnoRix.Utilities.CalnoRixRegReader.getConnString(strDBType, "")
@@ -60,12 +61,13 @@ Partial Public Class NewTradeNetResponseXML
                         .Parameters.AddWithValue("@CR_Number", strCRNumber)
                     End With
                     adapterTradeNetMessage.Fill(dtTradeNetMessage)
-                    connApp.Close()
-                    cmdTradeNetMessage.Dispose()
-                    adapterTradeNetMessage.Dispose()
 
                 Catch oSQLExcept As SQLite.SQLiteException
                 Catch oExcept As Exception
+                Finally
+                    connApp.Close()
+                    cmdTradeNetMessage.Dispose()
+                    adapterTradeNetMessage.Dispose()
                 End Try
         End Select
         ' Tables.Count stays zero when Fill never completed, either because the database type is
@@ -106,7 +108,7 @@ Partial Public Class NewTradeNetResponseXML
             Dim postReqStream As System.IO.Stream
 
             Dim webRequest As System.Net.HttpWebRequest
-            Dim webResponse As System.Net.HttpWebResponse
+            Dim webResponse As System.Net.HttpWebResponse = Nothing
 
             Dim strXmlRequest As System.Text.StringBuilder
             Dim stReqFilePath As String
@@ -130,10 +132,10 @@ Partial Public Class NewTradeNetResponseXML
 
                 strXmlRequest = New System.Text.StringBuilder
                 strXmlRequest.Append("<PermitStatusList><PermitStatus>")
-                strXmlRequest.Append("<PermitId>" & PermitId & "</PermitId>")
-                strXmlRequest.Append("<StatusCode>" & StatusCode & "</StatusCode>")
-                strXmlRequest.Append("<StatusDesc>" & StatusDesc & "</StatusDesc>")
-                strXmlRequest.Append("<PermitNumber>" & PermitNumber & "</PermitNumber>")
+                strXmlRequest.Append("<PermitId>" & System.Security.SecurityElement.Escape(PermitId) & "</PermitId>")
+                strXmlRequest.Append("<StatusCode>" & System.Security.SecurityElement.Escape(StatusCode) & "</StatusCode>")
+                strXmlRequest.Append("<StatusDesc>" & System.Security.SecurityElement.Escape(StatusDesc) & "</StatusDesc>")
+                strXmlRequest.Append("<PermitNumber>" & System.Security.SecurityElement.Escape(PermitNumber) & "</PermitNumber>")
                 ' ApprovalDate is required, because CDate throws on an empty string. It is parsed
                 ' with the current culture and sent as yyyy-MM-dd.
                 strXmlRequest.Append("<ApprovalDate>" & CDate(ApprovalDate).ToString("yyyy-MM-dd") & "</ApprovalDate>")
@@ -209,6 +211,8 @@ Partial Public Class NewTradeNetResponseXML
 
             Catch oXMLExcept As Exception
 
+            Finally
+                If (webResponse IsNot Nothing) Then webResponse.Close()
             End Try
         Finally
             ' This runs on every path, so the request text is flushed to the log even when the
