@@ -17,7 +17,7 @@ Partial Public Class NewTradeNetResponseXML
     Optional ByVal strCompanyRegNumber As String = "", Optional ByRef objRecvMessages As TradeNetMessages = Nothing) As TradeNetMessages
         ' The path is built by plain concatenation, so strCommunicationDirectory must already
         ' end with a path separator.
-        Dim streamReader As StreamReader = New StreamReader(strCommunicationDirectory & "recv.xml")
+        Dim streamReader As StreamReader = Nothing
         Dim objTradeNetMessages As New TradeNetMessages("", "", False)
         Dim objInPaymentPermit As New InPaymentUpdatePermit
         Dim objParty As Party = Nothing
@@ -42,6 +42,7 @@ Partial Public Class NewTradeNetResponseXML
         ' If reading fails, the content is treated as empty, so no responses are split out and
         ' an empty collection is returned.
         Try
+            streamReader = New StreamReader(strCommunicationDirectory & "recv.xml")
             strXMLContent = streamReader.ReadToEnd
             streamReader.Close()
         Catch ex As Exception
@@ -79,8 +80,9 @@ Partial Public Class NewTradeNetResponseXML
         For Each strXMLContent In arrTNResponseMsg
             xmlR1 = New XmlDocument
             xmlR1.LoadXml(strXMLContent)
-            ' The job, CR, recipient, reference and permit values are declared outside this
-            ' loop and are never cleared. A response that lacks one of these elements keeps
+            ' The job, CR, recipient and reference values are declared outside this loop and
+            ' are never cleared; the permit number is cleared for each response. A response
+            ' that lacks one of these elements keeps
             ' the value from the previous response.
             nodeListUniqueReferenceNumber = xmlR1.GetElementsByTagName("cac:UniqueReferenceNumber")
             If nodeListUniqueReferenceNumber.Count > 0 Then
@@ -118,6 +120,7 @@ Partial Public Class NewTradeNetResponseXML
             End If
             'added 20120926
             nodeListUniqueReferenceNumber = xmlR1.GetElementsByTagName("cac:Permit")
+            strPermitNumber = ""
             If nodeListUniqueReferenceNumber.Count > 0 Then
                 For Each childSubNode As XmlNode In nodeListUniqueReferenceNumber.Item(0).ChildNodes
                     strClassName = childSubNode.Name
@@ -125,8 +128,7 @@ Partial Public Class NewTradeNetResponseXML
                         Case "cbc:PermitNumber"
                             strPermitNumber = childSubNode.InnerText.Trim
                     End Select
-                    ' Stops at the first child once a permit number is known. That number may
-                    ' have carried over from the previous response.
+                    ' Stops at the first child once a permit number is known.
                     If Not String.IsNullOrEmpty(strPermitNumber) Then
                         Exit For
                     End If
