@@ -334,10 +334,10 @@ Partial Public Class NewTradeNetResponseXML
                                         Select Case xmlNodeCertificateOfOriginTransport.Name
                                             Case "cac:OutwardTransport"
                                                 objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Add(New Transport())
-                                                objCertificateOfOriginApproval.CertificateOfOrigin.Transports(nCounter).JobNumber = strJobNumber
-                                                objCertificateOfOriginApproval.CertificateOfOrigin.Transports(nCounter).CRNumber = strCRNumber
-                                                objCertificateOfOriginApproval.CertificateOfOrigin.Transports(nCounter).UserID = strUserID
-                                                objCertificateOfOriginApproval.CertificateOfOrigin.Transports(nCounter).Direction = "OU"
+                                                objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).JobNumber = strJobNumber
+                                                objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).CRNumber = strCRNumber
+                                                objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).UserID = strUserID
+                                                objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).Direction = "OU"
 
                                                 For Each xmlNodeChildCertificateOfOriginTransport In xmlTransport
                                                     xmlTransportMeans = xmlNodeChildCertificateOfOriginTransport.ChildNodes
@@ -355,24 +355,24 @@ Partial Public Class NewTradeNetResponseXML
                                                                             strChildNode = xmlNodeGrandChild.Name
                                                                             Select Case strChildNode
                                                                                 Case "cbc:ModeCode"
-                                                                                    objCertificateOfOriginApproval.CertificateOfOrigin.Transports(nCounter).TransportModeCode = xmlNodeGrandChild.InnerText.Trim
+                                                                                    objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).TransportModeCode = xmlNodeGrandChild.InnerText.Trim
                                                                                 Case "cbc:ConveyanceReferenceNumber"
                                                                                     ' The mapping is not by name:
                                                                                     ' cbc:ConveyanceReferenceNumber goes to TransportID
                                                                                     ' and cbc:TransportIdentifier goes to VesselName.
                                                                                     ' Any reader of these fields must follow the same
                                                                                     ' mapping.
-                                                                                    objCertificateOfOriginApproval.CertificateOfOrigin.Transports(nCounter).TransportID = xmlNodeGrandChild.InnerText.Trim
+                                                                                    objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).TransportID = xmlNodeGrandChild.InnerText.Trim
                                                                                 Case "cbc:TransportIdentifier"
-                                                                                    objCertificateOfOriginApproval.CertificateOfOrigin.Transports(nCounter).VesselName = xmlNodeGrandChild.InnerText.Trim
+                                                                                    objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).VesselName = xmlNodeGrandChild.InnerText.Trim
                                                                             End Select
                                                                         Next
                                                                     Case "cbc:MAWBOUCROBLNumber"
-                                                                        objCertificateOfOriginApproval.CertificateOfOrigin.Transports(nCounter).MAWBOUCROBLNumber = xmlNodeChild.InnerText.Trim
+                                                                        objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).MAWBOUCROBLNumber = xmlNodeChild.InnerText.Trim
                                                                 End Select
                                                             Next
                                                         Case "cbc:DepartureDate"
-                                                            With objCertificateOfOriginApproval.CertificateOfOrigin.Transports(nCounter)
+                                                            With objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1)
                                                                 ' Only the first 8 characters, yyyyMMdd, are used;
                                                                 ' any time part after them is ignored. The result is
                                                                 ' midnight with DateTimeKind.Unspecified. Fewer than
@@ -381,9 +381,9 @@ Partial Public Class NewTradeNetResponseXML
                                                                 .DepartureDate = datValue
                                                             End With
                                                         Case "cbc:DischargePort"
-                                                            objCertificateOfOriginApproval.CertificateOfOrigin.Transports(nCounter).DischargePort = xmlNodeChildCertificateOfOriginTransport.InnerText.Trim
+                                                            objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).DischargePort = xmlNodeChildCertificateOfOriginTransport.InnerText.Trim
                                                         Case "cbc:FinalDestinationCountry"
-                                                            objCertificateOfOriginApproval.CertificateOfOrigin.Transports(nCounter).FinalDestinationCountry = xmlNodeChildCertificateOfOriginTransport.InnerText.Trim
+                                                            objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).FinalDestinationCountry = xmlNodeChildCertificateOfOriginTransport.InnerText.Trim
                                                     End Select
                                                 Next
                                         End Select
@@ -429,9 +429,9 @@ Partial Public Class NewTradeNetResponseXML
                                                             Next
                                                         Case "cbc:Telephone"
                                                             objParty.TelephoneNumber = xmlNodeChildCertificateOfOriginParty.InnerText.Trim
-                                                            objCertificateOfOriginApproval.CertificateOfOrigin.Parties.Add(objParty)
                                                     End Select
                                                 Next
+                                                objCertificateOfOriginApproval.CertificateOfOrigin.Parties.Add(objParty)
 
                                             Case "cac:DeclaringAgentParty"
                                                 ' Each party element builds a fresh Party, so no
@@ -474,7 +474,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 If Len(xmlNodeGrandChild.InnerText.Trim) > 50 Then
                                                                                     objParty.PartyName2 = Mid(xmlNodeGrandChild.InnerText.Trim, 51, 50)
                                                                                 Else
-                                                                                    objParty.PartyName2 = Mid(xmlNodeGrandChild.InnerText.Trim, 51, 50)
+                                                                                    objParty.PartyName2 = xmlNodeGrandChild.InnerText.Trim
                                                                                 End If
                                                                             End If
                                                                         End If
@@ -523,7 +523,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 If Len(xmlNodeGrandChild.InnerText.Trim) > 50 Then
                                                                                     objParty.PartyName2 = Mid(xmlNodeGrandChild.InnerText.Trim, 51, 50)
                                                                                 Else
-                                                                                    objParty.PartyName2 = Mid(xmlNodeGrandChild.InnerText.Trim, 51, 50)
+                                                                                    objParty.PartyName2 = xmlNodeGrandChild.InnerText.Trim
                                                                                 End If
                                                                             End If
                                                                         End If
@@ -569,7 +569,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 If Len(xmlNodeGrandChild.InnerText.Trim) > 50 Then
                                                                                     objParty.PartyName2 = Mid(xmlNodeGrandChild.InnerText.Trim, 51, 50)
                                                                                 Else
-                                                                                    objParty.PartyName2 = Mid(xmlNodeGrandChild.InnerText.Trim, 51, 50)
+                                                                                    objParty.PartyName2 = xmlNodeGrandChild.InnerText.Trim
                                                                                 End If
                                                                             End If
                                                                         End If
@@ -897,6 +897,7 @@ Partial Public Class NewTradeNetResponseXML
                                                             strChildNode = xmlNodeChild.Name
                                                             Select Case strChildNode
                                                                 Case "cbc:ShippingMarks"
+                                                                    If nCounterItemMarksAndNumbers >= 10 Then Exit For
                                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Items(nCounter).ItemMarksAndNumbers.Add(New ItemMarksAndNumbers)
                                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Items(nCounter).ItemMarksAndNumbers(nCounterItemMarksAndNumbers).JobNumber = strJobNumber
                                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Items(nCounter).ItemMarksAndNumbers(nCounterItemMarksAndNumbers).CRNumber = strCRNumber
@@ -906,9 +907,9 @@ Partial Public Class NewTradeNetResponseXML
                                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Items(nCounter).ItemMarksAndNumbers(nCounterItemMarksAndNumbers).ItemNumber = (nCounter + 1)
                                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Items(nCounter).ItemMarksAndNumbers(nCounterItemMarksAndNumbers).SequenceNumber = (nCounterItemMarksAndNumbers + 1)
                                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Items(nCounter).ItemMarksAndNumbers(nCounterItemMarksAndNumbers).MarksAndNumbers = xmlNodeChild.InnerText.Trim
+                                                                    nCounterItemMarksAndNumbers += 1
                                                             End Select
                                                         Next
-                                                        nCounterItemMarksAndNumbers += 1
                                                     End If
                                                 Case "cac:ItemCertificate"
                                                     For Each xmlNodeChild In xmlItem
