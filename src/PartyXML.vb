@@ -36,7 +36,7 @@ Public Class PartyXML
         ' Name2 and Name3 only decide whether the declarant section appears. Neither is written;
         ' only the IC number, Name1 and the telephone are.
         If Len(objParty.ICNumber.Trim()) > 0 Or Len(objParty.Name1.Trim()) > 0 Or Len(objParty.Name2.Trim()) > 0 _
-        Or Len(objParty.Name3.Trim()) > 0 Or Len(objParty.TelephoneNumber) > 0 Then
+        Or Len(objParty.Name3.Trim()) > 0 Or Len(objParty.TelephoneNumber.Trim()) > 0 Then
             builder.Append("<cac:DeclarantParty><cac:PersonInformation>")
 
 
@@ -692,7 +692,7 @@ Public Class PartyXML
         End If
 
         'ClaimantParty
-        If strCode <> "out" Or strCode <> "tnp" Or strCode <> "coo" Then
+        If strCode <> "out" And strCode <> "tnp" And strCode <> "coo" Then
             ' The claimant record carries both company fields (CR number and party names) and
             ' personal fields (IC number and names). Either group alone opens the section.
             objParty = objParties.GetItem(objHeader.JobNumber & objHeader.CRNumber & objHeader.UserID & "CC")
@@ -792,7 +792,7 @@ Public Class PartyXML
         End If
 
         'EndUserParty
-        If strCode <> "inp" Or strCode <> "ipt" Then
+        If strCode <> "inp" And strCode <> "ipt" Then
             ' This nested test leaves out coo, so EndUserParty never appears for coo.
             If (strCode <> "coo") Then
                 objParty = objParties.GetItem(objHeader.JobNumber & objHeader.CRNumber & objHeader.UserID & "UC")
@@ -1081,7 +1081,7 @@ Public Class PartyXML
             End If
 
             'HandlingAgentParty
-            If strCode <> "out" Or strCode <> "coo" Then
+            If strCode <> "out" And strCode <> "coo" Then
                 ' The handling agent has the same shape as the declaring agent: an optional ID in
                 ' PartyIdentification, then an optional PartyName.
                 objParty = objParties.GetItem(objHeader.JobNumber & objHeader.CRNumber & objHeader.UserID & "AH")
@@ -1433,7 +1433,7 @@ Public Class PartyXML
         sTemp = sTemp.Replace("'", "&apos;")
         sTemp = sTemp.Replace("<", "&lt;")
         sTemp = sTemp.Replace(">", "&gt;")
-        builder.Append("<cbc:Line3>" & sTemp & "</cbc:Line3>")
+        builder.Append("<cbc:Line3>" & Trim(sTemp) & "</cbc:Line3>")
 
         sTemp = objParty.CityName
         sTemp = sTemp.Replace("&", "&amp;")
@@ -1521,7 +1521,7 @@ Public Class PartyXML
         sTemp = sTemp.Replace("'", "&apos;")
         sTemp = sTemp.Replace("<", "&lt;")
         sTemp = sTemp.Replace(">", "&gt;")
-        builder.Append("<cbc:Line3>" & sTemp & "</cbc:Line3>")
+        builder.Append("<cbc:Line3>" & Trim(sTemp) & "</cbc:Line3>")
 
         sTemp = objParty.CityName
         sTemp = sTemp.Replace("&", "&amp;")
