@@ -299,9 +299,9 @@ Public Class RefundOnlyXML
         strXML.Append("<cac:DeclarantParty>")
         strXML.Append("<cac:PersonalInformation>")
         strXML.Append("<cbc:CodeValue>" & objParty.ICNumber & "</cbc:CodeValue>")
-        strXML.Append("<cbc:Name>" & objParty.Name1 & "</cbc:Name>")
-        strXML.Append("<cbc:Name>" & objParty.Name2 & "</cbc:Name>")
-        strXML.Append("<cbc:Name>" & objParty.Name3 & "</cbc:Name>")
+        strXML.Append("<cbc:Name>" & WriterText.Escape(objParty.Name1) & "</cbc:Name>")
+        strXML.Append("<cbc:Name>" & WriterText.Escape(objParty.Name2) & "</cbc:Name>")
+        strXML.Append("<cbc:Name>" & WriterText.Escape(objParty.Name3) & "</cbc:Name>")
         strXML.Append("</cac:PersonalInformation>")
         strXML.Append("<cbc:Telephone>" & objParty.TelephoneNumber & "</cbc:Telephone>")
 
@@ -313,8 +313,8 @@ Public Class RefundOnlyXML
             ' a full element even when blank.
             If itemno < 10 Then
                 strXML.Append("<cac:SupportingDocumentReference>")
-                strXML.Append("<cbc:DocumentID>" & suppDoc.DocumentID & "</cbc:DocumentID>")
-                strXML.Append("<cbc:FileName>" & suppDoc.FileName & "</cbc:FileName>")
+                strXML.Append("<cbc:DocumentID>" & WriterText.Escape(suppDoc.DocumentID) & "</cbc:DocumentID>")
+                strXML.Append("<cbc:FileName>" & WriterText.Escape(suppDoc.FileName) & "</cbc:FileName>")
                 strXML.Append("</cac:SupportingDocumentReference>")
                 itemno += 1
             End If
