@@ -65,7 +65,7 @@ Public Class SupportingDocumentReferenceXML
                 strBuilder.Append("<cac:SupportingDocumentReference>")
                 strBuilder.Append("<cbc:DocumentID>" & SecurityElement.Escape(objSupportingDocRef.DocumentID) & "</cbc:DocumentID>")
 
-                If Len(objSupportingDocRef.FileName) > 0 Then
+                If Len(objSupportingDocRef.FileName.Trim) > 0 Then
                     strFileName = objSupportingDocRef.FileName.Replace("&", "&amp;")
                     strFileName = strFileName.Replace(Chr(34), "&quot;")
                     strFileName = strFileName.Replace("'", "&apos;")
