@@ -13,12 +13,13 @@ Public Class UpdateXML
         Dim k As Integer = 0
         Dim tmpLines As String
         Dim sbDetails As New System.Text.StringBuilder()
-        ' Only refund fields, the indicator code and a positive amended-field count open the
-        ' element. UpdateRequestNumber, the permit numbers or amendment reasons on their own
-        ' produce an empty string.
+        ' Refund fields, the indicator code, a positive amended-field count and amendment or
+        ' extension reasons open the element. UpdateRequestNumber or the permit numbers on their
+        ' own produce an empty string.
         If Len(objUpdate.Refund.RefundReferenceNumber) > 0 Or Len(objUpdate.Refund.ReasonCode) > 0 Or Len(objUpdate.Refund.Reason1) > 0 _
             Or Len(objUpdate.Refund.Reason2) > 0 Or Len(objUpdate.Refund.Reason3) > 0 Or Len(objUpdate.Refund.Reason4) > 0 Or _
-            Len(objUpdate.UpdateIndicatorCode) > 0 Or objUpdate.Amendment.NumberOfAmendedFields > 0 Then
+            Len(objUpdate.UpdateIndicatorCode) > 0 Or objUpdate.Amendment.NumberOfAmendedFields > 0 _
+            Or objUpdate.Amendment.AmendmentReasonsS.Count <> 0 Or objUpdate.Amendment.ExtensionReasonsS.Count <> 0 Then
             sbDetails.Append("<cac:Update>")
             If Len(objUpdate.UpdateIndicatorCode) > 0 Then
                 ' Ampersand must be replaced first; run after the other replacements, it would
