@@ -529,13 +529,9 @@ Partial Public Class NewTradeNetResponseXML
                                                             Next
                                                         Case "cbc:Telephone"
                                                             objParty.TelephoneNumber = Trim(element3.InnerText)
-                                                            ' The declarant party is added to Parties only when
-                                                            ' a cbc:Telephone child is met, and once for each
-                                                            ' such child. A declarant block without a telephone
-                                                            ' element is read but never added.
-                                                            objInPaymentUpdatePermit.InPayment.Parties.Add(objParty)
                                                     End Select
                                                 Next
+                                                objInPaymentUpdatePermit.InPayment.Parties.Add(objParty)
                                             Case "cac:DeclaringAgentParty"
                                                 objParty = New TradEPermit.UC.Party(String.Concat(strJobNumber, strCRNumber, strUserID, "AE"))
                                                 objParty.JobNumber = strJobNumber

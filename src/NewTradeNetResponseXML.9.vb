@@ -569,14 +569,10 @@ Partial Public Class NewTradeNetResponseXML
 
 																		Case "cbc:Telephone"
 																			objParty.TelephoneNumber = xmlNode4.InnerText.Trim
-																			' The declarant party is added to Parties only when
-																			' a cbc:Telephone element is met. Without one it is
-																			' never added, and each further Telephone element
-																			' adds the same object again.
-																			objInPaymentUpdatePermit.InPayment.Parties.Add(objParty)
 																	End Select
 																End If
 															Next
+															objInPaymentUpdatePermit.InPayment.Parties.Add(objParty)
 
 														Case "cac:DeclaringAgentParty"
 															objParty = New TradEPermit.UC.Party(strJobNumber & strCRNumber & strUserID & "AE")
