@@ -339,11 +339,11 @@ Partial Public Class GeneralReportXml
                 ' reads from the left and stops at the first character that cannot be part of a
                 ' number, always taking a period as the decimal point. So "1,234.50" adds 1, and
                 ' an empty amount adds 0.
-                strDutyChargeTotal = (Val(strDutyChargeTotal) + (Val(objCertificateOfOriginApproval.HeaderTotalCustomsDutyAmount))).ToString
-                strExciseChargeTotal = (Val(strExciseChargeTotal) + (Val(objCertificateOfOriginApproval.HeaderTotalExciseDutyAmount))).ToString
-                strCIF_FOBTotal = (Val(strCIF_FOBTotal) + (Val(objCertificateOfOriginApproval.HeaderTotalCIFFOB))).ToString
-                strGSTTotal = (Val(strGSTTotal) + (Val(objCertificateOfOriginApproval.HeaderTotalGST))).ToString
-                strAmountPaidTotal = (Val(strAmountPaidTotal) + (Val(objCertificateOfOriginApproval.HeaderTotalAmountPaid))).ToString
+                strDutyChargeTotal = (Val(strDutyChargeTotal) + (Val(objCertificateOfOriginApproval.HeaderTotalCustomsDutyAmount))).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strExciseChargeTotal = (Val(strExciseChargeTotal) + (Val(objCertificateOfOriginApproval.HeaderTotalExciseDutyAmount))).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strCIF_FOBTotal = (Val(strCIF_FOBTotal) + (Val(objCertificateOfOriginApproval.HeaderTotalCIFFOB))).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strGSTTotal = (Val(strGSTTotal) + (Val(objCertificateOfOriginApproval.HeaderTotalGST))).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strAmountPaidTotal = (Val(strAmountPaidTotal) + (Val(objCertificateOfOriginApproval.HeaderTotalAmountPaid))).ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 strXML.Append("</TradeNetMessage>")
 

@@ -306,14 +306,14 @@ Partial Public Class GeneralReportXml
                 ' pass. Val reads only the leading number with "." as the decimal point, so
                 ' "12.5abc" counts as 12.5, and an empty or non-numeric amount counts as 0
                 ' instead of failing.
-                strGrandTotalCustomsDutyAmount = (Val(strGrandTotalCustomsDutyAmount) + Val(sheetShipment.HeaderTotalCustomsDutyAmount)).ToString
-                strGrandTotalExciseDutyAmount = (Val(strGrandTotalExciseDutyAmount) + Val(sheetShipment.HeaderTotalExciseDutyAmount)).ToString
-                strGrandTotalCIFFOBAmount = (Val(strGrandTotalCIFFOBAmount) + Val(sheetShipment.HeaderTotalCIFFOB)).ToString
-                strGrandTotalGSTAmount = (Val(strGrandTotalGSTAmount) + Val(sheetShipment.HeaderTotalGST)).ToString
+                strGrandTotalCustomsDutyAmount = (Val(strGrandTotalCustomsDutyAmount) + Val(sheetShipment.HeaderTotalCustomsDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strGrandTotalExciseDutyAmount = (Val(strGrandTotalExciseDutyAmount) + Val(sheetShipment.HeaderTotalExciseDutyAmount)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strGrandTotalCIFFOBAmount = (Val(strGrandTotalCIFFOBAmount) + Val(sheetShipment.HeaderTotalCIFFOB)).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strGrandTotalGSTAmount = (Val(strGrandTotalGSTAmount) + Val(sheetShipment.HeaderTotalGST)).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 ' strGrandTotalGrossWeight holds the running sum of HeaderTotalAmountPaid, not
                 ' a weight. The footer writes it as GrandTotalAmountPaid, so changing either
                 ' side changes that figure.
-                strGrandTotalGrossWeight = (Val(strGrandTotalGrossWeight) + Val(sheetShipment.HeaderTotalAmountPaid)).ToString
+                strGrandTotalGrossWeight = (Val(strGrandTotalGrossWeight) + Val(sheetShipment.HeaderTotalAmountPaid)).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sbReportXML.Append("</TradeNetMessage>")
             Next
 

@@ -127,7 +127,7 @@ Partial Public Class GeneralReportXml
             End If
             ' Same parameter, third name column.
             sqlDatabaseCommand.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = CStr(sqlDatabaseCommand.ExecuteScalar())
+            strCompanyName = TryCast(sqlDatabaseCommand.ExecuteScalar(), String)
             If Not strCompanyName Is Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim()
                 strCompanyName = strCompanyName.Replace("""", "&quot;")
