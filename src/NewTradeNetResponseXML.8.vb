@@ -601,7 +601,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                             strChildNode = xmlNodeChild.Name
                                                                             Select Case strChildNode
                                                                                 Case "cbc:ID"
-                                                                                    objParty.PartyCRNumber = xmlNodeGrandChild.InnerText.Trim
+                                                                                    objParty.PartyCRNumber = xmlNodeChild.InnerText.Trim
                                                                             End Select
                                                                         Next
                                                                     Case "cac:PartyName"
@@ -755,7 +755,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                             strChildNode = xmlNodeChild.Name
                                                                             Select Case strChildNode
                                                                                 Case "cbc:ID"
-                                                                                    objParty.PartyCRNumber = xmlNodeGrandChild.InnerText.Trim
+                                                                                    objParty.PartyCRNumber = xmlNodeChild.InnerText.Trim
                                                                             End Select
                                                                         Next
                                                                     Case "cac:PartyName"
