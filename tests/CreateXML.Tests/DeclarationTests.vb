@@ -126,6 +126,10 @@ Public Class DeclarationTests
         Assert.Equal("P1", PartWriterTests.Texts(xeRoot, "UpdatePermitNumber")(0))
         Assert.Equal("IMPORTER & CO", objUpdate.HeaderImporterName)
         Assert.Equal("INV1", PartWriterTests.Texts(xeRoot, "InvoiceNumber")(0))
+        ' An outward transport alone is written in the amendment as well.
+        objUpdate.InNonPayment.Transports(0).Direction = "OU"
+        xeRoot = PartWriterTests.Parse(CreateXML.InNonPaymentUpdateXML.WriteInNonPaymentUpdate(objUpdate))
+        Assert.Equal(New String() {"SEA STAR"}, PartWriterTests.Texts(xeRoot, "TransportIdentifier"))
     End Sub
 
     <Fact>

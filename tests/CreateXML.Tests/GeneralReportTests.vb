@@ -81,7 +81,8 @@ Public Class GeneralReportTests
     End Sub
 
     ''' <summary>
-    ''' The nine kinds: each writes the company names, its permits and their totals summed.
+    ''' The nine kinds: each writes the company names, its permits and their totals summed, and
+    ''' empty name lines for a company whose lines are NULL.
     ''' </summary>
     <Fact>
     Public Sub SubmittedDeclarationWritesEachKind()
@@ -108,6 +109,13 @@ Public Class GeneralReportTests
                 Assert.Equal(New String() {"PN1", "PN2"}, PartWriterTests.Texts(xeRoot, "PermitNumber"))
                 Assert.Equal("3.00", PartWriterTests.Texts(xeRoot, "GrandTotalGSTAmount")(0))
                 Assert.Equal("30.00", PartWriterTests.Texts(xeRoot, "GrandTotalAmountPaid")(0))
+            Next
+            ' A company whose second and third name lines are NULL gets them written empty.
+            DataAccess.Execute("UPDATE ttec_party SET Company_Name_2 = NULL, Company_Name_3 = NULL WHERE Company_CR_Number = @CR", "CR", "CR1")
+            For Each objKind As Action In objKinds
+                objKind()
+                Dim xeRoot As XElement = Report("SubmittedDeclarationReport.xml")
+                Assert.Equal("A & B||", PartWriterTests.Texts(xeRoot, "CompanyName1")(0) & "|" & PartWriterTests.Texts(xeRoot, "CompanyName2")(0) & "|" & PartWriterTests.Texts(xeRoot, "CompanyName3")(0))
             Next
         End Using
     End Sub

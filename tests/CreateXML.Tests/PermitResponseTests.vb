@@ -55,6 +55,18 @@ Public Class PermitResponseTests
     End Function
 
     ''' <summary>
+    ''' The stored parties of the type: each one's names, those of a person or else those of a
+    ''' company, joined by spaces and ended by "|".
+    ''' </summary>
+    Friend Shared Function StoredParties(ByVal strType As String) As String
+        Dim strRows As String = ""
+        For Each rowParty As DataRow In DataAccess.Query("SELECT * FROM ttec_ted_party WHERE Type = @Type", "Type", strType).Rows
+            strRows &= (rowParty("Name_1").ToString() & " " & rowParty("Party_Name_1").ToString() & " " & rowParty("Party_Name_2").ToString()).Trim() & "|"
+        Next
+        Return strRows
+    End Function
+
+    ''' <summary>
     ''' Stores the job's sent message of the type (status "S"), as the sender leaves it.
     ''' </summary>
     Friend Shared Sub StoreSent(ByVal strJobNumber As String, ByVal strMessageType As String)
@@ -84,8 +96,9 @@ Public Class PermitResponseTests
     ''' <summary>
     ''' Each permit kind is saved whole by its reader: the declaration under its message type
     ''' with the importer, the permit number, an update permit's update part, and the sent
-    ''' message marked received ("R") and returned, and an item's CASC product with its one
-    ''' additional identification and end-use line. (IPTPMT: DeclarationTests.)
+    ''' message marked received ("R") and returned, a declarant without a telephone, and an item's
+    ''' CASC product with its one additional identification and end-use line. (IPTPMT:
+    ''' DeclarationTests.)
     ''' </summary>
     <Theory>
     <InlineData("inp", "InNonPaymentPermit", "INPPMT")>
@@ -98,7 +111,8 @@ Public Class PermitResponseTests
     Public Sub PermitResponseSavedWhole(ByVal strPrefix As String, ByVal strElement As String, ByVal strMessageType As String)
         Dim strFolder As String = TestDatabase.Create()
         StoreSent("202403050001", strMessageType)
-        WriteResponses(strFolder, PermitMessage(strPrefix, strElement, strMessageType, 1, "PN1", "<" & strPrefix & ":Item>" & CASCProductElement & "</" & strPrefix & ":Item>"))
+        WriteResponses(strFolder, PermitMessage(strPrefix, strElement, strMessageType, 1, "PN1", "<" & strPrefix & ":Item>" & CASCProductElement & "</" & strPrefix & ":Item>").
+            Replace("<cac:ImporterParty>", "<cac:DeclarantParty><cac:PersonInformation><cbc:Name>DEE</cbc:Name></cac:PersonInformation></cac:DeclarantParty><cac:ImporterParty>"))
         Dim objMessages As TradeNetMessages = CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
 
         Assert.Equal(1, objMessages.Count)
@@ -108,6 +122,7 @@ Public Class PermitResponseTests
         Assert.Equal("IMPORTER", objPermit.HeaderImporterName)
         Assert.Equal("R", objPermit.TradeNetMessageStatus)
         Assert.Equal("K1 K2 K3 FOR RESEARCH USE|", StoredCASCAdditionals("202403050001"))
+        Assert.Equal("DEE|", StoredParties("DT"))
         If strMessageType.EndsWith("UPT") Then
             Dim objUpdate As New Update("202403050001", "CR1", "U1", True)
             Assert.Equal("PRG", objUpdate.UpdateIndicatorCode)
@@ -116,7 +131,8 @@ Public Class PermitResponseTests
 
     ''' <summary>
     ''' A certificate of origin approval is saved by its reader: the declaration under COODCI
-    ''' with its exporter, the certificate number in its permit row, the message received.
+    ''' with its exporter, a declarant without a telephone, an agent's second name line and each
+    ''' outward transport, the certificate number in its permit row, the message received.
     ''' </summary>
     <Fact>
     Public Sub CertificateOfOriginApprovalResponseSaved()
@@ -124,7 +140,10 @@ Public Class PermitResponseTests
         StoreSent("202403050001", "COODCI")
         WriteResponses(strFolder, "<coo:CertificateOfOriginApproval><coo:OriginalApplication><coo:Header><cbc:CommonAccessReference>COODCI</cbc:CommonAccessReference>" &
             "<cac:UniqueReferenceNumber><cbc:ID>CR1</cbc:ID><cbc:Date>20240305</cbc:Date><cbc:SequenceNumeric>1</cbc:SequenceNumeric></cac:UniqueReferenceNumber></coo:Header>" &
-            "<coo:Party><cac:ExporterParty><cac:PartyDetail><cac:PartyName><cbc:Name>EXPORTER</cbc:Name></cac:PartyName></cac:PartyDetail></cac:ExporterParty></coo:Party></coo:OriginalApplication>" &
+            "<coo:Transport><cac:OutwardTransport><cbc:DischargePort>P1</cbc:DischargePort></cac:OutwardTransport><cac:OutwardTransport><cbc:DischargePort>P2</cbc:DischargePort></cac:OutwardTransport></coo:Transport>" &
+            "<coo:Party><cac:DeclarantParty><cac:PersonInformation><cbc:Name>DEE</cbc:Name></cac:PersonInformation></cac:DeclarantParty>" &
+            "<cac:DeclaringAgentParty><cac:PartyName><cbc:Name>AGENT</cbc:Name><cbc:Name>AND CO</cbc:Name></cac:PartyName></cac:DeclaringAgentParty>" &
+            "<cac:ExporterParty><cac:PartyDetail><cac:PartyName><cbc:Name>EXPORTER</cbc:Name></cac:PartyName></cac:PartyDetail></cac:ExporterParty></coo:Party></coo:OriginalApplication>" &
             "<coo:Approval><cbc:CertificateNumber>C123</cbc:CertificateNumber></coo:Approval></coo:CertificateOfOriginApproval>")
         Assert.Equal(1, CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder).Count)
 
@@ -132,6 +151,12 @@ Public Class PermitResponseTests
         objApproval.LoadRecord("202403050001", "CR1", "U1", "COODCI")
         Assert.Equal("C123", objApproval.HeaderPermitNumber)
         Assert.Equal("EXPORTER", objApproval.HeaderExporterName)
+        Assert.Equal("DEE|AGENT AND CO|", StoredParties("DT") & StoredParties("AE"))
+        Dim strPorts As String = ""
+        For Each rowTransport As DataRow In DataAccess.Query("SELECT Discharge_Port FROM ttec_ted_transport").Rows
+            strPorts &= rowTransport("Discharge_Port").ToString() & "|"
+        Next
+        Assert.Equal("P1|P2|", strPorts)
         Assert.Equal("R", New TradeNetMessage("202403050001", "CR1", "U1", "COODCI", True).MessageStatus)
     End Sub
 

@@ -31,7 +31,24 @@ Public Class ReceiveTests
     ''' <summary>Writes recv.xml with the response around the content and receives it as the user.</summary>
     Private Shared Function receive(ByVal strFolder As String, ByVal strContent As String, Optional ByVal strUserID As String = "U1") As TradeNetMessages
         IO.File.WriteAllText(strFolder & "recv.xml", response(strContent))
-        Return CreateXML.NewTradeNetResponseXML.saveOutboundMessage(strUserID, strFolder)
+        Return closingPrompts(New List(Of String), Function() CreateXML.NewTradeNetResponseXML.saveOutboundMessage(strUserID, strFolder))
+    End Function
+
+    ''' <summary>
+    ''' Runs the receipt while a timer closes each message box it shows, as a user would, and adds
+    ''' their captions to the list.
+    ''' </summary>
+    Private Shared Function closingPrompts(ByVal lstCaptions As List(Of String), ByVal objReceipt As Func(Of TradeNetMessages)) As TradeNetMessages
+        Using objTimer As New Windows.Forms.Timer With {.Interval = 100}
+            AddHandler objTimer.Tick, Sub()
+                                          For Each objForm As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().ToArray()
+                                              lstCaptions.Add(objForm.Text)
+                                              objForm.Close()
+                                          Next
+                                      End Sub
+            objTimer.Start()
+            Return objReceipt()
+        End Using
     End Function
 
     ''' <summary>The stored TradeNet message of the type for the job (202403050001 unless given).</summary>
@@ -159,7 +176,7 @@ Public Class ReceiveTests
             response("<fee:FeeMessage>" & mstrUCR.Replace(">1<", ">4<") & "<cbc:PermitNumber>P4</cbc:PermitNumber></fee:FeeMessage>") &
             response("<cux:CustomsExchangeRate><cac:EffectivePeriod><cbc:StartDate>20240301</cbc:StartDate><cbc:EndDate>20240331</cbc:EndDate></cac:EffectivePeriod></cux:CustomsExchangeRate>") &
             response(commonCode("<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & record("ADD", "ZZ", "ZEDLAND"))))
-        CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder, "CR1")
+        closingPrompts(New List(Of String), Function() CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder, "CR1"))
 
         Dim lstActions As New List(Of String)
         For Each rowEntry As DataRow In DataAccess.Query("SELECT Action FROM ttec_audit_trail WHERE CR_Number = @CR_Number", "CR_Number", "CR1").Rows
@@ -187,7 +204,10 @@ Public Class ReceiveTests
     <Fact>
     Public Sub CommonCodesAreStaged()
         Dim strFolder As String = TestDatabase.Create()
-        receive(strFolder, commonCode("<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & record("ADD", "ZZ", "ZEDLAND")))
+        IO.File.WriteAllText(strFolder & "recv.xml", response(commonCode("<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & record("ADD", "ZZ", "ZEDLAND"))))
+        Dim lstPrompts As New List(Of String)
+        closingPrompts(lstPrompts, Function() CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder))
+        Assert.Equal(New String() {"CUSCOM Updates"}, lstPrompts.ToArray())
 
         Dim objHeader As CustomsCommonCodes = DataAccess.LoadAll(Of CustomsCommonCodes)("ttec_customs_common_codes", "Message_Reference")(0)
         Assert.Equal("CC1 R2 CTYCODE", objHeader.MessageReference & " " & objHeader.ReleaseNumber & " " & objHeader.CustomsCommonCodeTableName)
@@ -203,7 +223,7 @@ Public Class ReceiveTests
     ''' </summary>
     Private Shared Function receiveCusCom(ByVal strFolder As String, ByVal strRecords As String) As TradeNetMessages
         IO.File.WriteAllText(strFolder & "cuscom.xml", response(commonCode(strRecords)))
-        Return CreateXML.NewTradeNetResponseXML.saveCUSCOMOutboundMessage("U1", strFolder, strFolder & "cuscom.xml", "CR1")
+        Return closingPrompts(New List(Of String), Function() CreateXML.NewTradeNetResponseXML.saveCUSCOMOutboundMessage("U1", strFolder, strFolder & "cuscom.xml", "CR1"))
     End Function
 
     ''' <summary>
