@@ -45,8 +45,8 @@ Partial Public Class GeneralReportXml
         Dim strINImporterName As String = ""
 
         Dim sbInTrayReport As New StringBuilder
-        Dim strServiceID As String = ""
-        Dim strSubServiceID As String = ""
+        Dim strEscapedUserID As String = ""
+        Dim strEscapedText As String = ""
 
         ' The connection is created before the Try but opened inside it, so the Finally block
         ' closes it whether the report succeeds or fails.
@@ -136,29 +136,29 @@ Partial Public Class GeneralReportXml
                         ' whole report, so every escaped header field must hold a string, even if
                         ' it is empty. Escaping quotes and apostrophes is not required inside
                         ' element content, but the entities are valid there.
-                        strServiceID = objInPaymentPermit.HeaderUserID.Replace("&", "&amp;").Trim
-                        strServiceID = strServiceID.Replace("""", "&quot;")
-                        strServiceID = strServiceID.Replace("'", "&apos;")
-                        strServiceID = strServiceID.Replace("<", "&lt;")
-                        strServiceID = strServiceID.Replace(">", "&gt;")
+                        strEscapedUserID = objInPaymentPermit.HeaderUserID.Replace("&", "&amp;").Trim
+                        strEscapedUserID = strEscapedUserID.Replace("""", "&quot;")
+                        strEscapedUserID = strEscapedUserID.Replace("'", "&apos;")
+                        strEscapedUserID = strEscapedUserID.Replace("<", "&lt;")
+                        strEscapedUserID = strEscapedUserID.Replace(">", "&gt;")
 
-                        sbOut.Append("<UserID>" & strServiceID.Trim & "</UserID>")
+                        sbOut.Append("<UserID>" & strEscapedUserID.Trim & "</UserID>")
 
-                        strSubServiceID = objInPaymentPermit.HeaderMessageType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentPermit.HeaderMessageType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<MessageType>" & strSubServiceID.Trim & "</MessageType>")
+                        sbOut.Append("<MessageType>" & strEscapedText.Trim & "</MessageType>")
 
-                        strSubServiceID = objInPaymentPermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentPermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<DeclarationType>" & strSubServiceID.Trim & "</DeclarationType>")
+                        sbOut.Append("<DeclarationType>" & strEscapedText.Trim & "</DeclarationType>")
                         ' A payment permit has no update indicator. The element is still written,
                         ' empty, so every entry contains UpdateIndicator.
                         sbOut.Append("<UpdateIndicator>" & "" & "</UpdateIndicator>")
@@ -169,84 +169,84 @@ Partial Public Class GeneralReportXml
                         ' permit, not from objMessage.
                         sbOut.Append("<DateReceived>" & objInPaymentPermit.InPayment.TradeNetMessage.DateReceived & "</DateReceived>")
 
-                        strSubServiceID = objInPaymentPermit.HeaderImporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentPermit.HeaderImporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Importer>" & strSubServiceID.Trim & "</Importer>")
+                        sbOut.Append("<Importer>" & strEscapedText.Trim & "</Importer>")
 
                         ' The supplier name is read from the nested InPayment object, not from the
                         ' permit header.
-                        strSubServiceID = objInPaymentPermit.InPayment.HeaderSupplierManufacturerName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentPermit.InPayment.HeaderSupplierManufacturerName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<SupplierManufacturerName>" & strSubServiceID.Trim & "</SupplierManufacturerName>")
+                        sbOut.Append("<SupplierManufacturerName>" & strEscapedText.Trim & "</SupplierManufacturerName>")
 
                         ' The property name and the element name differ. Every Case writes the
                         ' element as InMAWBOUCRBLNumber, so keep that spelling when adding cases.
-                        strSubServiceID = objInPaymentPermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentPermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
 
-                        sbOut.Append("<InMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</InMAWBOUCRBLNumber>")
+                        sbOut.Append("<InMAWBOUCRBLNumber>" & strEscapedText.Trim & "</InMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objInPaymentPermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentPermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</InHAWBHUCRHBLNumber>")
+                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</InHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objInPaymentPermit.HeaderInVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentPermit.HeaderInVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
                         ' The vessel name goes into the InVesselFlight element. The same mapping
                         ' applies to the outward vessel name further down.
-                        sbOut.Append("<InVesselFlight>" & strSubServiceID.Trim & "</InVesselFlight>")
+                        sbOut.Append("<InVesselFlight>" & strEscapedText.Trim & "</InVesselFlight>")
 
-                        strSubServiceID = objInPaymentPermit.HeaderExporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentPermit.HeaderExporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Exporter>" & strSubServiceID.Trim & "</Exporter>")
+                        sbOut.Append("<Exporter>" & strEscapedText.Trim & "</Exporter>")
 
-                        strSubServiceID = objInPaymentPermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentPermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</OutMAWBOUCRBLNumber>")
+                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strEscapedText.Trim & "</OutMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objInPaymentPermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentPermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</OutHAWBHUCRHBLNumber>")
+                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</OutHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objInPaymentPermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentPermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutVesselFlight>" & strSubServiceID.Trim & "</OutVesselFlight>")
+                        sbOut.Append("<OutVesselFlight>" & strEscapedText.Trim & "</OutVesselFlight>")
 
                         ' The message reference comes from the permit header for this message
                         ' type.
@@ -300,109 +300,109 @@ Partial Public Class GeneralReportXml
 
                         sbOut.Append("<JobNumber>" & objInPaymentUpdatePermit.HeaderJobNumber & "</JobNumber>")
 
-                        strServiceID = objInPaymentUpdatePermit.HeaderUserID.Replace("&", "&amp;").Trim
-                        strServiceID = strServiceID.Replace("""", "&quot;")
-                        strServiceID = strServiceID.Replace("'", "&apos;")
-                        strServiceID = strServiceID.Replace("<", "&lt;")
-                        strServiceID = strServiceID.Replace(">", "&gt;")
+                        strEscapedUserID = objInPaymentUpdatePermit.HeaderUserID.Replace("&", "&amp;").Trim
+                        strEscapedUserID = strEscapedUserID.Replace("""", "&quot;")
+                        strEscapedUserID = strEscapedUserID.Replace("'", "&apos;")
+                        strEscapedUserID = strEscapedUserID.Replace("<", "&lt;")
+                        strEscapedUserID = strEscapedUserID.Replace(">", "&gt;")
 
-                        sbOut.Append("<UserID>" & strServiceID.Trim & "</UserID>")
+                        sbOut.Append("<UserID>" & strEscapedUserID.Trim & "</UserID>")
 
-                        strSubServiceID = objInPaymentUpdatePermit.HeaderMessageType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentUpdatePermit.HeaderMessageType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<MessageType>" & strSubServiceID.Trim & "</MessageType>")
+                        sbOut.Append("<MessageType>" & strEscapedText.Trim & "</MessageType>")
 
-                        strSubServiceID = objInPaymentUpdatePermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentUpdatePermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<DeclarationType>" & strSubServiceID.Trim & "</DeclarationType>")
+                        sbOut.Append("<DeclarationType>" & strEscapedText.Trim & "</DeclarationType>")
                         sbOut.Append("<UpdateIndicator>" & strUpdateIndicatorStatus.Trim & "</UpdateIndicator>")
                         sbOut.Append("<ApprovalDate>" & objInPaymentUpdatePermit.HeaderApprovalDate & "</ApprovalDate>")
                         sbOut.Append("<PermitNo>" & objInPaymentUpdatePermit.HeaderPermitNumber & "</PermitNo>")
                         sbOut.Append("<Status>" & strStatus.Trim & "</Status>")
                         sbOut.Append("<DateReceived>" & objInPaymentUpdatePermit.InPayment.TradeNetMessage.DateReceived & "</DateReceived>")
 
-                        strSubServiceID = objInPaymentUpdatePermit.HeaderImporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentUpdatePermit.HeaderImporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Importer>" & strSubServiceID.Trim & "</Importer>")
+                        sbOut.Append("<Importer>" & strEscapedText.Trim & "</Importer>")
 
                         ' The supplier name is read from the nested InPayment object, as in the
                         ' payment permit case.
-                        strSubServiceID = objInPaymentUpdatePermit.InPayment.HeaderSupplierManufacturerName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentUpdatePermit.InPayment.HeaderSupplierManufacturerName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<SupplierManufacturerName>" & strSubServiceID.Trim & "</SupplierManufacturerName>")
+                        sbOut.Append("<SupplierManufacturerName>" & strEscapedText.Trim & "</SupplierManufacturerName>")
 
-                        strSubServiceID = objInPaymentUpdatePermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentUpdatePermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
 
-                        sbOut.Append("<InMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</InMAWBOUCRBLNumber>")
+                        sbOut.Append("<InMAWBOUCRBLNumber>" & strEscapedText.Trim & "</InMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objInPaymentUpdatePermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentUpdatePermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</InHAWBHUCRHBLNumber>")
+                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</InHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objInPaymentUpdatePermit.HeaderInVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentUpdatePermit.HeaderInVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InVesselFlight>" & strSubServiceID.Trim & "</InVesselFlight>")
+                        sbOut.Append("<InVesselFlight>" & strEscapedText.Trim & "</InVesselFlight>")
 
-                        strSubServiceID = objInPaymentUpdatePermit.HeaderExporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentUpdatePermit.HeaderExporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Exporter>" & strSubServiceID.Trim & "</Exporter>")
+                        sbOut.Append("<Exporter>" & strEscapedText.Trim & "</Exporter>")
 
-                        strSubServiceID = objInPaymentUpdatePermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentUpdatePermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</OutMAWBOUCRBLNumber>")
+                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strEscapedText.Trim & "</OutMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objInPaymentUpdatePermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentUpdatePermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</OutHAWBHUCRHBLNumber>")
+                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</OutHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objInPaymentUpdatePermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInPaymentUpdatePermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutVesselFlight>" & strSubServiceID.Trim & "</OutVesselFlight>")
+                        sbOut.Append("<OutVesselFlight>" & strEscapedText.Trim & "</OutVesselFlight>")
 
                         sbOut.Append("<MessageReferences>" & objInPaymentUpdatePermit.HeaderMessageReference & "</MessageReferences>")
 
@@ -422,29 +422,29 @@ Partial Public Class GeneralReportXml
 
                         sbOut.Append("<JobNumber>" & objInNonPaymentPermit.HeaderJobNumber & "</JobNumber>")
 
-                        strServiceID = objInNonPaymentPermit.HeaderUserID.Replace("&", "&amp;").Trim
-                        strServiceID = strServiceID.Replace("""", "&quot;")
-                        strServiceID = strServiceID.Replace("'", "&apos;")
-                        strServiceID = strServiceID.Replace("<", "&lt;")
-                        strServiceID = strServiceID.Replace(">", "&gt;")
+                        strEscapedUserID = objInNonPaymentPermit.HeaderUserID.Replace("&", "&amp;").Trim
+                        strEscapedUserID = strEscapedUserID.Replace("""", "&quot;")
+                        strEscapedUserID = strEscapedUserID.Replace("'", "&apos;")
+                        strEscapedUserID = strEscapedUserID.Replace("<", "&lt;")
+                        strEscapedUserID = strEscapedUserID.Replace(">", "&gt;")
 
-                        sbOut.Append("<UserID>" & strServiceID.Trim & "</UserID>")
+                        sbOut.Append("<UserID>" & strEscapedUserID.Trim & "</UserID>")
 
-                        strSubServiceID = objInNonPaymentPermit.HeaderMessageType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentPermit.HeaderMessageType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<MessageType>" & strSubServiceID.Trim & "</MessageType>")
+                        sbOut.Append("<MessageType>" & strEscapedText.Trim & "</MessageType>")
 
-                        strSubServiceID = objInNonPaymentPermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentPermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<DeclarationType>" & strSubServiceID.Trim & "</DeclarationType>")
+                        sbOut.Append("<DeclarationType>" & strEscapedText.Trim & "</DeclarationType>")
                         sbOut.Append("<UpdateIndicator>" & "" & "</UpdateIndicator>")
                         sbOut.Append("<ApprovalDate>" & objInNonPaymentPermit.HeaderApprovalDate & "</ApprovalDate>")
                         sbOut.Append("<PermitNo>" & objInNonPaymentPermit.HeaderPermitNumber & "</PermitNo>")
@@ -452,80 +452,80 @@ Partial Public Class GeneralReportXml
                         ' The received date is read through the nested InNonPayment object.
                         sbOut.Append("<DateReceived>" & objInNonPaymentPermit.InNonPayment.TradeNetMessage.DateReceived & "</DateReceived>")
 
-                        strSubServiceID = objInNonPaymentPermit.HeaderImporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentPermit.HeaderImporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Importer>" & strSubServiceID.Trim & "</Importer>")
+                        sbOut.Append("<Importer>" & strEscapedText.Trim & "</Importer>")
 
                         ' The supplier name comes from the nested InNonPayment object, not from
                         ' the permit header.
-                        strSubServiceID = objInNonPaymentPermit.InNonPayment.HeaderSupplierManufacturerName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentPermit.InNonPayment.HeaderSupplierManufacturerName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<SupplierManufacturerName>" & strSubServiceID.Trim & "</SupplierManufacturerName>")
+                        sbOut.Append("<SupplierManufacturerName>" & strEscapedText.Trim & "</SupplierManufacturerName>")
 
-                        strSubServiceID = objInNonPaymentPermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentPermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
 
-                        sbOut.Append("<InMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</InMAWBOUCRBLNumber>")
+                        sbOut.Append("<InMAWBOUCRBLNumber>" & strEscapedText.Trim & "</InMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objInNonPaymentPermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentPermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</InHAWBHUCRHBLNumber>")
+                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</InHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objInNonPaymentPermit.HeaderInVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentPermit.HeaderInVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InVesselFlight>" & strSubServiceID.Trim & "</InVesselFlight>")
+                        sbOut.Append("<InVesselFlight>" & strEscapedText.Trim & "</InVesselFlight>")
 
-                        strSubServiceID = objInNonPaymentPermit.HeaderExporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentPermit.HeaderExporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Exporter>" & strSubServiceID.Trim & "</Exporter>")
+                        sbOut.Append("<Exporter>" & strEscapedText.Trim & "</Exporter>")
 
-                        strSubServiceID = objInNonPaymentPermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentPermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</OutMAWBOUCRBLNumber>")
+                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strEscapedText.Trim & "</OutMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objInNonPaymentPermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentPermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</OutHAWBHUCRHBLNumber>")
+                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</OutHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objInNonPaymentPermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentPermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutVesselFlight>" & strSubServiceID.Trim & "</OutVesselFlight>")
+                        sbOut.Append("<OutVesselFlight>" & strEscapedText.Trim & "</OutVesselFlight>")
 
                         sbOut.Append("<MessageReferences>" & objInNonPaymentPermit.HeaderMessageReference & "</MessageReferences>")
 
@@ -571,29 +571,29 @@ Partial Public Class GeneralReportXml
 
                         sbOut.Append("<JobNumber>" & objInNonPaymentUpdatePermit.HeaderJobNumber & "</JobNumber>")
 
-                        strServiceID = objInNonPaymentUpdatePermit.HeaderUserID.Replace("&", "&amp;").Trim
-                        strServiceID = strServiceID.Replace("""", "&quot;")
-                        strServiceID = strServiceID.Replace("'", "&apos;")
-                        strServiceID = strServiceID.Replace("<", "&lt;")
-                        strServiceID = strServiceID.Replace(">", "&gt;")
+                        strEscapedUserID = objInNonPaymentUpdatePermit.HeaderUserID.Replace("&", "&amp;").Trim
+                        strEscapedUserID = strEscapedUserID.Replace("""", "&quot;")
+                        strEscapedUserID = strEscapedUserID.Replace("'", "&apos;")
+                        strEscapedUserID = strEscapedUserID.Replace("<", "&lt;")
+                        strEscapedUserID = strEscapedUserID.Replace(">", "&gt;")
 
-                        sbOut.Append("<UserID>" & strServiceID.Trim & "</UserID>")
+                        sbOut.Append("<UserID>" & strEscapedUserID.Trim & "</UserID>")
 
-                        strSubServiceID = objInNonPaymentUpdatePermit.HeaderMessageType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentUpdatePermit.HeaderMessageType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<MessageType>" & strSubServiceID.Trim & "</MessageType>")
+                        sbOut.Append("<MessageType>" & strEscapedText.Trim & "</MessageType>")
 
-                        strSubServiceID = objInNonPaymentUpdatePermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentUpdatePermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<DeclarationType>" & strSubServiceID.Trim & "</DeclarationType>")
+                        sbOut.Append("<DeclarationType>" & strEscapedText.Trim & "</DeclarationType>")
                         sbOut.Append("<UpdateIndicator>" & strUpdateIndicatorStatus.Trim & "</UpdateIndicator>")
                         sbOut.Append("<ApprovalDate>" & objInNonPaymentUpdatePermit.HeaderApprovalDate & "</ApprovalDate>")
                         sbOut.Append("<PermitNo>" & objInNonPaymentUpdatePermit.HeaderPermitNumber & "</PermitNo>")
@@ -601,79 +601,79 @@ Partial Public Class GeneralReportXml
                         ' The received date is read through the nested InNonPayment object.
                         sbOut.Append("<DateReceived>" & objInNonPaymentUpdatePermit.InNonPayment.TradeNetMessage.DateReceived & "</DateReceived>")
 
-                        strSubServiceID = objInNonPaymentUpdatePermit.HeaderImporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentUpdatePermit.HeaderImporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Importer>" & strSubServiceID.Trim & "</Importer>")
+                        sbOut.Append("<Importer>" & strEscapedText.Trim & "</Importer>")
 
                         ' The supplier name is read from the nested InNonPayment object.
-                        strSubServiceID = objInNonPaymentUpdatePermit.InNonPayment.HeaderSupplierManufacturerName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentUpdatePermit.InNonPayment.HeaderSupplierManufacturerName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<SupplierManufacturerName>" & strSubServiceID.Trim & "</SupplierManufacturerName>")
+                        sbOut.Append("<SupplierManufacturerName>" & strEscapedText.Trim & "</SupplierManufacturerName>")
 
-                        strSubServiceID = objInNonPaymentUpdatePermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentUpdatePermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
 
-                        sbOut.Append("<InMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</InMAWBOUCRBLNumber>")
+                        sbOut.Append("<InMAWBOUCRBLNumber>" & strEscapedText.Trim & "</InMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objInNonPaymentUpdatePermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentUpdatePermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</InHAWBHUCRHBLNumber>")
+                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</InHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objInNonPaymentUpdatePermit.HeaderInVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentUpdatePermit.HeaderInVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InVesselFlight>" & strSubServiceID.Trim & "</InVesselFlight>")
+                        sbOut.Append("<InVesselFlight>" & strEscapedText.Trim & "</InVesselFlight>")
 
-                        strSubServiceID = objInNonPaymentUpdatePermit.HeaderExporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentUpdatePermit.HeaderExporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Exporter>" & strSubServiceID.Trim & "</Exporter>")
+                        sbOut.Append("<Exporter>" & strEscapedText.Trim & "</Exporter>")
 
-                        strSubServiceID = objInNonPaymentUpdatePermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentUpdatePermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</OutMAWBOUCRBLNumber>")
+                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strEscapedText.Trim & "</OutMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objInNonPaymentUpdatePermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentUpdatePermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</OutHAWBHUCRHBLNumber>")
+                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</OutHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objInNonPaymentUpdatePermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objInNonPaymentUpdatePermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutVesselFlight>" & strSubServiceID.Trim & "</OutVesselFlight>")
+                        sbOut.Append("<OutVesselFlight>" & strEscapedText.Trim & "</OutVesselFlight>")
 
                         sbOut.Append("<MessageReferences>" & objInNonPaymentUpdatePermit.HeaderMessageReference & "</MessageReferences>")
 
@@ -696,29 +696,29 @@ Partial Public Class GeneralReportXml
 
                         sbOut.Append("<JobNumber>" & objTranshipmentMovementPermit.HeaderJobNumber & "</JobNumber>")
 
-                        strServiceID = objTranshipmentMovementPermit.HeaderUserID.Replace("&", "&amp;").Trim
-                        strServiceID = strServiceID.Replace("""", "&quot;")
-                        strServiceID = strServiceID.Replace("'", "&apos;")
-                        strServiceID = strServiceID.Replace("<", "&lt;")
-                        strServiceID = strServiceID.Replace(">", "&gt;")
+                        strEscapedUserID = objTranshipmentMovementPermit.HeaderUserID.Replace("&", "&amp;").Trim
+                        strEscapedUserID = strEscapedUserID.Replace("""", "&quot;")
+                        strEscapedUserID = strEscapedUserID.Replace("'", "&apos;")
+                        strEscapedUserID = strEscapedUserID.Replace("<", "&lt;")
+                        strEscapedUserID = strEscapedUserID.Replace(">", "&gt;")
 
-                        sbOut.Append("<UserID>" & strServiceID.Trim & "</UserID>")
+                        sbOut.Append("<UserID>" & strEscapedUserID.Trim & "</UserID>")
 
-                        strSubServiceID = objTranshipmentMovementPermit.HeaderMessageType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementPermit.HeaderMessageType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<MessageType>" & strSubServiceID.Trim & "</MessageType>")
+                        sbOut.Append("<MessageType>" & strEscapedText.Trim & "</MessageType>")
 
-                        strSubServiceID = objTranshipmentMovementPermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementPermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<DeclarationType>" & strSubServiceID.Trim & "</DeclarationType>")
+                        sbOut.Append("<DeclarationType>" & strEscapedText.Trim & "</DeclarationType>")
                         sbOut.Append("<UpdateIndicator>" & "" & "</UpdateIndicator>")
                         sbOut.Append("<ApprovalDate>" & objTranshipmentMovementPermit.HeaderApprovalDate & "</ApprovalDate>")
                         sbOut.Append("<PermitNo>" & objTranshipmentMovementPermit.HeaderPermitNumber & "</PermitNo>")
@@ -727,70 +727,70 @@ Partial Public Class GeneralReportXml
                         ' object.
                         sbOut.Append("<DateReceived>" & objTranshipmentMovementPermit.TranshipmentMovement.TradeNetMessage.DateReceived & "</DateReceived>")
 
-                        strSubServiceID = objTranshipmentMovementPermit.HeaderImporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementPermit.HeaderImporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Importer>" & strSubServiceID.Trim & "</Importer>")
+                        sbOut.Append("<Importer>" & strEscapedText.Trim & "</Importer>")
 
-                        strSubServiceID = objTranshipmentMovementPermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementPermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
 
-                        sbOut.Append("<InMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</InMAWBOUCRBLNumber>")
+                        sbOut.Append("<InMAWBOUCRBLNumber>" & strEscapedText.Trim & "</InMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objTranshipmentMovementPermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementPermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</InHAWBHUCRHBLNumber>")
+                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</InHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objTranshipmentMovementPermit.HeaderInVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementPermit.HeaderInVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InVesselFlight>" & strSubServiceID.Trim & "</InVesselFlight>")
+                        sbOut.Append("<InVesselFlight>" & strEscapedText.Trim & "</InVesselFlight>")
 
-                        strSubServiceID = objTranshipmentMovementPermit.HeaderExporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementPermit.HeaderExporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Exporter>" & strSubServiceID.Trim & "</Exporter>")
+                        sbOut.Append("<Exporter>" & strEscapedText.Trim & "</Exporter>")
 
-                        strSubServiceID = objTranshipmentMovementPermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementPermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</OutMAWBOUCRBLNumber>")
+                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strEscapedText.Trim & "</OutMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objTranshipmentMovementPermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementPermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</OutHAWBHUCRHBLNumber>")
+                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</OutHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objTranshipmentMovementPermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementPermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutVesselFlight>" & strSubServiceID.Trim & "</OutVesselFlight>")
+                        sbOut.Append("<OutVesselFlight>" & strEscapedText.Trim & "</OutVesselFlight>")
 
                         ' This message reference is read from the nested TranshipmentMovement
                         ' object rather than from the permit header used in the other cases.
@@ -839,29 +839,29 @@ Partial Public Class GeneralReportXml
 
                         sbOut.Append("<JobNumber>" & objTranshipmentMovementUpdatePermit.HeaderJobNumber & "</JobNumber>")
 
-                        strServiceID = objTranshipmentMovementUpdatePermit.HeaderUserID.Replace("&", "&amp;").Trim
-                        strServiceID = strServiceID.Replace("""", "&quot;")
-                        strServiceID = strServiceID.Replace("'", "&apos;")
-                        strServiceID = strServiceID.Replace("<", "&lt;")
-                        strServiceID = strServiceID.Replace(">", "&gt;")
+                        strEscapedUserID = objTranshipmentMovementUpdatePermit.HeaderUserID.Replace("&", "&amp;").Trim
+                        strEscapedUserID = strEscapedUserID.Replace("""", "&quot;")
+                        strEscapedUserID = strEscapedUserID.Replace("'", "&apos;")
+                        strEscapedUserID = strEscapedUserID.Replace("<", "&lt;")
+                        strEscapedUserID = strEscapedUserID.Replace(">", "&gt;")
 
-                        sbOut.Append("<UserID>" & strServiceID.Trim & "</UserID>")
+                        sbOut.Append("<UserID>" & strEscapedUserID.Trim & "</UserID>")
 
-                        strSubServiceID = objTranshipmentMovementUpdatePermit.HeaderMessageType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementUpdatePermit.HeaderMessageType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<MessageType>" & strSubServiceID.Trim & "</MessageType>")
+                        sbOut.Append("<MessageType>" & strEscapedText.Trim & "</MessageType>")
 
-                        strSubServiceID = objTranshipmentMovementUpdatePermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementUpdatePermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<DeclarationType>" & strSubServiceID.Trim & "</DeclarationType>")
+                        sbOut.Append("<DeclarationType>" & strEscapedText.Trim & "</DeclarationType>")
                         sbOut.Append("<UpdateIndicator>" & strUpdateIndicatorStatus.Trim & "</UpdateIndicator>")
                         sbOut.Append("<ApprovalDate>" & objTranshipmentMovementUpdatePermit.HeaderApprovalDate & "</ApprovalDate>")
                         sbOut.Append("<PermitNo>" & objTranshipmentMovementUpdatePermit.HeaderPermitNumber & "</PermitNo>")
@@ -870,70 +870,70 @@ Partial Public Class GeneralReportXml
                         ' object.
                         sbOut.Append("<DateReceived>" & objTranshipmentMovementUpdatePermit.TranshipmentMovement.TradeNetMessage.DateReceived & "</DateReceived>")
 
-                        strSubServiceID = objTranshipmentMovementUpdatePermit.HeaderImporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementUpdatePermit.HeaderImporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Importer>" & strSubServiceID.Trim & "</Importer>")
+                        sbOut.Append("<Importer>" & strEscapedText.Trim & "</Importer>")
 
-                        strSubServiceID = objTranshipmentMovementUpdatePermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementUpdatePermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
 
-                        sbOut.Append("<InMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</InMAWBOUCRBLNumber>")
+                        sbOut.Append("<InMAWBOUCRBLNumber>" & strEscapedText.Trim & "</InMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objTranshipmentMovementUpdatePermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementUpdatePermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</InHAWBHUCRHBLNumber>")
+                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</InHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objTranshipmentMovementUpdatePermit.HeaderInVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementUpdatePermit.HeaderInVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InVesselFlight>" & strSubServiceID.Trim & "</InVesselFlight>")
+                        sbOut.Append("<InVesselFlight>" & strEscapedText.Trim & "</InVesselFlight>")
 
-                        strSubServiceID = objTranshipmentMovementUpdatePermit.HeaderExporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementUpdatePermit.HeaderExporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Exporter>" & strSubServiceID.Trim & "</Exporter>")
+                        sbOut.Append("<Exporter>" & strEscapedText.Trim & "</Exporter>")
 
-                        strSubServiceID = objTranshipmentMovementUpdatePermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementUpdatePermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</OutMAWBOUCRBLNumber>")
+                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strEscapedText.Trim & "</OutMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objTranshipmentMovementUpdatePermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementUpdatePermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</OutHAWBHUCRHBLNumber>")
+                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</OutHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objTranshipmentMovementUpdatePermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objTranshipmentMovementUpdatePermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutVesselFlight>" & strSubServiceID.Trim & "</OutVesselFlight>")
+                        sbOut.Append("<OutVesselFlight>" & strEscapedText.Trim & "</OutVesselFlight>")
 
                         sbOut.Append("<MessageReferences>" & objTranshipmentMovementUpdatePermit.HeaderMessageReference & "</MessageReferences>")
 
@@ -956,29 +956,29 @@ Partial Public Class GeneralReportXml
 
                         sbOut.Append("<JobNumber>" & objOutwardPermit.HeaderJobNumber & "</JobNumber>")
 
-                        strServiceID = objOutwardPermit.HeaderUserID.Replace("&", "&amp;").Trim
-                        strServiceID = strServiceID.Replace("""", "&quot;")
-                        strServiceID = strServiceID.Replace("'", "&apos;")
-                        strServiceID = strServiceID.Replace("<", "&lt;")
-                        strServiceID = strServiceID.Replace(">", "&gt;")
+                        strEscapedUserID = objOutwardPermit.HeaderUserID.Replace("&", "&amp;").Trim
+                        strEscapedUserID = strEscapedUserID.Replace("""", "&quot;")
+                        strEscapedUserID = strEscapedUserID.Replace("'", "&apos;")
+                        strEscapedUserID = strEscapedUserID.Replace("<", "&lt;")
+                        strEscapedUserID = strEscapedUserID.Replace(">", "&gt;")
 
-                        sbOut.Append("<UserID>" & strServiceID.Trim & "</UserID>")
+                        sbOut.Append("<UserID>" & strEscapedUserID.Trim & "</UserID>")
 
-                        strSubServiceID = objOutwardPermit.HeaderMessageType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardPermit.HeaderMessageType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<MessageType>" & strSubServiceID.Trim & "</MessageType>")
+                        sbOut.Append("<MessageType>" & strEscapedText.Trim & "</MessageType>")
 
-                        strSubServiceID = objOutwardPermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardPermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<DeclarationType>" & strSubServiceID.Trim & "</DeclarationType>")
+                        sbOut.Append("<DeclarationType>" & strEscapedText.Trim & "</DeclarationType>")
                         sbOut.Append("<UpdateIndicator>" & "" & "</UpdateIndicator>")
                         sbOut.Append("<ApprovalDate>" & objOutwardPermit.HeaderApprovalDate & "</ApprovalDate>")
                         sbOut.Append("<PermitNo>" & objOutwardPermit.HeaderPermitNumber & "</PermitNo>")
@@ -986,70 +986,70 @@ Partial Public Class GeneralReportXml
                         ' The received date is read through the nested Outward object.
                         sbOut.Append("<DateReceived>" & objOutwardPermit.Outward.TradeNetMessage.DateReceived & "</DateReceived>")
 
-                        strSubServiceID = objOutwardPermit.HeaderImporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardPermit.HeaderImporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Importer>" & strSubServiceID.Trim & "</Importer>")
+                        sbOut.Append("<Importer>" & strEscapedText.Trim & "</Importer>")
 
-                        strSubServiceID = objOutwardPermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardPermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
 
-                        sbOut.Append("<InMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</InMAWBOUCRBLNumber>")
+                        sbOut.Append("<InMAWBOUCRBLNumber>" & strEscapedText.Trim & "</InMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objOutwardPermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardPermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</InHAWBHUCRHBLNumber>")
+                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</InHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objOutwardPermit.HeaderInVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardPermit.HeaderInVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InVesselFlight>" & strSubServiceID.Trim & "</InVesselFlight>")
+                        sbOut.Append("<InVesselFlight>" & strEscapedText.Trim & "</InVesselFlight>")
 
-                        strSubServiceID = objOutwardPermit.HeaderExporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardPermit.HeaderExporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Exporter>" & strSubServiceID.Trim & "</Exporter>")
+                        sbOut.Append("<Exporter>" & strEscapedText.Trim & "</Exporter>")
 
-                        strSubServiceID = objOutwardPermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardPermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</OutMAWBOUCRBLNumber>")
+                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strEscapedText.Trim & "</OutMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objOutwardPermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardPermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</OutHAWBHUCRHBLNumber>")
+                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</OutHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objOutwardPermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardPermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutVesselFlight>" & strSubServiceID.Trim & "</OutVesselFlight>")
+                        sbOut.Append("<OutVesselFlight>" & strEscapedText.Trim & "</OutVesselFlight>")
 
                         sbOut.Append("<MessageReferences>" & objOutwardPermit.HeaderMessageReference & "</MessageReferences>")
 
@@ -1097,29 +1097,29 @@ Partial Public Class GeneralReportXml
 
                         sbOut.Append("<JobNumber>" & objOutwardUpdatePermit.HeaderJobNumber & "</JobNumber>")
 
-                        strServiceID = objOutwardUpdatePermit.HeaderUserID.Replace("&", "&amp;").Trim
-                        strServiceID = strServiceID.Replace("""", "&quot;")
-                        strServiceID = strServiceID.Replace("'", "&apos;")
-                        strServiceID = strServiceID.Replace("<", "&lt;")
-                        strServiceID = strServiceID.Replace(">", "&gt;")
+                        strEscapedUserID = objOutwardUpdatePermit.HeaderUserID.Replace("&", "&amp;").Trim
+                        strEscapedUserID = strEscapedUserID.Replace("""", "&quot;")
+                        strEscapedUserID = strEscapedUserID.Replace("'", "&apos;")
+                        strEscapedUserID = strEscapedUserID.Replace("<", "&lt;")
+                        strEscapedUserID = strEscapedUserID.Replace(">", "&gt;")
 
-                        sbOut.Append("<UserID>" & strServiceID.Trim & "</UserID>")
+                        sbOut.Append("<UserID>" & strEscapedUserID.Trim & "</UserID>")
 
-                        strSubServiceID = objOutwardUpdatePermit.HeaderMessageType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardUpdatePermit.HeaderMessageType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<MessageType>" & strSubServiceID.Trim & "</MessageType>")
+                        sbOut.Append("<MessageType>" & strEscapedText.Trim & "</MessageType>")
 
-                        strSubServiceID = objOutwardUpdatePermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardUpdatePermit.HeaderDeclarationType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<DeclarationType>" & strSubServiceID.Trim & "</DeclarationType>")
+                        sbOut.Append("<DeclarationType>" & strEscapedText.Trim & "</DeclarationType>")
                         sbOut.Append("<UpdateIndicator>" & strUpdateIndicatorStatus.Trim & "</UpdateIndicator>")
                         sbOut.Append("<ApprovalDate>" & objOutwardUpdatePermit.HeaderApprovalDate & "</ApprovalDate>")
                         sbOut.Append("<PermitNo>" & objOutwardUpdatePermit.HeaderPermitNumber & "</PermitNo>")
@@ -1127,70 +1127,70 @@ Partial Public Class GeneralReportXml
                         ' The received date is read through the nested Outward object.
                         sbOut.Append("<DateReceived>" & objOutwardUpdatePermit.Outward.TradeNetMessage.DateReceived & "</DateReceived>")
 
-                        strSubServiceID = objOutwardUpdatePermit.HeaderImporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardUpdatePermit.HeaderImporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Importer>" & strSubServiceID & "</Importer>")
+                        sbOut.Append("<Importer>" & strEscapedText & "</Importer>")
 
-                        strSubServiceID = objOutwardUpdatePermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardUpdatePermit.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
 
-                        sbOut.Append("<InMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</InMAWBOUCRBLNumber>")
+                        sbOut.Append("<InMAWBOUCRBLNumber>" & strEscapedText.Trim & "</InMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objOutwardUpdatePermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardUpdatePermit.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</InHAWBHUCRHBLNumber>")
+                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</InHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objOutwardUpdatePermit.HeaderInVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardUpdatePermit.HeaderInVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InVesselFlight>" & strSubServiceID.Trim & "</InVesselFlight>")
+                        sbOut.Append("<InVesselFlight>" & strEscapedText.Trim & "</InVesselFlight>")
 
-                        strSubServiceID = objOutwardUpdatePermit.HeaderExporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardUpdatePermit.HeaderExporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Exporter>" & strSubServiceID.Trim & "</Exporter>")
+                        sbOut.Append("<Exporter>" & strEscapedText.Trim & "</Exporter>")
 
-                        strSubServiceID = objOutwardUpdatePermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardUpdatePermit.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</OutMAWBOUCRBLNumber>")
+                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strEscapedText.Trim & "</OutMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objOutwardUpdatePermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardUpdatePermit.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</OutHAWBHUCRHBLNumber>")
+                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</OutHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objOutwardUpdatePermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objOutwardUpdatePermit.HeaderOutVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutVesselFlight>" & strSubServiceID.Trim & "</OutVesselFlight>")
+                        sbOut.Append("<OutVesselFlight>" & strEscapedText.Trim & "</OutVesselFlight>")
 
                         sbOut.Append("<MessageReferences>" & objOutwardUpdatePermit.HeaderMessageReference & "</MessageReferences>")
 
@@ -1214,29 +1214,29 @@ Partial Public Class GeneralReportXml
 
                         sbOut.Append("<JobNumber>" & objCertOfOriginApproval.HeaderJobNumber & "</JobNumber>")
 
-                        strServiceID = objCertOfOriginApproval.HeaderUserID.Replace("&", "&amp;").Trim
-                        strServiceID = strServiceID.Replace("""", "&quot;")
-                        strServiceID = strServiceID.Replace("'", "&apos;")
-                        strServiceID = strServiceID.Replace("<", "&lt;")
-                        strServiceID = strServiceID.Replace(">", "&gt;")
+                        strEscapedUserID = objCertOfOriginApproval.HeaderUserID.Replace("&", "&amp;").Trim
+                        strEscapedUserID = strEscapedUserID.Replace("""", "&quot;")
+                        strEscapedUserID = strEscapedUserID.Replace("'", "&apos;")
+                        strEscapedUserID = strEscapedUserID.Replace("<", "&lt;")
+                        strEscapedUserID = strEscapedUserID.Replace(">", "&gt;")
 
-                        sbOut.Append("<UserID>" & strServiceID.Trim & "</UserID>")
+                        sbOut.Append("<UserID>" & strEscapedUserID.Trim & "</UserID>")
 
-                        strSubServiceID = objCertOfOriginApproval.HeaderMessageType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objCertOfOriginApproval.HeaderMessageType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<MessageType>" & strSubServiceID.Trim & "</MessageType>")
+                        sbOut.Append("<MessageType>" & strEscapedText.Trim & "</MessageType>")
 
-                        strSubServiceID = objCertOfOriginApproval.HeaderDeclarationType.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objCertOfOriginApproval.HeaderDeclarationType.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<DeclarationType>" & strSubServiceID.Trim & "</DeclarationType>")
+                        sbOut.Append("<DeclarationType>" & strEscapedText.Trim & "</DeclarationType>")
                         sbOut.Append("<UpdateIndicator>" & "" & "</UpdateIndicator>")
                         sbOut.Append("<ApprovalDate>" & objCertOfOriginApproval.HeaderApprovalDate & "</ApprovalDate>")
                         sbOut.Append("<PermitNo>" & objCertOfOriginApproval.HeaderPermitNumber & "</PermitNo>")
@@ -1244,70 +1244,70 @@ Partial Public Class GeneralReportXml
                         ' The received date is read through the nested CertificateOfOrigin object.
                         sbOut.Append("<DateReceived>" & objCertOfOriginApproval.CertificateOfOrigin.TradeNetMessage.DateReceived & "</DateReceived>")
 
-                        strSubServiceID = objCertOfOriginApproval.HeaderImporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objCertOfOriginApproval.HeaderImporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Importer>" & strSubServiceID.Trim & "</Importer>")
+                        sbOut.Append("<Importer>" & strEscapedText.Trim & "</Importer>")
 
-                        strSubServiceID = objCertOfOriginApproval.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objCertOfOriginApproval.HeaderInMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
 
-                        sbOut.Append("<InMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</InMAWBOUCRBLNumber>")
+                        sbOut.Append("<InMAWBOUCRBLNumber>" & strEscapedText.Trim & "</InMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objCertOfOriginApproval.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objCertOfOriginApproval.HeaderInHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</InHAWBHUCRHBLNumber>")
+                        sbOut.Append("<InHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</InHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objCertOfOriginApproval.HeaderInVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objCertOfOriginApproval.HeaderInVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<InVesselFlight>" & strSubServiceID.Trim & "</InVesselFlight>")
+                        sbOut.Append("<InVesselFlight>" & strEscapedText.Trim & "</InVesselFlight>")
 
-                        strSubServiceID = objCertOfOriginApproval.HeaderExporterName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objCertOfOriginApproval.HeaderExporterName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<Exporter>" & strSubServiceID.Trim & "</Exporter>")
+                        sbOut.Append("<Exporter>" & strEscapedText.Trim & "</Exporter>")
 
-                        strSubServiceID = objCertOfOriginApproval.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objCertOfOriginApproval.HeaderOutMAWBOUCROBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strSubServiceID.Trim & "</OutMAWBOUCRBLNumber>")
+                        sbOut.Append("<OutMAWBOUCRBLNumber>" & strEscapedText.Trim & "</OutMAWBOUCRBLNumber>")
 
-                        strSubServiceID = objCertOfOriginApproval.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objCertOfOriginApproval.HeaderOutHAWBHUCRHBLNumber.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strSubServiceID.Trim & "</OutHAWBHUCRHBLNumber>")
+                        sbOut.Append("<OutHAWBHUCRHBLNumber>" & strEscapedText.Trim & "</OutHAWBHUCRHBLNumber>")
 
-                        strSubServiceID = objCertOfOriginApproval.HeaderOutVesselName.Replace("&", "&amp;").Trim
-                        strSubServiceID = strSubServiceID.Replace("""", "&quot;")
-                        strSubServiceID = strSubServiceID.Replace("'", "&apos;")
-                        strSubServiceID = strSubServiceID.Replace("<", "&lt;")
-                        strSubServiceID = strSubServiceID.Replace(">", "&gt;")
+                        strEscapedText = objCertOfOriginApproval.HeaderOutVesselName.Replace("&", "&amp;").Trim
+                        strEscapedText = strEscapedText.Replace("""", "&quot;")
+                        strEscapedText = strEscapedText.Replace("'", "&apos;")
+                        strEscapedText = strEscapedText.Replace("<", "&lt;")
+                        strEscapedText = strEscapedText.Replace(">", "&gt;")
 
-                        sbOut.Append("<OutVesselFlight>" & strSubServiceID.Trim & "</OutVesselFlight>")
+                        sbOut.Append("<OutVesselFlight>" & strEscapedText.Trim & "</OutVesselFlight>")
 
                         sbOut.Append("<MessageReferences>" & objCertOfOriginApproval.HeaderMessageReference & "</MessageReferences>")
 
@@ -1330,13 +1330,13 @@ Partial Public Class GeneralReportXml
 
                         sbOut.Append("<JobNumber>" & objErrorMessage.HeaderJobNumber & "</JobNumber>")
 
-                        strServiceID = objErrorMessage.HeaderUserID.Replace("&", "&amp;").Trim
-                        strServiceID = strServiceID.Replace("""", "&quot;")
-                        strServiceID = strServiceID.Replace("'", "&apos;")
-                        strServiceID = strServiceID.Replace("<", "&lt;")
-                        strServiceID = strServiceID.Replace(">", "&gt;")
+                        strEscapedUserID = objErrorMessage.HeaderUserID.Replace("&", "&amp;").Trim
+                        strEscapedUserID = strEscapedUserID.Replace("""", "&quot;")
+                        strEscapedUserID = strEscapedUserID.Replace("'", "&apos;")
+                        strEscapedUserID = strEscapedUserID.Replace("<", "&lt;")
+                        strEscapedUserID = strEscapedUserID.Replace(">", "&gt;")
 
-                        sbOut.Append("<UserID>" & strServiceID.Trim & "</UserID>")
+                        sbOut.Append("<UserID>" & strEscapedUserID.Trim & "</UserID>")
                         ' strMessageType was set just above to a literal, so it needs no escaping.
                         sbOut.Append("<MessageType>" & strMessageType.Trim & "</MessageType>")
                         sbOut.Append("<DeclarationType>" & "" & "</DeclarationType>")
@@ -1392,13 +1392,13 @@ Partial Public Class GeneralReportXml
 
                         sbOut.Append("<JobNumber>" & objRejectionMessage.HeaderJobNumber & "</JobNumber>")
 
-                        strServiceID = objRejectionMessage.HeaderUserID.Replace("&", "&amp;").Trim
-                        strServiceID = strServiceID.Replace("""", "&quot;")
-                        strServiceID = strServiceID.Replace("'", "&apos;")
-                        strServiceID = strServiceID.Replace("<", "&lt;")
-                        strServiceID = strServiceID.Replace(">", "&gt;")
+                        strEscapedUserID = objRejectionMessage.HeaderUserID.Replace("&", "&amp;").Trim
+                        strEscapedUserID = strEscapedUserID.Replace("""", "&quot;")
+                        strEscapedUserID = strEscapedUserID.Replace("'", "&apos;")
+                        strEscapedUserID = strEscapedUserID.Replace("<", "&lt;")
+                        strEscapedUserID = strEscapedUserID.Replace(">", "&gt;")
 
-                        sbOut.Append("<UserID>" & strServiceID.Trim & "</UserID>")
+                        sbOut.Append("<UserID>" & strEscapedUserID.Trim & "</UserID>")
                         sbOut.Append("<MessageType>" & strMessageType.Trim & "</MessageType>")
                         sbOut.Append("<DeclarationType>" & "" & "</DeclarationType>")
                         sbOut.Append("<UpdateIndicator>" & "" & "</UpdateIndicator>")
@@ -1453,13 +1453,13 @@ Partial Public Class GeneralReportXml
                         sbOut.Append("<InTrayReport>")
 
                         sbOut.Append("<JobNumber>" & objApprovalMessage.HeaderJobNumber & "</JobNumber>")
-                        strServiceID = objApprovalMessage.HeaderUserID.Replace("&", "&amp;").Trim
-                        strServiceID = strServiceID.Replace("""", "&quot;")
-                        strServiceID = strServiceID.Replace("'", "&apos;")
-                        strServiceID = strServiceID.Replace("<", "&lt;")
-                        strServiceID = strServiceID.Replace(">", "&gt;")
+                        strEscapedUserID = objApprovalMessage.HeaderUserID.Replace("&", "&amp;").Trim
+                        strEscapedUserID = strEscapedUserID.Replace("""", "&quot;")
+                        strEscapedUserID = strEscapedUserID.Replace("'", "&apos;")
+                        strEscapedUserID = strEscapedUserID.Replace("<", "&lt;")
+                        strEscapedUserID = strEscapedUserID.Replace(">", "&gt;")
 
-                        sbOut.Append("<UserID>" & strServiceID.Trim & "</UserID>")
+                        sbOut.Append("<UserID>" & strEscapedUserID.Trim & "</UserID>")
                         sbOut.Append("<MessageType>" & strMessageType.Trim & "</MessageType>")
                         sbOut.Append("<DeclarationType>" & "" & "</DeclarationType>")
                         sbOut.Append("<UpdateIndicator>" & "" & "</UpdateIndicator>")
@@ -1508,12 +1508,12 @@ Partial Public Class GeneralReportXml
 
                         sbOut.Append("<InTrayReport>")
                         sbOut.Append("<JobNumber>" & objFeeMessage.HeaderJobNumber & "</JobNumber>")
-                        strServiceID = objFeeMessage.HeaderUserID.Replace("&", "&amp;").Trim
-                        strServiceID = strServiceID.Replace("""", "&quot;")
-                        strServiceID = strServiceID.Replace("'", "&apos;")
-                        strServiceID = strServiceID.Replace("<", "&lt;")
-                        strServiceID = strServiceID.Replace(">", "&gt;")
-                        sbOut.Append("<UserID>" & strServiceID.Trim & "</UserID>")
+                        strEscapedUserID = objFeeMessage.HeaderUserID.Replace("&", "&amp;").Trim
+                        strEscapedUserID = strEscapedUserID.Replace("""", "&quot;")
+                        strEscapedUserID = strEscapedUserID.Replace("'", "&apos;")
+                        strEscapedUserID = strEscapedUserID.Replace("<", "&lt;")
+                        strEscapedUserID = strEscapedUserID.Replace(">", "&gt;")
+                        sbOut.Append("<UserID>" & strEscapedUserID.Trim & "</UserID>")
                         sbOut.Append("<MessageType>" & objFeeMessage.HeaderMessageType & "</MessageType>")
                         ' The declaration type is read from the Header object itself and appended
                         ' without escaping, as is the message type above.

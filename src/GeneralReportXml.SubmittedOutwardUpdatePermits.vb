@@ -19,7 +19,7 @@ Partial Public Class GeneralReportXml
     ''' </summary>
     Public Shared Sub writeSubmittedDeclaration(ByVal objInPaymentPermits As TradEPermit.UC.OutwardUpdatePermits, ByVal strCompanyCRNumber As String, ByVal strUserID As String, ByVal strMessageType As String, ByVal strDeclarationType As String, ByVal dteDateFrom As Date, ByVal dteDateTo As Date)
         Dim sbReportXML As New System.Text.StringBuilder
-        Dim strDBConnectionstring, strTemp, strDateFrom, strDateTo, strImpoterName As String
+        Dim strDBConnectionstring, strTemp, strDateFrom, strDateTo, strCompanyName As String
         Dim sqlConnection As SqlConnection
         Dim sqlCommand As SqlCommand
         Dim strGrandTotalCustomsDutyAmount, strGrandTotalExciseDutyAmount, strGrandTotalGrossWeight, strGrandTotalGSTAmount, strGrandTotalCIFFOBAmount As String
@@ -35,7 +35,7 @@ Partial Public Class GeneralReportXml
         strDBConnectionstring = CalnoRix.Utilities.CalnoRixRegReader.getConnString("SQLEXPRESS", "")
         sqlConnection = New SqlConnection(strDBConnectionstring)
         sqlCommand = New SqlCommand
-        strImpoterName = ""
+        strCompanyName = ""
         Try
             sqlConnection.Open()
             sqlCommand.Connection = sqlConnection
@@ -75,48 +75,48 @@ Partial Public Class GeneralReportXml
             ' ExecuteScalar returns the first column of the first matching row. If no party
             ' matches, it returns Nothing, and an empty CompanyName element is written
             ' instead.
-            strImpoterName = sqlCommand.ExecuteScalar
+            strCompanyName = sqlCommand.ExecuteScalar
             ' A company that exists but has a blank name still produces the element, with
             ' empty text after Trim.
-            If (Not strImpoterName Is Nothing) Then
+            If (Not strCompanyName Is Nothing) Then
                 ' "&" must be replaced before the other characters. Otherwise the "&" inside
                 ' each added "&quot;", "&apos;", "&lt;" or "&gt;" would be escaped again,
                 ' giving "&amp;lt;". Trim only removes whitespace at the ends, so it does not
                 ' affect the escaping.
-                strImpoterName = strImpoterName.Replace("&", "&amp;").Trim
-                strImpoterName = strImpoterName.Replace(Chr(34), "&quot;")
-                strImpoterName = strImpoterName.Replace(Chr(39), "&apos;")
-                strImpoterName = strImpoterName.Replace(Chr(60), "&lt;")
-                strImpoterName = strImpoterName.Replace(Chr(62), "&gt;")
-                sbReportXML.Append("<CompanyName1>" & strImpoterName & "</CompanyName1>")
+                strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
+                strCompanyName = strCompanyName.Replace(Chr(34), "&quot;")
+                strCompanyName = strCompanyName.Replace(Chr(39), "&apos;")
+                strCompanyName = strCompanyName.Replace(Chr(60), "&lt;")
+                strCompanyName = strCompanyName.Replace(Chr(62), "&gt;")
+                sbReportXML.Append("<CompanyName1>" & strCompanyName & "</CompanyName1>")
             Else
                 sbReportXML.Append("<CompanyName1></CompanyName1>")
             End If
 
             '-- Company Name 2
             sqlCommand.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strImpoterName = Convert.ToString(sqlCommand.ExecuteScalar)
-            If (Not strImpoterName Is Nothing) Then
-                strImpoterName = strImpoterName.Replace("&", "&amp;").Trim
-                strImpoterName = strImpoterName.Replace(Chr(34), "&quot;")
-                strImpoterName = strImpoterName.Replace(Chr(39), "&apos;")
-                strImpoterName = strImpoterName.Replace(Chr(60), "&lt;")
-                strImpoterName = strImpoterName.Replace(Chr(62), "&gt;")
-                sbReportXML.Append("<CompanyName2>" & strImpoterName & "</CompanyName2>")
+            strCompanyName = Convert.ToString(sqlCommand.ExecuteScalar)
+            If (Not strCompanyName Is Nothing) Then
+                strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
+                strCompanyName = strCompanyName.Replace(Chr(34), "&quot;")
+                strCompanyName = strCompanyName.Replace(Chr(39), "&apos;")
+                strCompanyName = strCompanyName.Replace(Chr(60), "&lt;")
+                strCompanyName = strCompanyName.Replace(Chr(62), "&gt;")
+                sbReportXML.Append("<CompanyName2>" & strCompanyName & "</CompanyName2>")
             Else
                 sbReportXML.Append("<CompanyName2></CompanyName2>")
             End If
 
             '-- Company Name 3
             sqlCommand.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strImpoterName = Convert.ToString(sqlCommand.ExecuteScalar)
-            If (Not strImpoterName Is Nothing) Then
-                strImpoterName = strImpoterName.Replace("&", "&amp;").Trim
-                strImpoterName = strImpoterName.Replace(Chr(34), "&quot;")
-                strImpoterName = strImpoterName.Replace(Chr(39), "&apos;")
-                strImpoterName = strImpoterName.Replace(Chr(60), "&lt;")
-                strImpoterName = strImpoterName.Replace(Chr(62), "&gt;")
-                sbReportXML.Append("<CompanyName3>" & strImpoterName & "</CompanyName3>")
+            strCompanyName = Convert.ToString(sqlCommand.ExecuteScalar)
+            If (Not strCompanyName Is Nothing) Then
+                strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
+                strCompanyName = strCompanyName.Replace(Chr(34), "&quot;")
+                strCompanyName = strCompanyName.Replace(Chr(39), "&apos;")
+                strCompanyName = strCompanyName.Replace(Chr(60), "&lt;")
+                strCompanyName = strCompanyName.Replace(Chr(62), "&gt;")
+                sbReportXML.Append("<CompanyName3>" & strCompanyName & "</CompanyName3>")
             Else
                 sbReportXML.Append("<CompanyName3></CompanyName3>")
             End If
