@@ -257,10 +257,6 @@ Public Class CargoXML
         Return strReturnArr
     End Function
 
-    Private Shared Function UnescapeXml(ByVal strInput As String) As String
-        Return strInput.Replace("&gt;", ">").Replace("&lt;", "<").Replace("&apos;", "'").Replace("&quot;", """").Replace("&amp;", "&")
-    End Function
-
     ''' <summary>
     ''' Function to write Cargo information in XML for Report generation
     ''' </summary>
@@ -349,12 +345,9 @@ Public Class CargoXML
                 strPlaceDesc = objSqlCommand2.ExecuteScalar
         End Select
 
+        ' The description is escaped when it is split into the name lines below.
         If Not strPlaceDesc Is Nothing Then
-            strPlaceDesc = strPlaceDesc.Replace("&", "&amp;").Trim()
-            strPlaceDesc = strPlaceDesc.Replace("""", "&quot;")
-            strPlaceDesc = strPlaceDesc.Replace("'", "&apos;")
-            strPlaceDesc = strPlaceDesc.Replace("<", "&lt;")
-            strPlaceDesc = strPlaceDesc.Replace(">", "&gt;")
+            strPlaceDesc = strPlaceDesc.Trim()
         Else
             strPlaceDesc = ""
         End If
@@ -364,7 +357,7 @@ Public Class CargoXML
         If Len(objCargo.ReleaseLocationNameAddress) > 0 Then
             strString = objCargo.ReleaseLocationNameAddress
         Else
-            strString = UnescapeXml(strPlaceDesc)
+            strString = strPlaceDesc
         End If
 
         Dim iCntrRelLoc As Integer = 0
@@ -429,12 +422,9 @@ Public Class CargoXML
                 strPlaceDesc = objSqlCommand2.ExecuteScalar
         End Select
 
+        ' The description is escaped when it is split into the name lines below.
         If Not strPlaceDesc Is Nothing Then
-            strPlaceDesc = strPlaceDesc.Replace("&", "&amp;").Trim()
-            strPlaceDesc = strPlaceDesc.Replace("""", "&quot;")
-            strPlaceDesc = strPlaceDesc.Replace("'", "&apos;")
-            strPlaceDesc = strPlaceDesc.Replace("<", "&lt;")
-            strPlaceDesc = strPlaceDesc.Replace(">", "&gt;")
+            strPlaceDesc = strPlaceDesc.Trim()
         Else
             strPlaceDesc = ""
         End If
@@ -453,7 +443,7 @@ Public Class CargoXML
         If Len(objCargo.ReceiptLocationNameAddress) > 0 Then
             strString = objCargo.ReceiptLocationNameAddress
         Else
-            strString = UnescapeXml(strPlaceDesc)
+            strString = strPlaceDesc
         End If
 
         Dim iLocCntr As Integer = 0
