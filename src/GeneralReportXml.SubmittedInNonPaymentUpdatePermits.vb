@@ -120,7 +120,7 @@ Partial Public Class GeneralReportXml
 
             sqlCom.CommandText = "SELECT Company_Name_2 FROM ttec_party " & _
                       "WHERE Company_CR_Number = @CompanyCRNumber"
-            strName = Convert.ToString(sqlCom.ExecuteScalar)
+            strName = TryCast(sqlCom.ExecuteScalar, String)
 
             If Not strName Is Nothing Then
                 strName = strName.Replace("&", "&amp;").Trim
@@ -136,7 +136,7 @@ Partial Public Class GeneralReportXml
 
             sqlCom.CommandText = "SELECT Company_Name_3 FROM ttec_party " & _
                                    "WHERE Company_CR_Number = @CompanyCRNumber"
-            strName = Convert.ToString(sqlCom.ExecuteScalar)
+            strName = TryCast(sqlCom.ExecuteScalar, String)
 
             If Not strName Is Nothing Then
                 strName = strName.Replace("&", "&amp;").Trim

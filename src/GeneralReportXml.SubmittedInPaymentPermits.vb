@@ -68,7 +68,7 @@ Partial Public Class GeneralReportXml
             sqlComm.CommandText = "SELECT Company_Name_1 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
             ' ExecuteScalar returns Nothing when no party row matches the CR number, and that case
             ' writes an empty CompanyName1 element.
-            strCompanyName = Convert.ToString(sqlComm.ExecuteScalar)
+            strCompanyName = TryCast(sqlComm.ExecuteScalar, String)
             If strCompanyName IsNot Nothing Then
                 ' The ampersand has to be replaced before the other four characters. If it came
                 ' later, the "&" inside the entities added for quotes and angle brackets would be
@@ -86,7 +86,7 @@ Partial Public Class GeneralReportXml
             ' Same lookup as above for the second name line, with the same empty element when no
             ' row matches.
             sqlComm.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = Convert.ToString(sqlComm.ExecuteScalar)
+            strCompanyName = TryCast(sqlComm.ExecuteScalar, String)
             If strCompanyName IsNot Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace("""", "&quot;")
@@ -99,7 +99,7 @@ Partial Public Class GeneralReportXml
             End If
             ' Same lookup for the third name line.
             sqlComm.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = Convert.ToString(sqlComm.ExecuteScalar)
+            strCompanyName = TryCast(sqlComm.ExecuteScalar, String)
             If Not strCompanyName Is Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace("""", "&quot;")

@@ -91,7 +91,7 @@ Partial Public Class GeneralReportXml
             End If
 
             cmd.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName1 = Convert.ToString(cmd.ExecuteScalar)
+            strCompanyName1 = TryCast(cmd.ExecuteScalar, String)
 
             If Not strCompanyName1 Is Nothing Then
                 strCompanyName1 = strCompanyName1.Replace("&", "&amp;").Trim
@@ -105,7 +105,7 @@ Partial Public Class GeneralReportXml
             End If
 
             cmd.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName1 = Convert.ToString(cmd.ExecuteScalar)
+            strCompanyName1 = TryCast(cmd.ExecuteScalar, String)
 
             If Not strCompanyName1 Is Nothing Then
                 strCompanyName1 = strCompanyName1.Replace("&", "&amp;").Trim

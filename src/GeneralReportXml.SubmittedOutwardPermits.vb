@@ -93,7 +93,7 @@ Partial Public Class GeneralReportXml
                 strBuilder.Append("<CompanyName1></CompanyName1>")
             End If
             commandEnquiry.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strPartyName = Convert.ToString(commandEnquiry.ExecuteScalar)
+            strPartyName = TryCast(commandEnquiry.ExecuteScalar, String)
             If strPartyName IsNot Nothing Then
                 strPartyName = strPartyName.Replace("&", "&amp;").Trim()
                 strPartyName = strPartyName.Replace("""", "&quot;")
@@ -105,7 +105,7 @@ Partial Public Class GeneralReportXml
                 strBuilder.Append("<CompanyName2></CompanyName2>")
             End If
             commandEnquiry.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strPartyName = Convert.ToString(commandEnquiry.ExecuteScalar)
+            strPartyName = TryCast(commandEnquiry.ExecuteScalar, String)
             If strPartyName IsNot Nothing Then
                 strPartyName = strPartyName.Replace("&", "&amp;").Trim()
                 strPartyName = strPartyName.Replace("""", "&quot;")

@@ -95,7 +95,7 @@ Partial Public Class GeneralReportXml
 
             '-- Company Name 2
             sqlCommand.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = Convert.ToString(sqlCommand.ExecuteScalar)
+            strCompanyName = TryCast(sqlCommand.ExecuteScalar, String)
             If (Not strCompanyName Is Nothing) Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace(Chr(34), "&quot;")
@@ -109,7 +109,7 @@ Partial Public Class GeneralReportXml
 
             '-- Company Name 3
             sqlCommand.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = Convert.ToString(sqlCommand.ExecuteScalar)
+            strCompanyName = TryCast(sqlCommand.ExecuteScalar, String)
             If (Not strCompanyName Is Nothing) Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace(Chr(34), "&quot;")

@@ -117,7 +117,7 @@ Partial Public Class GeneralReportXml
             End If
 
             objSqlCommand.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = Convert.ToString(objSqlCommand.ExecuteScalar)
+            strCompanyName = TryCast(objSqlCommand.ExecuteScalar, String)
             If strCompanyName IsNot Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace("""", "&quot;")
@@ -129,7 +129,7 @@ Partial Public Class GeneralReportXml
                 strXml.Append("<CompanyName2></CompanyName2>")
             End If
             objSqlCommand.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = Convert.ToString(objSqlCommand.ExecuteScalar)
+            strCompanyName = TryCast(objSqlCommand.ExecuteScalar, String)
             If strCompanyName IsNot Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace("""", "&quot;")
@@ -408,7 +408,7 @@ Partial Public Class GeneralReportXml
             End If
 
             objSqlCommand.CommandText = "SELECT Company_Name_2 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = Convert.ToString(objSqlCommand.ExecuteScalar)
+            strCompanyName = TryCast(objSqlCommand.ExecuteScalar, String)
             If strCompanyName IsNot Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace("""", "&quot;")
@@ -420,7 +420,7 @@ Partial Public Class GeneralReportXml
                 strXml.Append("<CompanyName2></CompanyName2>")
             End If
             objSqlCommand.CommandText = "SELECT Company_Name_3 FROM ttec_party WHERE Company_CR_Number = @CompanyCRNumber"
-            strCompanyName = Convert.ToString(objSqlCommand.ExecuteScalar)
+            strCompanyName = TryCast(objSqlCommand.ExecuteScalar, String)
             If strCompanyName IsNot Nothing Then
                 strCompanyName = strCompanyName.Replace("&", "&amp;").Trim
                 strCompanyName = strCompanyName.Replace("""", "&quot;")
