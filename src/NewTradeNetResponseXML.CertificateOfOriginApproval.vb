@@ -333,11 +333,12 @@ Partial Public Class NewTradeNetResponseXML
                                         ' in the section are ignored.
                                         Select Case xmlNodeCertificateOfOriginTransport.Name
                                             Case "cac:OutwardTransport"
-                                                objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Add(New Transport())
-                                                objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).JobNumber = strJobNumber
-                                                objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).CRNumber = strCRNumber
-                                                objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).UserID = strUserID
-                                                objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).Direction = "OU"
+                                                Dim objTransport As New Transport()
+                                                objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Add(objTransport)
+                                                objTransport.JobNumber = strJobNumber
+                                                objTransport.CRNumber = strCRNumber
+                                                objTransport.UserID = strUserID
+                                                objTransport.Direction = "OU"
 
                                                 For Each xmlNodeChildCertificateOfOriginTransport In xmlTransport
                                                     xmlTransportMeans = xmlNodeChildCertificateOfOriginTransport.ChildNodes
@@ -355,24 +356,24 @@ Partial Public Class NewTradeNetResponseXML
                                                                             strChildNode = xmlNodeGrandChild.Name
                                                                             Select Case strChildNode
                                                                                 Case "cbc:ModeCode"
-                                                                                    objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).TransportModeCode = xmlNodeGrandChild.InnerText.Trim
+                                                                                    objTransport.TransportModeCode = xmlNodeGrandChild.InnerText.Trim
                                                                                 Case "cbc:ConveyanceReferenceNumber"
                                                                                     ' The mapping is not by name:
                                                                                     ' cbc:ConveyanceReferenceNumber goes to TransportID
                                                                                     ' and cbc:TransportIdentifier goes to VesselName.
                                                                                     ' Any reader of these fields must follow the same
                                                                                     ' mapping.
-                                                                                    objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).TransportID = xmlNodeGrandChild.InnerText.Trim
+                                                                                    objTransport.TransportID = xmlNodeGrandChild.InnerText.Trim
                                                                                 Case "cbc:TransportIdentifier"
-                                                                                    objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).VesselName = xmlNodeGrandChild.InnerText.Trim
+                                                                                    objTransport.VesselName = xmlNodeGrandChild.InnerText.Trim
                                                                             End Select
                                                                         Next
                                                                     Case "cbc:MAWBOUCROBLNumber"
-                                                                        objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).MAWBOUCROBLNumber = xmlNodeChild.InnerText.Trim
+                                                                        objTransport.MAWBOUCROBLNumber = xmlNodeChild.InnerText.Trim
                                                                 End Select
                                                             Next
                                                         Case "cbc:DepartureDate"
-                                                            With objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1)
+                                                            With objTransport
                                                                 ' Only the first 8 characters, yyyyMMdd, are used;
                                                                 ' any time part after them is ignored. The result is
                                                                 ' midnight with DateTimeKind.Unspecified. Fewer than
@@ -381,9 +382,9 @@ Partial Public Class NewTradeNetResponseXML
                                                                 .DepartureDate = datValue
                                                             End With
                                                         Case "cbc:DischargePort"
-                                                            objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).DischargePort = xmlNodeChildCertificateOfOriginTransport.InnerText.Trim
+                                                            objTransport.DischargePort = xmlNodeChildCertificateOfOriginTransport.InnerText.Trim
                                                         Case "cbc:FinalDestinationCountry"
-                                                            objCertificateOfOriginApproval.CertificateOfOrigin.Transports(objCertificateOfOriginApproval.CertificateOfOrigin.Transports.Count - 1).FinalDestinationCountry = xmlNodeChildCertificateOfOriginTransport.InnerText.Trim
+                                                            objTransport.FinalDestinationCountry = xmlNodeChildCertificateOfOriginTransport.InnerText.Trim
                                                     End Select
                                                 Next
                                         End Select
