@@ -28,10 +28,13 @@ Public Class ReceiveTests
             "<cbc:RecipientID>R1</cbc:RecipientID><OutboundMessage>" & strContent & "</OutboundMessage></TradenetResponse>"
     End Function
 
-    ''' <summary>Writes recv.xml with the response around the content and receives it as the user.</summary>
-    Private Shared Function receive(ByVal strFolder As String, ByVal strContent As String, Optional ByVal strUserID As String = "U1") As TradeNetMessages
+    ''' <summary>
+    ''' Writes recv.xml with the response around the content and receives it as the user, adding
+    ''' the captions of the message boxes it shows to the list when one is given.
+    ''' </summary>
+    Private Shared Function receive(ByVal strFolder As String, ByVal strContent As String, Optional ByVal strUserID As String = "U1", Optional ByVal lstCaptions As List(Of String) = Nothing) As TradeNetMessages
         IO.File.WriteAllText(strFolder & "recv.xml", response(strContent))
-        Return closingPrompts(New List(Of String), Function() CreateXML.NewTradeNetResponseXML.saveOutboundMessage(strUserID, strFolder))
+        Return closingPrompts(If(lstCaptions, New List(Of String)), Function() CreateXML.NewTradeNetResponseXML.saveOutboundMessage(strUserID, strFolder))
     End Function
 
     ''' <summary>
@@ -204,9 +207,8 @@ Public Class ReceiveTests
     <Fact>
     Public Sub CommonCodesAreStaged()
         Dim strFolder As String = TestDatabase.Create()
-        IO.File.WriteAllText(strFolder & "recv.xml", response(commonCode("<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & record("ADD", "ZZ", "ZEDLAND"))))
         Dim lstPrompts As New List(Of String)
-        closingPrompts(lstPrompts, Function() CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder))
+        receive(strFolder, commonCode("<cbc:CustomsCommonCodeTableName>CTYCODE</cbc:CustomsCommonCodeTableName>" & record("ADD", "ZZ", "ZEDLAND")), "U1", lstPrompts)
         Assert.Equal(New String() {"CUSCOM Updates"}, lstPrompts.ToArray())
 
         Dim objHeader As CustomsCommonCodes = DataAccess.LoadAll(Of CustomsCommonCodes)("ttec_customs_common_codes", "Message_Reference")(0)
