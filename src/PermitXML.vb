@@ -39,7 +39,7 @@ Public Class PermitXML
                 ' CalnoRixConstant.MinDate marks a date that was never set; such a date is written
                 ' as an empty element.
                 If objPermit.PermitApprovalDate <> CalnoRixConstant.MinDate Then
-                    sXML.Append("<cbc:CertificateApprovalDate>" & Format(objPermit.PermitApprovalDate.Year, "0000") & Format(objPermit.PermitApprovalDate.Day, "00") & Format(objPermit.PermitApprovalDate.Month, "00") & "</cbc:CertificateApprovalDate>")
+                    sXML.Append("<cbc:CertificateApprovalDate>" & Format(objPermit.PermitApprovalDate.Year, "0000") & Format(objPermit.PermitApprovalDate.Month, "00") & Format(objPermit.PermitApprovalDate.Day, "00") & "</cbc:CertificateApprovalDate>")
                 Else
                     sXML.Append("<cbc:CertificateApprovalDate></cbc:CertificateApprovalDate>")
                 End If
@@ -129,7 +129,7 @@ Public Class PermitXML
                 End If
 
                 If objPermit.PermitApprovalDate <> CalnoRixConstant.MinDate Then
-                    sXML.Append("<cbc:PermitApprovalDate>" & Format(objPermit.PermitApprovalDate.Year, "0000") & Format(objPermit.PermitApprovalDate.Day, "00") & Format(objPermit.PermitApprovalDate.Month, "00") & "</cbc:PermitApprovalDate>")
+                    sXML.Append("<cbc:PermitApprovalDate>" & Format(objPermit.PermitApprovalDate.Year, "0000") & Format(objPermit.PermitApprovalDate.Month, "00") & Format(objPermit.PermitApprovalDate.Day, "00") & "</cbc:PermitApprovalDate>")
                 Else
                     sXML.Append("<cbc:PermitApprovalDate></cbc:PermitApprovalDate>")
                 End If
@@ -146,13 +146,13 @@ Public Class PermitXML
                 sXML.Append("<cac:PermitValidityPeriod>")
 
                 If objPermit.PermitValidityStartDate <> CalnoRixConstant.MinDate Then
-                    sXML.Append("<cbc:StartDate>" & Format(objPermit.PermitValidityStartDate.Year, "0000") & Format(objPermit.PermitValidityStartDate.Day, "00") & Format(objPermit.PermitValidityStartDate.Month, "00") & "</cbc:StartDate>")
+                    sXML.Append("<cbc:StartDate>" & Format(objPermit.PermitValidityStartDate.Year, "0000") & Format(objPermit.PermitValidityStartDate.Month, "00") & Format(objPermit.PermitValidityStartDate.Day, "00") & "</cbc:StartDate>")
                 Else
                     sXML.Append("<cbc:StartDate></cbc:StartDate>")
                 End If
 
                 If objPermit.PermitValidityEndDate <> CalnoRixConstant.MinDate Then
-                    sXML.Append("<cbc:EndDate>" & Format(objPermit.PermitValidityEndDate.Year, "0000") & Format(objPermit.PermitValidityEndDate.Day, "00") & Format(objPermit.PermitValidityEndDate.Month, "00") & "</cbc:EndDate>")
+                    sXML.Append("<cbc:EndDate>" & Format(objPermit.PermitValidityEndDate.Year, "0000") & Format(objPermit.PermitValidityEndDate.Month, "00") & Format(objPermit.PermitValidityEndDate.Day, "00") & "</cbc:EndDate>")
                 Else
                     sXML.Append("<cbc:EndDate></cbc:EndDate>")
                 End If
@@ -163,13 +163,13 @@ Public Class PermitXML
                 ' CalnoRixConstant.MinDate. A field holding MinDate passes this test and is
                 ' written as a real value.
                 If objPermit.CAApprovalDateTime <> System.DateTime.MinValue Then
-                    sXML.Append("<cbc:CAApprovalDatetime>" & Format(objPermit.CAApprovalDateTime.Year, "0000") & Format(objPermit.CAApprovalDateTime.Day, "00") & Format(objPermit.CAApprovalDateTime.Month, "00") & Format(objPermit.CAApprovalDateTime.Hour, "00") & Format(objPermit.CAApprovalDateTime.Minute, "00") & "</cbc:CAApprovalDatetime>")
+                    sXML.Append("<cbc:CAApprovalDatetime>" & Format(objPermit.CAApprovalDateTime.Year, "0000") & Format(objPermit.CAApprovalDateTime.Month, "00") & Format(objPermit.CAApprovalDateTime.Day, "00") & Format(objPermit.CAApprovalDateTime.Hour, "00") & Format(objPermit.CAApprovalDateTime.Minute, "00") & "</cbc:CAApprovalDatetime>")
                 Else
                     sXML.Append("<cbc:CAApprovalDatetime></cbc:CAApprovalDatetime>")
                 End If
 
                 If objPermit.PermitApprovalDateTime <> System.DateTime.MinValue Then
-                    sXML.Append("<cbc:PermitApprovalDatetime>" & Format(objPermit.PermitApprovalDateTime.Year, "0000") & Format(objPermit.PermitApprovalDateTime.Day, "00") & Format(objPermit.PermitApprovalDateTime.Month, "00") & Format(objPermit.PermitApprovalDateTime.Hour, "00") & Format(objPermit.PermitApprovalDateTime.Minute, "00") & "</cbc:PermitApprovalDatetime>")
+                    sXML.Append("<cbc:PermitApprovalDatetime>" & Format(objPermit.PermitApprovalDateTime.Year, "0000") & Format(objPermit.PermitApprovalDateTime.Month, "00") & Format(objPermit.PermitApprovalDateTime.Day, "00") & Format(objPermit.PermitApprovalDateTime.Hour, "00") & Format(objPermit.PermitApprovalDateTime.Minute, "00") & "</cbc:PermitApprovalDatetime>")
                 Else
                     sXML.Append("<cbc:PermitApprovalDatetime></cbc:PermitApprovalDatetime>")
                 End If

@@ -36,9 +36,10 @@ Public Class PermitXMLTests
     End Function
 
     ''' <summary>
-    ''' The outgoing layout writes unset dates as empty elements, seven descriptions per CA
-    ''' condition and the literal agency SC; COODCI gives the approval with the SC conditions beside
-    ''' it; a date-time holding MinDate counts as set.
+    ''' The outgoing layout writes set dates as yyyyMMdd (date-times yyyyMMddHHmm) and unset dates
+    ''' as empty elements, seven descriptions per CA condition and the literal agency SC; COODCI
+    ''' gives the approval with the SC conditions beside it; a date-time holding MinDate counts as
+    ''' set.
     ''' </summary>
     <Fact>
     Public Sub WritePermitWritesUnsetValuesEmpty()
@@ -46,11 +47,12 @@ Public Class PermitXMLTests
         Dim xmlPermit As XElement = parse(PermitXML.WritePermit(objPermit)).Element(cac + "Permit")
         Assert.Equal("P&1", xmlPermit.Element(cbc + "PermitNumber").Value)
         Assert.Null(xmlPermit.Element(cbc + "CertificateNumber"))
-        Assert.Equal(8, xmlPermit.Element(cbc + "PermitApprovalDate").Value.Length)
+        Assert.Equal("20240304", xmlPermit.Element(cbc + "PermitApprovalDate").Value)
+        Assert.Equal("20240301", xmlPermit.Element(cac + "PermitValidityPeriod").Element(cbc + "StartDate").Value)
         Assert.Equal("", xmlPermit.Element(cbc + "OriginalApprovalDatetime").Value)
         Assert.Equal("", xmlPermit.Element(cac + "PermitValidityPeriod").Element(cbc + "EndDate").Value)
         Assert.Equal("", xmlPermit.Element(cbc + "CAApprovalDatetime").Value)
-        Assert.Equal(12, xmlPermit.Element(cbc + "PermitApprovalDatetime").Value.Length)
+        Assert.Equal("202403040506", xmlPermit.Element(cbc + "PermitApprovalDatetime").Value)
         Dim lstCA As List(Of XElement) = xmlPermit.Element(cac + "CAApprovalCondition").Elements(cbc + "ConditionDescription").ToList()
         Assert.Equal(7, lstCA.Count)
         Assert.Equal("a<b", lstCA(0).Value)
@@ -59,6 +61,7 @@ Public Class PermitXMLTests
         Dim xmlApproval As XElement = parse(PermitXML.WritePermit(objPermit, "COODCI"))
         Assert.Null(xmlApproval.Element(cac + "Permit"))
         Assert.Equal("", xmlApproval.Element(coo + "Approval").Element(cbc + "CertificateNumber").Value)
+        Assert.Equal("20240304", xmlApproval.Element(coo + "Approval").Element(cbc + "CertificateApprovalDate").Value)
         Assert.Equal(4, xmlApproval.Element(cac + "SCApprovalCondition").Elements(cbc + "ConditionCodeDescription").Count())
 
         objPermit.CAApprovalDateTime = CalnoRixConstant.MinDate
