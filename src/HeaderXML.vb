@@ -178,15 +178,14 @@ Public Class HeaderXML
       Dim insertedClosed As Boolean = False
 
       ' Remarks are placed in slots numbered by varCount, five slots to a <cac:Remarks> group.
-      ' Only the first 26 entries get a slot, and later entries are ignored. A blank remark writes
-      ' nothing but still uses up its slot. So the grouping follows each remark's position in the
-      ' collection, not the count of non-blank remarks.
+      ' Only the first 26 non-blank remarks get a slot, and later ones are ignored. A blank remark
+      ' writes nothing and uses no slot, so the grouping follows the count of non-blank remarks.
       For Each objHeaderRemarks As HeaderRemarks In objHeaderRemarksS
         If varCount < 26 Then
           If (Not objHeaderRemarks Is Nothing) And (Not objHeaderRemarks.Remarks.Trim.Equals("")) Then
             i = varCount Mod 5
-            ' A group opens only when the remark in slot 0, 5, 10, 15, 20 or 25 is non-blank.
-            ' Opening a group sets inserted, which the check after the loop relies on.
+            ' A group opens at slot 0, 5, 10, 15, 20 or 25. Opening a group sets inserted, which
+            ' the check after the loop relies on.
             If varCount Mod 5 = 0 Or varCount = 0 Then
               strOutput.Append("<cac:Remarks>")
               inserted = True
@@ -202,22 +201,21 @@ Public Class HeaderXML
               strOutput.Append("<cbc:FreeText>" & strTemp & "</cbc:FreeText>")
             End If
 
-            ' A group closes here only when the remark in the last slot of the group (4, 9, 14, 19
-            ' or 24) is non-blank.
+            ' A group closes here at the last slot of the group (4, 9, 14, 19 or 24).
             If varCount = 4 Or varCount = 9 Or varCount = 14 Or varCount = 19 Or varCount = 24 Then
               strOutput.Append("</cac:Remarks>")
               insertedClosed = True
             End If
+            varCount = varCount + 1
           End If
-          varCount = varCount + 1
         End If
       Next
-      ' After the loop varCount holds the number of slots used. When it is 5, 10, 15 or 25, the
+      ' After the loop varCount holds the number of slots used. When it is 5, 10, 15, 20 or 25, the
       ' last group was already closed inside the loop. Otherwise one closing tag is added.
       ' Example: seven non-blank remarks open a group at slot 0, close it at slot 4, open another
       ' at slot 5 and leave varCount at 7, so this adds the second closing tag.
       If inserted = True Then
-        If varCount = 5 Or varCount = 10 Or varCount = 15 Or varCount = 25 Then
+        If varCount = 5 Or varCount = 10 Or varCount = 15 Or varCount = 20 Or varCount = 25 Then
         Else
           strOutput.Append("</cac:Remarks>")
         End If
@@ -300,13 +298,14 @@ Public Class HeaderXML
               strOutput.Append("</cac:CertificateAdditionalInformation>")
               insertedClosed = True
             End If
+            varCount = varCount + 1
           End If
-          varCount = varCount + 1
         End If
       Next
-      ' Same closing rule as for Remarks: no extra closing tag when varCount is 5, 10, 15 or 25.
+      ' Same closing rule as for Remarks: no extra closing tag when varCount is 5, 10, 15, 20 or
+      ' 25.
       If inserted = True Then
-        If varCount = 5 Or varCount = 10 Or varCount = 15 Or varCount = 25 Then
+        If varCount = 5 Or varCount = 10 Or varCount = 15 Or varCount = 20 Or varCount = 25 Then
         Else
           strOutput.Append("</cac:CertificateAdditionalInformation>")
         End If
@@ -575,7 +574,7 @@ Public Class HeaderXML
       Dim insertedClosed As Boolean = False
 
       ' Same slot scheme as in WriteHeader: at most 26 slots, five to a group, and blank remarks
-      ' keep their slot.
+      ' take no slot.
       For Each objHeaderRemarks As HeaderRemarks In objHeaderRemarksS
         If varCount < 26 Then
           If (Not objHeaderRemarks Is Nothing) And (Not objHeaderRemarks.Remarks.Trim.Equals("")) Then
@@ -599,14 +598,14 @@ Public Class HeaderXML
               strOutput.Append("</cac:Remarks>")
               insertedClosed = True
             End If
+            varCount = varCount + 1
           End If
-          varCount = varCount + 1
         End If
       Next
-      ' No extra closing tag when varCount is 5, 10, 15 or 25, because the loop already closed the
+      ' No extra closing tag when varCount is 5, 10, 15, 20 or 25, because the loop already closed the
       ' last group.
       If inserted = True Then
-        If varCount = 5 Or varCount = 10 Or varCount = 15 Or varCount = 25 Then
+        If varCount = 5 Or varCount = 10 Or varCount = 15 Or varCount = 20 Or varCount = 25 Then
         Else
           strOutput.Append("</cac:Remarks>")
         End If
@@ -688,12 +687,12 @@ Public Class HeaderXML
               strOutput.Append("</cac:CertificateAdditionalInformation>")
               insertedClosed = True
             End If
+            varCount = varCount + 1
           End If
-          varCount = varCount + 1
         End If
       Next
       If inserted = True Then
-        If varCount = 5 Or varCount = 10 Or varCount = 15 Or varCount = 25 Then
+        If varCount = 5 Or varCount = 10 Or varCount = 15 Or varCount = 20 Or varCount = 25 Then
         Else
           strOutput.Append("</cac:CertificateAdditionalInformation>")
         End If

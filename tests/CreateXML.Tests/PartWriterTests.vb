@@ -71,12 +71,35 @@ Public Class PartWriterTests
         Dim xeRoot As XElement = Parse(CreateXML.HeaderXML.WriteHeader01(objHeader, objRemarks, "ipt"))
         Assert.Equal("0007", Texts(xeRoot, "SequenceNumeric")(0))
         Assert.Equal("a&b<c>d""e'f", Texts(xeRoot, "MessageReference")(0))
+        Assert.Equal(New Integer() {5, 2}, groupSizes(xeRoot, "Remarks"))
+
+        ' Blank remarks take no slot, and twenty remarks close their fourth group once, in both
+        ' writers, as remarks or as a certificate's lines.
+        TestDatabase.Create()
+        Dim objBlanks As New HeaderRemarksS
+        For Each strRemark As String In New String() {"", "R2", "R3", "R4", "", "R6"}
+            objBlanks.Add(New HeaderRemarks With {.Remarks = strRemark})
+        Next
+        For intIndex As Integer = 8 To 20
+            objRemarks.Add(New HeaderRemarks With {.Remarks = "R" & intIndex})
+        Next
+        For Each strGroup As String() In New String()() {New String() {"IPTDEC", "Remarks"}, New String() {"COODEC", "CertificateAdditionalInformation"}}
+            objHeader.MessageType = strGroup(0)
+            Assert.Equal(New Integer() {4}, groupSizes(Parse(CreateXML.HeaderXML.WriteHeader01(objHeader, objBlanks, "ipt")), strGroup(1)))
+            Assert.Equal(New Integer() {4}, groupSizes(Parse(CreateXML.HeaderXML.WriteHeader(objHeader, objBlanks, New HeaderCustomsProcedureCodes, "ipt")), strGroup(1)))
+            Assert.Equal(New Integer() {5, 5, 5, 5}, groupSizes(Parse(CreateXML.HeaderXML.WriteHeader01(objHeader, objRemarks, "ipt")), strGroup(1)))
+            Assert.Equal(New Integer() {5, 5, 5, 5}, groupSizes(Parse(CreateXML.HeaderXML.WriteHeader(objHeader, objRemarks, New HeaderCustomsProcedureCodes, "ipt")), strGroup(1)))
+        Next
+    End Sub
+
+    ''' <summary>The number of elements in each group of the local name, in document order.</summary>
+    Private Shared Function groupSizes(ByVal xeRoot As XElement, ByVal strName As String) As Integer()
         Dim lstGroups As New List(Of Integer)
-        For Each xeGroup As XElement In xeRoot.Descendants(XName.Get("Remarks", "urn:cac"))
+        For Each xeGroup As XElement In xeRoot.Descendants(XName.Get(strName, "urn:cac"))
             lstGroups.Add(xeGroup.Elements().Count())
         Next
-        Assert.Equal(New Integer() {5, 2}, lstGroups.ToArray())
-    End Sub
+        Return lstGroups.ToArray()
+    End Function
 
     <Fact>
     Public Sub CargoWritesStoredCargo()
