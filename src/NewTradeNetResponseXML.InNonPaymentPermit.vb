@@ -1894,13 +1894,13 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intPermitItem).ItemMarksAndNumbers(intSOC).ItemNumber = intPermitItem + 1
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intPermitItem).ItemMarksAndNumbers(intSOC).SequenceNumber = intSOC + 1
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intPermitItem).ItemMarksAndNumbers(intSOC).MarksAndNumbers = xmlItem1.InnerText.Trim
+                                                                                intSOC = intSOC + 1
 
                                                                         End Select
                                                                     End If
 
                                                                 Next
 
-                                                                intSOC = intSOC + 1
                                                             End If
 
                                                         Case "cac:LotIdentification"

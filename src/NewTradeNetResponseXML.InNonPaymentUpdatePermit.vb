@@ -1733,13 +1733,13 @@ Partial Public Class NewTradeNetResponseXML
                                                                                     objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).ItemMarksAndNumbers(intSOC).ItemNumber = intPermitItem + 1
                                                                                     objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).ItemMarksAndNumbers(intSOC).SequenceNumber = intSOC + 1
                                                                                     objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).ItemMarksAndNumbers(intSOC).MarksAndNumbers = xmlItem1.InnerText.Trim
+                                                                                    intSOC = intSOC + 1
 
                                                                             End Select
                                                                         End If
 
                                                                     Next
 
-                                                                    intSOC = intSOC + 1
                                                                 End If
 
                                                             Case "cac:LotIdentification"

@@ -1360,9 +1360,9 @@ Partial Public Class NewTradeNetResponseXML
 																Next
 															Case "cac:ShippingMarksInformation"
 
-																' At most 31 ShippingMarksInformation blocks are
-																' kept per item. The counter advances once per
-																' block.
+																' ShippingMarksInformation blocks are kept while the
+																' item has fewer than 31 marks. The counter advances
+																' once per mark.
 																If intHBCountMN < 31 Then
 																	For Each xmlNode4 As System.Xml.XmlNode In nList4
 																		strNodeName = xmlNode4.Name
@@ -1376,10 +1376,10 @@ Partial Public Class NewTradeNetResponseXML
 																					objInPaymentUpdatePermit.InPayment.Items(intHBCountII).ItemMarksAndNumbers(intHBCountMN).ItemNumber = intHBCountII + 1
 																					objInPaymentUpdatePermit.InPayment.Items(intHBCountII).ItemMarksAndNumbers(intHBCountMN).SequenceNumber = intHBCountMN + 1
 																					objInPaymentUpdatePermit.InPayment.Items(intHBCountII).ItemMarksAndNumbers(intHBCountMN).MarksAndNumbers = xmlNode4.InnerText.Trim
+																					intHBCountMN += 1
 																			End Select
 																		End If
 																	Next
-																	intHBCountMN += 1
 																End If
 															Case "cac:LotIdentification"
 																For Each xmlNode4 As System.Xml.XmlNode In nList4

@@ -1384,9 +1384,9 @@ Partial Public Class NewTradeNetResponseXML
                                                         End Select
                                                     Next
                                                 Case "cac:ShippingMarksInformation"
-                                                    ' At most 31 ShippingMarksInformation blocks are
-                                                    ' read per item. The counter is zeroed when the item
-                                                    ' ends.
+                                                    ' ShippingMarksInformation blocks are read while the
+                                                    ' item has fewer than 31 marks. The counter counts
+                                                    ' each mark and is zeroed when the item ends.
                                                     If intItemMarksRecCount < 31 Then
                                                         For Each xmlNode5 As Xml.XmlNode In xmlNodeList4
                                                             Select Case xmlNode5.Name
@@ -1398,9 +1398,9 @@ Partial Public Class NewTradeNetResponseXML
                                                                     objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemMarksAndNumbers(intItemMarksRecCount).ItemNumber = intItemRecCount + 1
                                                                     objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemMarksAndNumbers(intItemMarksRecCount).SequenceNumber = intItemMarksRecCount + 1
                                                                     objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemMarksAndNumbers(intItemMarksRecCount).MarksAndNumbers = xmlNode5.InnerText.Trim
+                                                                    intItemMarksRecCount += 1
                                                             End Select
                                                         Next
-                                                        intItemMarksRecCount += 1
                                                     End If
 
 

@@ -1540,10 +1540,10 @@ Partial Public Class NewTradeNetResponseXML
                                                                         objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemMarksAndNumbers(ns_MarksAndNumbers).ItemNumber = ns_ItemSequence + 1
                                                                         objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemMarksAndNumbers(ns_MarksAndNumbers).SequenceNumber = ns_MarksAndNumbers + 1
                                                                         objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemMarksAndNumbers(ns_MarksAndNumbers).MarksAndNumbers = xmlNodeI_SMI.InnerText.Trim
+                                                                        ns_MarksAndNumbers = ns_MarksAndNumbers + 1
                                                                 End Select
                                                             End If
                                                         Next
-                                                        ns_MarksAndNumbers = ns_MarksAndNumbers + 1
                                                     End If
                                                 Case "cac:LotIdentification"
                                                     For Each xmlNodeI_6 In xmlNodeI_Child

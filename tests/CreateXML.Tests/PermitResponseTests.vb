@@ -39,6 +39,9 @@ Public Class PermitResponseTests
         "<cac:AdditionalCASCIdentification><cbc:CASCCodeOne>K1</cbc:CASCCodeOne><cbc:CASCCodeTwo>K2</cbc:CASCCodeTwo><cbc:CASCCodeThree>K3</cbc:CASCCodeThree></cac:AdditionalCASCIdentification>" &
         "<cac:EndUseDescription><cbc:EndUseLine>FOR RESEARCH USE</cbc:EndUseLine></cac:EndUseDescription></cac:CASCProduct>"
 
+    ''' <summary>A shipping marks block that holds two marks.</summary>
+    Friend Const MarksElement As String = "<cac:ShippingMarksInformation><cbc:ShippingMarks>M1</cbc:ShippingMarks><cbc:ShippingMarks>M2</cbc:ShippingMarks></cac:ShippingMarksInformation>"
+
     ''' <summary>An update's refund: a reason code and the two reasons after it, as UpdateXML writes them.</summary>
     Friend Const RefundElement As String = "<cac:Refund><cbc:ReasonCode>RC1</cbc:ReasonCode><cbc:Reason>WHY ONE</cbc:Reason><cbc:Reason>WHY TWO</cbc:Reason></cac:Refund>"
 
@@ -50,6 +53,15 @@ Public Class PermitResponseTests
         Dim strRows As String = ""
         For Each rowEntry As DataRow In DataAccess.Query("SELECT * FROM ttec_ted_item_casc_product_additional WHERE Job_Number = @Job_Number", "Job_Number", strJobNumber).Rows
             strRows &= rowEntry("CASC_Code_One").ToString() & " " & rowEntry("CASC_Code_Two").ToString() & " " & rowEntry("CASC_Code_Three").ToString() & " " & rowEntry("End_Use_Description_1").ToString() & "|"
+        Next
+        Return strRows
+    End Function
+
+    ''' <summary>The job's stored shipping marks: each one's item, sequence and text, ended by "|".</summary>
+    Friend Shared Function StoredMarks(ByVal strJobNumber As String) As String
+        Dim strRows As String = ""
+        For Each rowMarks As DataRow In DataAccess.Query("SELECT * FROM ttec_ted_item_marks_and_numbers WHERE Job_Number = @Job_Number ORDER BY Sequence_Number", "Job_Number", strJobNumber).Rows
+            strRows &= rowMarks("Item_Number").ToString() & " " & rowMarks("Sequence_Number").ToString() & " " & rowMarks("Marks_And_Numbers").ToString() & "|"
         Next
         Return strRows
     End Function
@@ -97,8 +109,8 @@ Public Class PermitResponseTests
     ''' Each permit kind is saved whole by its reader: the declaration under its message type
     ''' with the importer, the permit number, an update permit's update part, and the sent
     ''' message marked received ("R") and returned, a declarant without a telephone, and an item's
-    ''' CASC product with its one additional identification and end-use line. (IPTPMT:
-    ''' DeclarationTests.)
+    ''' CASC product with its one additional identification and end-use line, and each mark of a
+    ''' shipping marks block. (IPTPMT: DeclarationTests, InPaymentPermitItemRead.)
     ''' </summary>
     <Theory>
     <InlineData("inp", "InNonPaymentPermit", "INPPMT")>
@@ -111,7 +123,7 @@ Public Class PermitResponseTests
     Public Sub PermitResponseSavedWhole(ByVal strPrefix As String, ByVal strElement As String, ByVal strMessageType As String)
         Dim strFolder As String = TestDatabase.Create()
         StoreSent("202403050001", strMessageType)
-        WriteResponses(strFolder, PermitMessage(strPrefix, strElement, strMessageType, 1, "PN1", "<" & strPrefix & ":Item>" & CASCProductElement & "</" & strPrefix & ":Item>").
+        WriteResponses(strFolder, PermitMessage(strPrefix, strElement, strMessageType, 1, "PN1", "<" & strPrefix & ":Item>" & CASCProductElement & MarksElement & "</" & strPrefix & ":Item>").
             Replace("<cac:ImporterParty>", "<cac:DeclarantParty><cac:PersonInformation><cbc:Name>DEE</cbc:Name></cac:PersonInformation></cac:DeclarantParty><cac:ImporterParty>"))
         Dim objMessages As TradeNetMessages = CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
 
@@ -122,6 +134,7 @@ Public Class PermitResponseTests
         Assert.Equal("IMPORTER", objPermit.HeaderImporterName)
         Assert.Equal("R", objPermit.TradeNetMessageStatus)
         Assert.Equal("K1 K2 K3 FOR RESEARCH USE|", StoredCASCAdditionals("202403050001"))
+        Assert.Equal("1 1 M1|1 2 M2|", StoredMarks("202403050001"))
         Assert.Equal("DEE|", StoredParties("DT"))
         If strMessageType.EndsWith("UPT") Then
             Dim objUpdate As New Update("202403050001", "CR1", "U1", True)
@@ -224,19 +237,20 @@ Public Class PermitResponseTests
 
     ''' <summary>
     ''' An inward payment permit's item keeps its tariff's preferential code, spelled as the ipt
-    ''' messages spell it (InPaymentXML writes it so).
+    ''' messages spell it (InPaymentXML writes it so), and each mark of a shipping marks block.
     ''' </summary>
     <Fact>
     Public Sub InPaymentPermitItemRead()
         Dim strFolder As String = TestDatabase.Create()
         StoreSent("202403050001", "IPTPMT")
-        WriteResponses(strFolder, PermitMessage("ipt", "InPaymentPermit", "IPTPMT", 1, "PN1", "<ipt:Item><cbc:ItemHarmonizedSystemCode>84713000</cbc:ItemHarmonizedSystemCode><cac:Tariff><cbc:PreferentialCode>PC1</cbc:PreferentialCode></cac:Tariff></ipt:Item>"))
+        WriteResponses(strFolder, PermitMessage("ipt", "InPaymentPermit", "IPTPMT", 1, "PN1", "<ipt:Item><cbc:ItemHarmonizedSystemCode>84713000</cbc:ItemHarmonizedSystemCode><cac:Tariff><cbc:PreferentialCode>PC1</cbc:PreferentialCode></cac:Tariff>" & MarksElement & "</ipt:Item>"))
         CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
 
         Dim objPermit As New InPaymentPermit("202403050001", "CR1", "U1")
         objPermit.LoadRecord("202403050001", "CR1", "U1")
         Assert.Equal("84713000", objPermit.InPayment.Items(0).HSCode)
         Assert.Equal("PC1", objPermit.InPayment.Items(0).PreferentialCode)
+        Assert.Equal("1 1 M1|1 2 M2|", StoredMarks("202403050001"))
     End Sub
 
     ''' <summary>
