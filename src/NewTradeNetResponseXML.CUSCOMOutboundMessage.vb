@@ -153,6 +153,7 @@ Partial Public Class NewTradeNetResponseXML
             strMessageContents.Add(strContents.Substring(strContents.IndexOf("<UpdateIndicatorData"), strContents.IndexOf("</UpdateIndicatorData>") + istartCountAdd - strContents.IndexOf("<UpdateIndicatorData")))
             strContents = strContents.Substring(strContents.IndexOf("</UpdateIndicatorData>") + istartCountAdd)
         End While
+        Dim blnMatchedRecordFound As Boolean = False
         For Each strMessage As String In strMessageContents
             Dim xmlDocMessage As XmlDocument = New XmlDocument
             xmlDocMessage.LoadXml(strMessage)
@@ -160,7 +161,6 @@ Partial Public Class NewTradeNetResponseXML
             Dim ptDeclarationDetails As XmlNodeList
             Dim objNode As XmlNode
             Dim objChildNodeList As XmlNodeList
-            Dim blnMatchedRecordFound As Boolean = False
             ptDeclarationDetails = xmlDocMessage.GetElementsByTagName("UpdateIndicator")
             For Each objNode In ptDeclarationDetails
                 objNodeList = objNode.ChildNodes
@@ -186,12 +186,13 @@ Partial Public Class NewTradeNetResponseXML
                 Next
                 If blnMatchedRecordFound Then
                     ' The Exit For in the Select only leaves the child loop, so this flag is
-                    ' needed to stop scanning further entries.
+                    ' needed to stop scanning further entries and blocks.
                     Exit For
                 End If
             Next
+            If blnMatchedRecordFound Then Exit For
         Next
-        Return strDescription
+        Return If(blnMatchedRecordFound, strDescription, "")
     End Function
 
     Public Shared Function CLNReason(ByVal strFolPath As String, ByVal strCNLReasonCode As String) As String
@@ -225,6 +226,7 @@ Partial Public Class NewTradeNetResponseXML
             strMessageContents.Add(strContents.Substring(strContents.IndexOf("<ReasonForCancellationData"), strContents.IndexOf("</ReasonForCancellationData>") + istartCountAdd - strContents.IndexOf("<ReasonForCancellationData")))
             strContents = strContents.Substring(strContents.IndexOf("</ReasonForCancellationData>") + istartCountAdd)
         End While
+        Dim blnMatchedRecordFound As Boolean = False
         For Each strMessage As String In strMessageContents
             Dim xmlDocMessage As XmlDocument = New XmlDocument
             xmlDocMessage.LoadXml(strMessage)
@@ -232,7 +234,6 @@ Partial Public Class NewTradeNetResponseXML
             Dim ptDeclarationDetails As XmlNodeList
             Dim objNode As XmlNode
             Dim objChildNodeList As XmlNodeList
-            Dim blnMatchedRecordFound As Boolean = False
             ptDeclarationDetails = xmlDocMessage.GetElementsByTagName("ReasonForCancellation")
             For Each objNode In ptDeclarationDetails
                 objNodeList = objNode.ChildNodes
@@ -260,8 +261,9 @@ Partial Public Class NewTradeNetResponseXML
                     Exit For
                 End If
             Next
+            If blnMatchedRecordFound Then Exit For
         Next
-        Return strDescription
+        Return If(blnMatchedRecordFound, strDescription, "")
     End Function
 
     Public Shared Function SplitBySize(ByVal strInput As String, ByVal iSize As Integer) As String()

@@ -57,7 +57,7 @@ Public Class UpdateWriterTests
     ''' </summary>
     <Fact>
     Public Sub CancellationWritesStoredHeaderAndLookedUpCodes()
-        TestDatabase.Create()
+        Dim strFolder As String = TestDatabase.Create()
         Dim objStored As New Header("J1", "CR1", "U1", False) With {.MessageType = "IPTUPD", .UCRID = "U<1>", .CancellationReasonCode = "01"}
         objStored.Update()
         Dim objParties As New Parties
@@ -78,5 +78,13 @@ Public Class UpdateWriterTests
         xeRoot = PartWriterTests.Parse(CreateXML.CancellationXML.WriteCancellationReport("CNL", "P1", "P2", "01"))
         Assert.Equal("Cancellation", PartWriterTests.Texts(xeRoot, "UpdateCondition")(0))
         Assert.Equal("Duplicate declaration", PartWriterTests.Texts(xeRoot, "CancellationReason")(0))
+        ' A code missing from the lookup files gives no text, and a code of an earlier data block
+        ' keeps its own text.
+        xeRoot = PartWriterTests.Parse(CreateXML.CancellationXML.WriteCancellationReport("XXX", "P1", "P2", "99"))
+        Assert.Equal(New String() {"", ""}, New String() {PartWriterTests.Texts(xeRoot, "UpdateCondition")(0), PartWriterTests.Texts(xeRoot, "CancellationReason")(0)})
+        Dim strFile As String = strFolder & "Reasons.xml"
+        IO.File.WriteAllText(strFile, "<ReasonForCancellationData><ReasonForCancellation><Code>01</Code><Description>One</Description></ReasonForCancellation></ReasonForCancellationData>" &
+                             "<ReasonForCancellationData><ReasonForCancellation><Code>02</Code><Description>Two</Description></ReasonForCancellation></ReasonForCancellationData>")
+        Assert.Equal("One", CreateXML.NewTradeNetResponseXML.CLNReason(strFile, "01"))
     End Sub
 End Class
