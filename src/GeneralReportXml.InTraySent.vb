@@ -48,8 +48,7 @@ Partial Public Class GeneralReportXml
         Dim strFlightNumber As String = ""
         Dim sbXML As New StringBuilder
         ' Opening the connection, loading the record and writing the file all share this Try. Any
-        ' exception ends in the Catch and is not passed on, so the caller cannot tell whether the
-        ' file was rewritten.
+        ' exception is passed on to the caller, after the Finally block closes the connection.
         Try
             cnn.Open()
             cmd.Connection = cnn
@@ -1022,7 +1021,7 @@ Partial Public Class GeneralReportXml
             outFile.Write(sbXML)
             outFile.Close()
         Catch ex As Exception
-
+            Throw ex
         Finally
             ' Runs on every path. Close on a connection that never opened does not throw, so this
             ' also runs cleanly when Open failed.

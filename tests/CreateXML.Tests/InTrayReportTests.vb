@@ -196,7 +196,10 @@ Public Class InTrayReportTests
         End Using
     End Sub
 
-    ''' <summary>The status file of one message holds its entry, whatever its kind.</summary>
+    ''' <summary>
+    ''' The status file of one message holds its entry, whatever its kind; a failure reaches the
+    ''' caller.
+    ''' </summary>
     <Fact>
     Public Sub SentReportWritesTheMessage()
         TestDatabase.Create("SQLEXPRESS")
@@ -208,6 +211,11 @@ Public Class InTrayReportTests
             Next
             ' The approval of a certificate writes no permit number here.
             Assert.Equal(expected(0).Replace("COODCI|CCOODCI", "COODCI|"), String.Join("/", lstEntries))
+            ' A status file that cannot be written fails the call.
+            Dim strFile As String = CalnoRixRegReader.getDatabaseDirectory() & "FENTERIAPermitStatusData.xml"
+            IO.File.Delete(strFile)
+            IO.Directory.CreateDirectory(strFile)
+            Assert.ThrowsAny(Of Exception)(Sub() CreateXML.GeneralReportXml.WriteInTrayXML_Sent(New TradeNetMessage("J0", CR, USR, "STATUS", False), CR, USR, "", CalnoRixConstant.MinDate, CalnoRixConstant.MinDate))
         End Using
     End Sub
 
