@@ -312,7 +312,7 @@ Partial Public Class NewTradeNetResponseXML
                     objCurrencyExchangeRatel.Remarks5 = CustomRemarks5
 
                     For Each nodeElement4 In xmlBase3
-                        If sFieldName <> "#text" Then
+                        If nodeElement4.Name <> "#text" Then
 
                             sFieldName = nodeElement4.Name
                             Select Case sFieldName
