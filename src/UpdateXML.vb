@@ -255,6 +255,7 @@ Public Class UpdateXML
         tmpLines = tmpLines.Replace("<", "&lt;")
         tmpLines = tmpLines.Replace(">", "&gt;")
         sbDetails.Append("<cbc:UpdateIndicatorCode>" + tmpLines + "</cbc:UpdateIndicatorCode>")
+        sbDetails.Append("<cbc:UpdateRequestNumber>" + CStr(objUpdate.UpdateRequestNumber) + "</cbc:UpdateRequestNumber>")
 
         tmpLines = objUpdate.UpdatePermitNumber.Replace("&", "&amp;")
         tmpLines = tmpLines.Replace(Chr(34), "&quot;")

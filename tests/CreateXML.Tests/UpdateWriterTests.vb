@@ -28,6 +28,8 @@ Public Class UpdateWriterTests
         Assert.Equal(New String() {"Late ship"}, PartWriterTests.Texts(xeRoot, "ExtensionReason"))
         Assert.Equal(New String() {"Wrong value"}, PartWriterTests.Texts(xeRoot, "AmendmentReason"))
         Assert.Equal(New String() {"S1"}, PartWriterTests.Texts(xeRoot, "UpdateSummaryCode"))
+        xeRoot = PartWriterTests.Parse(CreateXML.UpdateXML.WriteUpdateReport(New Update With {.UpdateRequestNumber = 3}))
+        Assert.Equal(New String() {"3"}, PartWriterTests.Texts(xeRoot, "UpdateRequestNumber"))
     End Sub
 
     <Fact>
