@@ -664,6 +664,7 @@ Partial Public Class NewTradeNetResponseXML
                                                             objOutwardUpdatePermit.Outward.Transports(intItemCtr).FinalDestinationCountry = xmlBase6.InnerText.Trim()
                                                     End Select
                                                 Next
+                                                intItemCtr += 1
                                         End Select
                                     Next
                                     ' Resetting here lets the item list start writing at index 0

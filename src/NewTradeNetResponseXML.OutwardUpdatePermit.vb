@@ -718,6 +718,7 @@ Partial Public Class NewTradeNetResponseXML
 
                                                     End Select
                                                 Next
+                                                j_Party = j_Party + 1
                                         End Select
                                     Next
                                 Case "out:Party"
