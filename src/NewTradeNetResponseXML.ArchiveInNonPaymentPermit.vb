@@ -1611,24 +1611,23 @@ Partial Public Class NewTradeNetResponseXML
                                                                             ' This reads only the first attribute of the
                                                                             ' element. The unit is stored only when unitCode is
                                                                             ' that first attribute; with any other attribute
-                                                                            ' first, the unit stays unset. An element with no
-                                                                            ' attributes at all throws here instead of leaving
-                                                                            ' the unit empty. Every Attributes(0) read below
-                                                                            ' follows the same rule, for unitCode and currencyID
-                                                                            ' alike.
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            ' first, or none, the unit stays unset. Every
+                                                                            ' unitCode read below follows the same rule; a
+                                                                            ' currencyID read throws on an element with no
+                                                                            ' attributes.
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intItemNum).ItemUOM = xmlNd3.Attributes(0).Value
 
                                                                             End If
                                                                         Case "cbc:TotalDutiableQuantity"
                                                                             objInNonPaymentPermit.InNonPayment.Items(intItemNum).TotalDutiableQuantity = Convert.ToDouble(xmlNd3.InnerText.Trim)
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intItemNum).TotalDutiableUOM = xmlNd3.Attributes(0).Value
 
                                                                             End If
                                                                         Case "cbc:DutiableQuantity"
                                                                             objInNonPaymentPermit.InNonPayment.Items(intItemNum).DutiableQuantity = Convert.ToDouble(xmlNd3.InnerText.Trim)
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intItemNum).DutiableUOM = xmlNd3.Attributes(0).Value
 
                                                                             End If
@@ -1714,7 +1713,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 objItemCASCProduct.CASCProductCode = xmlNd3.InnerText.Trim
                                                                             Case "cbc:CASCProductQuantity"
                                                                                 objItemCASCProduct.CASCProductQuantity = Convert.ToDouble(xmlNd3.InnerText.Trim)
-                                                                                If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                     objItemCASCProduct.CASCProductUOM = xmlNd3.Attributes(0).Value
                                                                                 End If
                                                                             Case "cac:AdditionalCASCIdentification"
@@ -1802,26 +1801,26 @@ Partial Public Class NewTradeNetResponseXML
                                                                             ' Pack quantities are parsed as integers. Text with
                                                                             ' a fractional part throws and stops the method.
                                                                             objInNonPaymentPermit.InNonPayment.Items(intItemNum).OuterPackQuantity = Convert.ToInt32(xmlNd3.InnerText.Trim)
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intItemNum).OuterPackUOM = xmlNd3.Attributes(0).Value
 
                                                                             End If
                                                                         Case "cbc:InPackQuantity"
                                                                             objInNonPaymentPermit.InNonPayment.Items(intItemNum).InPackQuantity = Convert.ToInt32(xmlNd3.InnerText.Trim)
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intItemNum).InPackUOM = xmlNd3.Attributes(0).Value
 
                                                                             End If
                                                                         Case "cbc:InnerPackQuantity"
                                                                             objInNonPaymentPermit.InNonPayment.Items(intItemNum).InnerPackQuantity = Convert.ToInt32(xmlNd3.InnerText.Trim)
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intItemNum).InnerPackUOM = xmlNd3.Attributes(0).Value
 
                                                                             End If
 
                                                                         Case "cbc:InmostPackQuantity"
                                                                             objInNonPaymentPermit.InNonPayment.Items(intItemNum).InmostPackQuantity = Convert.ToInt32(xmlNd3.InnerText.Trim)
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intItemNum).InmostPackUOM = xmlNd3.Attributes(0).Value
 
                                                                             End If
@@ -1889,7 +1888,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                         Case "cbc:EngineCapacity"
                                                                             objInNonPaymentPermit.InNonPayment.Items(intItemNum).EngineCapacityValue = Convert.ToDouble(xmlNd3.InnerText.Trim)
 
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intItemNum).EngineCapacityCode = xmlNd3.Attributes(0).Value
                                                                             End If
 
@@ -2021,13 +2020,13 @@ Partial Public Class NewTradeNetResponseXML
                                                         objInNonPaymentPermit.InNonPayment.Summary.TotalOuterPackValue = Convert.ToDouble(xmlNd2.InnerText.Trim)
                                                         ' The unit is read from the first attribute only,
                                                         ' under the same rule as the item quantities.
-                                                        If xmlNd2.Attributes(0).Name = "unitCode" Then
+                                                        If xmlNd2.Attributes.Count > 0 AndAlso xmlNd2.Attributes(0).Name = "unitCode" Then
                                                             objInNonPaymentPermit.InNonPayment.Summary.TotalOuterPackUOM = xmlNd2.Attributes(0).Value
 
                                                         End If
                                                     Case "cbc:TotalGrossWeight"
                                                         objInNonPaymentPermit.InNonPayment.Summary.TotalGrossWeightValue = Convert.ToDouble(xmlNd2.InnerText.Trim)
-                                                        If xmlNd2.Attributes(0).Name = "unitCode" Then
+                                                        If xmlNd2.Attributes.Count > 0 AndAlso xmlNd2.Attributes(0).Name = "unitCode" Then
                                                             objInNonPaymentPermit.InNonPayment.Summary.TotalGrossWeightUOM = xmlNd2.Attributes(0).Value
                                                         End If
                                                     Case "cac:TotalTariff"

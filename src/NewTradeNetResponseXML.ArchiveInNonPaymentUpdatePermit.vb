@@ -1441,19 +1441,19 @@ Partial Public Class NewTradeNetResponseXML
                                                                     Select Case strInfoType
                                                                         Case "cbc:HarmonizedSystemQuantity"
                                                                             objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).ItemQuantity = Convert.ToDouble(xmlNd3.InnerText.Trim)
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).ItemUOM = xmlNd3.Attributes(0).Value
 
                                                                             End If
                                                                         Case "cbc:TotalDutiableQuantity"
                                                                             objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).TotalDutiableQuantity = Convert.ToDouble(xmlNd3.InnerText.Trim)
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).TotalDutiableUOM = xmlNd3.Attributes(0).Value
 
                                                                             End If
                                                                         Case "cbc:DutiableQuantity"
                                                                             objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).DutiableQuantity = Convert.ToDouble(xmlNd3.InnerText.Trim)
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).DutiableUOM = xmlNd3.Attributes(0).Value
 
                                                                             End If
@@ -1534,7 +1534,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 objItemCASCProduct.CASCProductCode = xmlNd3.InnerText.Trim
                                                                             Case "cbc:CASCProductQuantity"
                                                                                 objItemCASCProduct.CASCProductQuantity = Convert.ToDouble(xmlNd3.InnerText.Trim)
-                                                                                If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                     objItemCASCProduct.CASCProductUOM = xmlNd3.Attributes(0).Value
                                                                                 End If
                                                                             Case "cac:AdditionalCASCIdentification"
@@ -1602,26 +1602,26 @@ Partial Public Class NewTradeNetResponseXML
                                                                     Select Case strInfoType
                                                                         Case "cbc:OuterPackQuantity"
                                                                             objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).OuterPackQuantity = Convert.ToInt32(xmlNd3.InnerText.Trim)
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).OuterPackUOM = xmlNd3.Attributes(0).Value
 
                                                                             End If
                                                                         Case "cbc:InPackQuantity"
                                                                             objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).InPackQuantity = Convert.ToInt32(xmlNd3.InnerText.Trim)
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).InPackUOM = xmlNd3.Attributes(0).Value
 
                                                                             End If
                                                                         Case "cbc:InnerPackQuantity"
                                                                             objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).InnerPackQuantity = Convert.ToInt32(xmlNd3.InnerText.Trim)
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).InnerPackUOM = xmlNd3.Attributes(0).Value
 
                                                                             End If
 
                                                                         Case "cbc:InmostPackQuantity"
                                                                             objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).InmostPackQuantity = Convert.ToInt32(xmlNd3.InnerText.Trim)
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).InmostPackUOM = xmlNd3.Attributes(0).Value
 
                                                                             End If
@@ -1686,7 +1686,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                         Case "cbc:EngineCapacity"
                                                                             objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).EngineCapacityValue = Convert.ToDouble(xmlNd3.InnerText.Trim)
 
-                                                                            If xmlNd3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNd3.Attributes.Count > 0 AndAlso xmlNd3.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).EngineCapacityCode = xmlNd3.Attributes(0).Value
                                                                             End If
 
@@ -1799,13 +1799,13 @@ Partial Public Class NewTradeNetResponseXML
                                                         objInNonPaymentUpdatePermit.InNonPayment.Summary.TotalCIFFOBAmount = Convert.ToDouble(xmlNd2.InnerText.Trim)
                                                     Case "cbc:TotalOuterPack"
                                                         objInNonPaymentUpdatePermit.InNonPayment.Summary.TotalOuterPackValue = Convert.ToDouble(xmlNd2.InnerText.Trim)
-                                                        If xmlNd2.Attributes(0).Name = "unitCode" Then
+                                                        If xmlNd2.Attributes.Count > 0 AndAlso xmlNd2.Attributes(0).Name = "unitCode" Then
                                                             objInNonPaymentUpdatePermit.InNonPayment.Summary.TotalOuterPackUOM = xmlNd2.Attributes(0).Value
 
                                                         End If
                                                     Case "cbc:TotalGrossWeight"
                                                         objInNonPaymentUpdatePermit.InNonPayment.Summary.TotalGrossWeightValue = Convert.ToDouble(xmlNd2.InnerText.Trim)
-                                                        If xmlNd2.Attributes(0).Name = "unitCode" Then
+                                                        If xmlNd2.Attributes.Count > 0 AndAlso xmlNd2.Attributes(0).Name = "unitCode" Then
                                                             objInNonPaymentUpdatePermit.InNonPayment.Summary.TotalGrossWeightUOM = xmlNd2.Attributes(0).Value
                                                         End If
                                                     Case "cac:TotalTariff"

@@ -1494,13 +1494,11 @@ Partial Public Class NewTradeNetResponseXML
                                                                                                     objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).CASCProductCode = xmlNodeInner3.InnerText.Trim()
                                                                                                 Case "cbc:CASCProductQuantity"
                                                                                                     objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).CASCProductQuantity = Convert.ToDouble(xmlNodeInner3.InnerText.Trim())
-                                                                                                    ' Unlike the item quantities, there is no
-                                                                                                    ' attribute-count guard here. A
-                                                                                                    ' cbc:CASCProductQuantity without attributes throws
-                                                                                                    ' IndexOutOfRangeException. If unitCode is present
-                                                                                                    ' but not first, the quantity is stored without a
-                                                                                                    ' unit.
-                                                                                                    If xmlNodeInner3.Attributes(0).Name = "unitCode" Then
+                                                                                                    ' Unlike the item quantities, a
+                                                                                                    ' cbc:CASCProductQuantity without attributes is
+                                                                                                    ' stored, without a unit. So is one whose unitCode
+                                                                                                    ' is present but not first.
+                                                                                                    If xmlNodeInner3.Attributes.Count > 0 AndAlso xmlNodeInner3.Attributes(0).Name = "unitCode" Then
                                                                                                         objInPaymentPermit.InPayment.Items(numOfItem).ItemCASCProducts(numOfCASCProduct).CASCProductUOM = xmlNodeInner3.Attributes(0).Value
                                                                                                     End If
                                                                                                 Case "cac:AdditionalCASCIdentification"
@@ -1590,25 +1588,24 @@ Partial Public Class NewTradeNetResponseXML
                                                                                             Case "cbc:OuterPackQuantity"
                                                                                                 ' Pack quantities are whole numbers, so 2.5 throws
                                                                                                 ' FormatException. Each unit comes from the first
-                                                                                                ' attribute, which must exist or
-                                                                                                ' IndexOutOfRangeException is thrown.
+                                                                                                ' attribute; without attributes it stays unset.
                                                                                                 objInPaymentPermit.InPayment.Items(numOfItem).OuterPackQuantity = Convert.ToInt32(xmlNodeInner3.InnerText.Trim())
-                                                                                                If xmlNodeInner3.Attributes(0).Name = "unitCode" Then
+                                                                                                If xmlNodeInner3.Attributes.Count > 0 AndAlso xmlNodeInner3.Attributes(0).Name = "unitCode" Then
                                                                                                     objInPaymentPermit.InPayment.Items(numOfItem).OuterPackUOM = xmlNodeInner3.Attributes(0).Value
                                                                                                 End If
                                                                                             Case "cbc:InPackQuantity"
                                                                                                 objInPaymentPermit.InPayment.Items(numOfItem).InPackQuantity = Convert.ToInt32(xmlNodeInner3.InnerText.Trim())
-                                                                                                If xmlNodeInner3.Attributes(0).Name = "unitCode" Then
+                                                                                                If xmlNodeInner3.Attributes.Count > 0 AndAlso xmlNodeInner3.Attributes(0).Name = "unitCode" Then
                                                                                                     objInPaymentPermit.InPayment.Items(numOfItem).InPackUOM = xmlNodeInner3.Attributes(0).Value
                                                                                                 End If
                                                                                             Case "cbc:InnerPackQuantity"
                                                                                                 objInPaymentPermit.InPayment.Items(numOfItem).InnerPackQuantity = Convert.ToInt32(xmlNodeInner3.InnerText.Trim())
-                                                                                                If xmlNodeInner3.Attributes(0).Name = "unitCode" Then
+                                                                                                If xmlNodeInner3.Attributes.Count > 0 AndAlso xmlNodeInner3.Attributes(0).Name = "unitCode" Then
                                                                                                     objInPaymentPermit.InPayment.Items(numOfItem).InnerPackUOM = xmlNodeInner3.Attributes(0).Value
                                                                                                 End If
                                                                                             Case "cbc:InmostPackQuantity"
                                                                                                 objInPaymentPermit.InPayment.Items(numOfItem).InmostPackQuantity = Convert.ToInt32(xmlNodeInner3.InnerText.Trim())
-                                                                                                If xmlNodeInner3.Attributes(0).Name = "unitCode" Then
+                                                                                                If xmlNodeInner3.Attributes.Count > 0 AndAlso xmlNodeInner3.Attributes(0).Name = "unitCode" Then
                                                                                                     objInPaymentPermit.InPayment.Items(numOfItem).InmostPackUOM = xmlNodeInner3.Attributes(0).Value
                                                                                                 End If
 
@@ -1684,9 +1681,8 @@ Partial Public Class NewTradeNetResponseXML
                                                                                                 objInPaymentPermit.InPayment.Items(numOfItem).EngineCapacityValue = Convert.ToDouble(xmlNodeInner3.InnerText.Trim())
 
                                                                                                 ' EngineCapacityCode takes the unitCode only when it
-                                                                                                ' is the first attribute. An engine capacity without
-                                                                                                ' attributes throws IndexOutOfRangeException.
-                                                                                                If xmlNodeInner3.Attributes(0).Name = "unitCode" Then
+                                                                                                ' is the first attribute.
+                                                                                                If xmlNodeInner3.Attributes.Count > 0 AndAlso xmlNodeInner3.Attributes(0).Name = "unitCode" Then
                                                                                                     objInPaymentPermit.InPayment.Items(numOfItem).EngineCapacityCode = xmlNodeInner3.Attributes(0).Value
                                                                                                 End If
 
@@ -1849,16 +1845,15 @@ Partial Public Class NewTradeNetResponseXML
 
                                                                         ' TotalOuterPackUOM and TotalGrossWeightUOM need
                                                                         ' unitCode as the first attribute. A total sent with
-                                                                        ' no attributes throws IndexOutOfRangeException
-                                                                        ' after the value has already been stored.
-                                                                        If xmlNodeInner2.Attributes(0).Name = "unitCode" Then
+                                                                        ' no attributes is stored without a unit.
+                                                                        If xmlNodeInner2.Attributes.Count > 0 AndAlso xmlNodeInner2.Attributes(0).Name = "unitCode" Then
                                                                             objInPaymentPermit.InPayment.Summary.TotalOuterPackUOM = xmlNodeInner2.Attributes(0).Value
                                                                         End If
 
                                                                     Case "cbc:TotalGrossWeight"
                                                                         objInPaymentPermit.InPayment.Summary.TotalGrossWeightValue = Convert.ToDouble(xmlNodeInner2.InnerText.Trim())
 
-                                                                        If xmlNodeInner2.Attributes(0).Name = "unitCode" Then
+                                                                        If xmlNodeInner2.Attributes.Count > 0 AndAlso xmlNodeInner2.Attributes(0).Name = "unitCode" Then
                                                                             objInPaymentPermit.InPayment.Summary.TotalGrossWeightUOM = xmlNodeInner2.Attributes(0).Value
                                                                         End If
 

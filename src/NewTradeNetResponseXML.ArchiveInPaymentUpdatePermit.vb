@@ -1077,20 +1077,18 @@ Partial Public Class NewTradeNetResponseXML
                                                             Case "cbc:HarmonizedSystemQuantity"
                                                                 objInPaymentUpdatePermit.InPayment.Items(intItemCount).ItemQuantity = CDbl(Trim(element3.InnerText))
                                                                 ' Only the first attribute is checked. The unit is
-                                                                ' taken only when that attribute is unitCode, and an
-                                                                ' element with no attributes throws
-                                                                ' IndexOutOfRangeException.
-                                                                If element3.Attributes(0).Name = "unitCode" Then
+                                                                ' taken only when that attribute is unitCode.
+                                                                If element3.Attributes.Count > 0 AndAlso element3.Attributes(0).Name = "unitCode" Then
                                                                     objInPaymentUpdatePermit.InPayment.Items(intItemCount).ItemUOM = Trim(element3.Attributes(0).Value)
                                                                 End If
                                                             Case "cbc:TotalDutiableQuantity"
                                                                 objInPaymentUpdatePermit.InPayment.Items(intItemCount).TotalDutiableQuantity = CDbl(Trim(element3.InnerText))
-                                                                If element3.Attributes(0).Name = "unitCode" Then
+                                                                If element3.Attributes.Count > 0 AndAlso element3.Attributes(0).Name = "unitCode" Then
                                                                     objInPaymentUpdatePermit.InPayment.Items(intItemCount).TotalDutiableUOM = Trim(element3.Attributes(0).Value)
                                                                 End If
                                                             Case "cbc:DutiableQuantity"
                                                                 objInPaymentUpdatePermit.InPayment.Items(intItemCount).DutiableQuantity = CDbl(Trim(element3.InnerText))
-                                                                If element3.Attributes(0).Name = "unitCode" Then
+                                                                If element3.Attributes.Count > 0 AndAlso element3.Attributes(0).Name = "unitCode" Then
                                                                     objInPaymentUpdatePermit.InPayment.Items(intItemCount).DutiableUOM = Trim(element3.Attributes(0).Value)
                                                                 End If
                                                             Case "cbc:AlcoholPercent"
@@ -1154,9 +1152,8 @@ Partial Public Class NewTradeNetResponseXML
                                                                 Case "cbc:CASCProductQuantity"
                                                                     objInPaymentUpdatePermit.InPayment.Items(intItemCount).ItemCASCProducts(intCASCProductCount).CASCProductQuantity = CDbl(Trim(element3.InnerText))
                                                                     ' The CASC product unit is taken only when unitCode
-                                                                    ' is the first attribute, and an attribute-less
-                                                                    ' element throws.
-                                                                    If element3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intItemCount).ItemCASCProducts(intCASCProductCount).CASCProductUOM = Trim(element3.Attributes(0).Value)
+                                                                    ' is the first attribute.
+                                                                    If element3.Attributes.Count > 0 AndAlso element3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intItemCount).ItemCASCProducts(intCASCProductCount).CASCProductUOM = Trim(element3.Attributes(0).Value)
                                                                 Case "cac:AdditionalCASCIdentification"
                                                                     If intCASCProductAdditionalCount < 50 Then
                                                                         objInPaymentUpdatePermit.InPayment.Items(intItemCount).ItemCASCProducts(intCASCProductCount).ItemCASCProductAdditionals.Add(New TradEPermit.UC.ItemCASCProductAdditional)
@@ -1222,16 +1219,16 @@ Partial Public Class NewTradeNetResponseXML
                                                                 ' fractional quantity is rounded and an empty one
                                                                 ' throws.
                                                                 objInPaymentUpdatePermit.InPayment.Items(intItemCount).OuterPackQuantity = CInt(Trim(element3.InnerText))
-                                                                If element3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intItemCount).OuterPackUOM = Trim(element3.Attributes(0).Value)
+                                                                If element3.Attributes.Count > 0 AndAlso element3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intItemCount).OuterPackUOM = Trim(element3.Attributes(0).Value)
                                                             Case "cbc:InPackQuantity"
                                                                 objInPaymentUpdatePermit.InPayment.Items(intItemCount).InPackQuantity = CInt(Trim(element3.InnerText))
-                                                                If element3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intItemCount).InPackUOM = Trim(element3.Attributes(0).Value)
+                                                                If element3.Attributes.Count > 0 AndAlso element3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intItemCount).InPackUOM = Trim(element3.Attributes(0).Value)
                                                             Case "cbc:InnerPackQuantity"
                                                                 objInPaymentUpdatePermit.InPayment.Items(intItemCount).InnerPackQuantity = CInt(Trim(element3.InnerText))
-                                                                If element3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intItemCount).InnerPackUOM = Trim(element3.Attributes(0).Value)
+                                                                If element3.Attributes.Count > 0 AndAlso element3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intItemCount).InnerPackUOM = Trim(element3.Attributes(0).Value)
                                                             Case "cbc:InmostPackQuantity"
                                                                 objInPaymentUpdatePermit.InPayment.Items(intItemCount).InmostPackQuantity = CInt(Trim(element3.InnerText))
-                                                                If element3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intItemCount).InmostPackUOM = Trim(element3.Attributes(0).Value)
+                                                                If element3.Attributes.Count > 0 AndAlso element3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intItemCount).InmostPackUOM = Trim(element3.Attributes(0).Value)
                                                         End Select
                                                     Next
                                                 Case "cac:ShippingMarksInformation"
@@ -1280,7 +1277,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                 objInPaymentUpdatePermit.InPayment.Items(intItemCount).EngineCapacityValue = CDbl(Trim(element3.InnerText))
                                                                 ' The engine-capacity unit comes from the first
                                                                 ' attribute only when that attribute is unitCode.
-                                                                If element3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intItemCount).EngineCapacityCode = Trim(element3.Attributes(0).Value)
+                                                                If element3.Attributes.Count > 0 AndAlso element3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intItemCount).EngineCapacityCode = Trim(element3.Attributes(0).Value)
                                                             Case "cbc:OriginalRegistrationDate"
                                                                 ' The registration date reads yyyyMMdd from the
                                                                 ' first 8 characters, and shorter text throws.
@@ -1371,11 +1368,11 @@ Partial Public Class NewTradeNetResponseXML
                                             Case "cbc:TotalOuterPack"
                                                 objInPaymentUpdatePermit.InPayment.Summary.TotalOuterPackValue = CDbl(Trim(element2.InnerText))
                                                 ' The unit is read only when unitCode is the first
-                                                ' attribute. An element with no attributes throws.
-                                                If element2.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Summary.TotalOuterPackUOM = Trim(element2.Attributes(0).Value)
+                                                ' attribute.
+                                                If element2.Attributes.Count > 0 AndAlso element2.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Summary.TotalOuterPackUOM = Trim(element2.Attributes(0).Value)
                                             Case "cbc:TotalGrossWeight"
                                                 objInPaymentUpdatePermit.InPayment.Summary.TotalGrossWeightValue = CDbl(Trim(element2.InnerText))
-                                                If element2.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Summary.TotalGrossWeightUOM = Trim(element2.Attributes(0).Value)
+                                                If element2.Attributes.Count > 0 AndAlso element2.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Summary.TotalGrossWeightUOM = Trim(element2.Attributes(0).Value)
                                             Case "cac:TotalTariff"
                                                 For Each element3 As XmlNode In xmlname3
                                                     objValue = Trim(element3.Name)

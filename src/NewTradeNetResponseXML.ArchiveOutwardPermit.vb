@@ -1391,27 +1391,25 @@ Partial Public Class NewTradeNetResponseXML
                                                                     objOutwardPermit.Outward.Items(intCtr6).ItemQuantity = Convert.ToDouble(objBase.InnerText.Trim)
 
                                                                     ' Only the first attribute is checked. When unitCode
-                                                                    ' is not the first attribute, the unit stays unset
-                                                                    ' even though the quantity is stored. The attribute
-                                                                    ' indexer throws when the element carries no
-                                                                    ' attributes at all, and the same holds for the
-                                                                    ' other quantity elements below that read
-                                                                    ' Attributes(0).
-                                                                    If objBase.Attributes(0).Name = "unitCode" Then
+                                                                    ' is not the first attribute, or there is none, the
+                                                                    ' unit stays unset even though the quantity is
+                                                                    ' stored. The other quantity elements below read
+                                                                    ' Attributes(0) the same way.
+                                                                    If objBase.Attributes.Count > 0 AndAlso objBase.Attributes(0).Name = "unitCode" Then
                                                                         objOutwardPermit.Outward.Items(intCtr6).ItemUOM = objBase.Attributes(0).Value
                                                                     End If
 
                                                                 Case "cbc:TotalDutiableQuantity"
                                                                     objOutwardPermit.Outward.Items(intCtr6).TotalDutiableQuantity = Convert.ToDouble(objBase.InnerText.Trim)
 
-                                                                    If objBase.Attributes(0).Name = "unitCode" Then
+                                                                    If objBase.Attributes.Count > 0 AndAlso objBase.Attributes(0).Name = "unitCode" Then
                                                                         objOutwardPermit.Outward.Items(intCtr6).TotalDutiableUOM = objBase.Attributes(0).Value
                                                                     End If
 
                                                                 Case "cbc:DutiableQuantity"
                                                                     objOutwardPermit.Outward.Items(intCtr6).DutiableQuantity = Convert.ToDouble(objBase.InnerText.Trim)
 
-                                                                    If objBase.Attributes(0).Name = "unitCode" Then
+                                                                    If objBase.Attributes.Count > 0 AndAlso objBase.Attributes(0).Name = "unitCode" Then
                                                                         objOutwardPermit.Outward.Items(intCtr6).DutiableUOM = objBase.Attributes(0).Value
                                                                     End If
 
@@ -1458,7 +1456,7 @@ Partial Public Class NewTradeNetResponseXML
 
                                                                     Case "cbc:CASCProductQuantity"
                                                                         objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).CASCProductQuantity = Convert.ToDouble(objBase.InnerText.Trim)
-                                                                        If objBase.Attributes(0).Name = "unitCode" Then
+                                                                        If objBase.Attributes.Count > 0 AndAlso objBase.Attributes(0).Name = "unitCode" Then
                                                                             objOutwardPermit.Outward.Items(intCtr6).ItemCASCProducts(intCtr1).CASCProductUOM = objBase.Attributes(0).Value
                                                                         End If
 
@@ -1530,28 +1528,28 @@ Partial Public Class NewTradeNetResponseXML
                                                                 Case "cbc:OuterPackQuantity"
                                                                     objOutwardPermit.Outward.Items(intCtr6).OuterPackQuantity = Convert.ToInt32(objBase.InnerText.Trim)
 
-                                                                    If objBase.Attributes(0).Name = "unitCode" Then
+                                                                    If objBase.Attributes.Count > 0 AndAlso objBase.Attributes(0).Name = "unitCode" Then
                                                                         objOutwardPermit.Outward.Items(intCtr6).OuterPackUOM = objBase.Attributes(0).Value
                                                                     End If
 
                                                                 Case "cbc:InPackQuantity"
                                                                     objOutwardPermit.Outward.Items(intCtr6).InPackQuantity = Convert.ToInt32(objBase.InnerText.Trim)
 
-                                                                    If objBase.Attributes(0).Name = "unitCode" Then
+                                                                    If objBase.Attributes.Count > 0 AndAlso objBase.Attributes(0).Name = "unitCode" Then
                                                                         objOutwardPermit.Outward.Items(intCtr6).InPackUOM = objBase.Attributes(0).Value
                                                                     End If
 
                                                                 Case "cbc:InnerPackQuantity"
                                                                     objOutwardPermit.Outward.Items(intCtr6).InnerPackQuantity = Convert.ToInt32(objBase.InnerText.Trim)
 
-                                                                    If objBase.Attributes(0).Name = "unitCode" Then
+                                                                    If objBase.Attributes.Count > 0 AndAlso objBase.Attributes(0).Name = "unitCode" Then
                                                                         objOutwardPermit.Outward.Items(intCtr6).InnerPackUOM = objBase.Attributes(0).Value
                                                                     End If
 
                                                                 Case "cbc:InmostPackQuantity"
                                                                     objOutwardPermit.Outward.Items(intCtr6).InmostPackQuantity = Convert.ToInt32(objBase.InnerText.Trim)
 
-                                                                    If objBase.Attributes(0).Name = "unitCode" Then
+                                                                    If objBase.Attributes.Count > 0 AndAlso objBase.Attributes(0).Name = "unitCode" Then
                                                                         objOutwardPermit.Outward.Items(intCtr6).InmostPackUOM = objBase.Attributes(0).Value
                                                                     End If
                                                             End Select
@@ -1604,7 +1602,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                 Case "cbc:ItemCertificateQuantity"
                                                                     objOutwardPermit.Outward.Items(intCtr6).ItemCertificate.ItemCertificateQuantity = Convert.ToDouble(objBase.InnerText.Trim)
 
-                                                                    If objBase.Attributes(0).Name = "unitCode" Then
+                                                                    If objBase.Attributes.Count > 0 AndAlso objBase.Attributes(0).Name = "unitCode" Then
                                                                         objOutwardPermit.Outward.Items(intCtr6).ItemCertificate.ItemCertificateUOM = objBase.Attributes(0).Value
                                                                     End If
 
@@ -1655,7 +1653,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                 Case "cbc:TextileQuotaQuantity"
                                                                     objOutwardPermit.Outward.Items(intCtr6).ItemCertificate.TextileQuotaQuantity = Convert.ToDouble(objBase.InnerText.Trim)
 
-                                                                    If objBase.Attributes(0).Name = "unitCode" Then
+                                                                    If objBase.Attributes.Count > 0 AndAlso objBase.Attributes(0).Name = "unitCode" Then
                                                                         objOutwardPermit.Outward.Items(intCtr6).ItemCertificate.TextileQuotaUOM = objBase.Attributes(0).Value
                                                                     End If
 
@@ -1764,16 +1762,15 @@ Partial Public Class NewTradeNetResponseXML
                                                     objOutwardPermit.Outward.Summary.TotalOuterPackValue = Convert.ToDouble(objAuditBase.InnerText.Trim)
 
                                                     ' The same first-attribute rule applies as for the
-                                                    ' item quantities. An element with no attributes
-                                                    ' throws here.
-                                                    If objAuditBase.Attributes(0).Name = "unitCode" Then
+                                                    ' item quantities.
+                                                    If objAuditBase.Attributes.Count > 0 AndAlso objAuditBase.Attributes(0).Name = "unitCode" Then
                                                         objOutwardPermit.Outward.Summary.TotalOuterPackUOM = objAuditBase.Attributes(0).Value
                                                     End If
 
                                                 Case "cbc:TotalGrossWeight"
                                                     objOutwardPermit.Outward.Summary.TotalGrossWeightValue = Convert.ToDouble(objAuditBase.InnerText.Trim)
 
-                                                    If objAuditBase.Attributes(0).Name = "unitCode" Then
+                                                    If objAuditBase.Attributes.Count > 0 AndAlso objAuditBase.Attributes(0).Name = "unitCode" Then
                                                         objOutwardPermit.Outward.Summary.TotalGrossWeightUOM = objAuditBase.Attributes(0).Value
                                                     End If
                                             End Select

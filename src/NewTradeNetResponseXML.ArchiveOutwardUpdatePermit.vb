@@ -1340,20 +1340,19 @@ Partial Public Class NewTradeNetResponseXML
                                                                 objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemQuantity = Convert.ToDouble(xmlBase6.InnerText.Trim())
                                                                 ' The unit is read only from the first attribute and
                                                                 ' only when that attribute is named unitCode. An
-                                                                ' element with no attributes makes this check throw,
-                                                                ' and a unitCode given as a later attribute is not
-                                                                ' read.
-                                                                If xmlBase6.Attributes(0).Name = "unitCode" Then
+                                                                ' element with no attributes leaves it unset, and a
+                                                                ' unitCode given as a later attribute is not read.
+                                                                If xmlBase6.Attributes.Count > 0 AndAlso xmlBase6.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemUOM = xmlBase6.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:TotalDutiableQuantity"
                                                                 objOutwardUpdatePermit.Outward.Items(intItemCtr).TotalDutiableQuantity = Convert.ToDouble(xmlBase6.InnerText.Trim())
-                                                                If xmlBase6.Attributes(0).Name = "unitCode" Then
+                                                                If xmlBase6.Attributes.Count > 0 AndAlso xmlBase6.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).TotalDutiableUOM = xmlBase6.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:DutiableQuantity"
                                                                 objOutwardUpdatePermit.Outward.Items(intItemCtr).DutiableQuantity = Convert.ToDouble(xmlBase6.InnerText.Trim())
-                                                                If xmlBase6.Attributes(0).Name = "unitCode" Then
+                                                                If xmlBase6.Attributes.Count > 0 AndAlso xmlBase6.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).DutiableUOM = xmlBase6.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:AlcoholPercent"
@@ -1387,7 +1386,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).CASCProductCode = xmlBase6.InnerText.Trim()
                                                                 Case "cbc:CASCProductQuantity"
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).CASCProductQuantity = Convert.ToDouble(xmlBase6.InnerText.Trim())
-                                                                    If xmlBase6.Attributes(0).Name = "unitCode" Then
+                                                                    If xmlBase6.Attributes.Count > 0 AndAlso xmlBase6.Attributes(0).Name = "unitCode" Then
                                                                         objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCASCProducts(intSCProductCtr).CASCProductUOM = xmlBase6.Attributes(0).Value
                                                                     End If
                                                                 Case "cac:AdditionalCASCIdentification"
@@ -1457,22 +1456,22 @@ Partial Public Class NewTradeNetResponseXML
                                                                 ' the same first-attribute rule as the item
                                                                 ' quantities.
                                                                 objOutwardUpdatePermit.Outward.Items(intItemCtr).OuterPackQuantity = Convert.ToInt32(xmlBase6.InnerText.Trim())
-                                                                If xmlBase6.Attributes(0).Name = "unitCode" Then
+                                                                If xmlBase6.Attributes.Count > 0 AndAlso xmlBase6.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).OuterPackUOM = xmlBase6.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:InPackQuantity"
                                                                 objOutwardUpdatePermit.Outward.Items(intItemCtr).InPackQuantity = Convert.ToInt32(xmlBase6.InnerText.Trim())
-                                                                If xmlBase6.Attributes(0).Name = "unitCode" Then
+                                                                If xmlBase6.Attributes.Count > 0 AndAlso xmlBase6.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).InPackUOM = xmlBase6.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:InnerPackQuantity"
                                                                 objOutwardUpdatePermit.Outward.Items(intItemCtr).InnerPackQuantity = Convert.ToInt32(xmlBase6.InnerText.Trim())
-                                                                If xmlBase6.Attributes(0).Name = "unitCode" Then
+                                                                If xmlBase6.Attributes.Count > 0 AndAlso xmlBase6.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).InnerPackUOM = xmlBase6.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:InmostPackQuantity"
                                                                 objOutwardUpdatePermit.Outward.Items(intItemCtr).InmostPackQuantity = Convert.ToInt32(xmlBase6.InnerText.Trim())
-                                                                If xmlBase6.Attributes(0).Name = "unitCode" Then
+                                                                If xmlBase6.Attributes.Count > 0 AndAlso xmlBase6.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).InmostPackUOM = xmlBase6.Attributes(0).Value
                                                                 End If
                                                         End Select
@@ -1519,7 +1518,7 @@ Partial Public Class NewTradeNetResponseXML
                                                         Select Case strMsgTag
                                                             Case "cbc:ItemCertificateQuantity"
                                                                 objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCertificate.ItemCertificateQuantity = Convert.ToDouble(xmlBase6.InnerText.Trim())
-                                                                If xmlBase6.Attributes(0).Name = "unitCode" Then
+                                                                If xmlBase6.Attributes.Count > 0 AndAlso xmlBase6.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCertificate.ItemCertificateUOM = xmlBase6.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:ItemValue"
@@ -1562,7 +1561,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                 objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCertificate.TextileCategoryCode = xmlBase6.InnerText.Trim()
                                                             Case "cbc:TextileQuotaQuantity"
                                                                 objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCertificate.TextileQuotaQuantity = Convert.ToDouble(xmlBase6.InnerText.Trim())
-                                                                If xmlBase6.Attributes(0).Name = "unitCode" Then
+                                                                If xmlBase6.Attributes.Count > 0 AndAlso xmlBase6.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemCertificate.TextileQuotaUOM = xmlBase6.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:ItemInvoiceNumber"
@@ -1666,12 +1665,12 @@ Partial Public Class NewTradeNetResponseXML
                                                 objOutwardUpdatePermit.Outward.Summary.TotalCIFFOBAmount = Convert.ToDouble(xmlBase5.InnerText.Trim())
                                             Case "cbc:TotalOuterPack"
                                                 objOutwardUpdatePermit.Outward.Summary.TotalOuterPackValue = Convert.ToDouble(xmlBase5.InnerText.Trim())
-                                                If xmlBase5.Attributes(0).Name = "unitCode" Then
+                                                If xmlBase5.Attributes.Count > 0 AndAlso xmlBase5.Attributes(0).Name = "unitCode" Then
                                                     objOutwardUpdatePermit.Outward.Summary.TotalOuterPackUOM = xmlBase5.Attributes(0).Value
                                                 End If
                                             Case "cbc:TotalGrossWeight"
                                                 objOutwardUpdatePermit.Outward.Summary.TotalGrossWeightValue = Convert.ToDouble(xmlBase5.InnerText.Trim())
-                                                If xmlBase5.Attributes(0).Name = "unitCode" Then
+                                                If xmlBase5.Attributes.Count > 0 AndAlso xmlBase5.Attributes(0).Name = "unitCode" Then
                                                     objOutwardUpdatePermit.Outward.Summary.TotalGrossWeightUOM = xmlBase5.Attributes(0).Value
                                                 End If
                                         End Select

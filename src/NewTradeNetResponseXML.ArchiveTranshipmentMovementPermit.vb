@@ -1261,17 +1261,17 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 ' that follows another attribute on the same element
                                                                                 ' is not stored. The same holds for every unitCode
                                                                                 ' and currencyID read below.
-                                                                                If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemUOM = xmlNode3.Attributes(0).Value
                                                                                 End If
                                                                             Case "cbc:TotalDutiableQuantity"
                                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).TotalDutiableQuantity = Convert.ToDouble(xmlNode3.InnerText.Trim())
-                                                                                If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).TotalDutiableUOM = xmlNode3.Attributes(0).Value
                                                                                 End If
                                                                             Case "cbc:DutiableQuantity"
                                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).DutiableQuantity = Convert.ToDouble(xmlNode3.InnerText.Trim())
-                                                                                If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).DutiableUOM = xmlNode3.Attributes(0).Value
                                                                                 End If
                                                                             Case "cbc:AlcoholPercent"
@@ -1347,7 +1347,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).CASCProductCode = xmlNode3.InnerText.Trim()
                                                                                 Case "cbc:CASCProductQuantity"
                                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).CASCProductQuantity = Convert.ToDouble(xmlNode3.InnerText.Trim())
-                                                                                    If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                                    If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                         objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).CASCProductUOM = xmlNode3.Attributes(0).Value
                                                                                     End If
                                                                                 Case "cac:AdditionalCASCIdentification"
@@ -1424,22 +1424,22 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 ' fractional count such as '2.5' throws
                                                                                 ' FormatException.
                                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).OuterPackQuantity = Convert.ToInt32(xmlNode3.InnerText.Trim())
-                                                                                If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).OuterPackUOM = xmlNode3.Attributes(0).Value
                                                                                 End If
                                                                             Case "cbc:InPackQuantity"
                                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).InPackQuantity = Convert.ToInt32(xmlNode3.InnerText.Trim())
-                                                                                If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).InPackUOM = xmlNode3.Attributes(0).Value
                                                                                 End If
                                                                             Case "cbc:InnerPackQuantity"
                                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).InnerPackQuantity = Convert.ToInt32(xmlNode3.InnerText.Trim())
-                                                                                If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).InnerPackUOM = xmlNode3.Attributes(0).Value
                                                                                 End If
                                                                             Case "cbc:InmostPackQuantity"
                                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).InmostPackQuantity = Convert.ToInt32(xmlNode3.InnerText.Trim())
-                                                                                If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).InmostPackUOM = xmlNode3.Attributes(0).Value
                                                                                 End If
                                                                         End Select
@@ -1487,7 +1487,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).OutHAWBHUCRHBLNumber = xmlNode2.InnerText.Trim()
                                                             Case "cbc:EngineCapacity"
                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).EngineCapacityValue = Convert.ToDouble(xmlNode2.InnerText.Trim())
-                                                                If xmlNode2.Attributes(0).Name = "unitCode" Then
+                                                                If xmlNode2.Attributes.Count > 0 AndAlso xmlNode2.Attributes(0).Name = "unitCode" Then
                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(intResultsCounter10).EngineCapacityCode = xmlNode2.Attributes(0).Value
                                                                 End If
                                                         End Select
@@ -1520,12 +1520,12 @@ Partial Public Class NewTradeNetResponseXML
                                                             objTranshipmentMovementPermit.TranshipmentMovement.Summary.TotalCIFFOBAmount = Convert.ToDouble(xmlNode2.InnerText.Trim())
                                                         Case "cbc:TotalOuterPack"
                                                             objTranshipmentMovementPermit.TranshipmentMovement.Summary.TotalOuterPackValue = Convert.ToDouble(xmlNode2.InnerText.Trim())
-                                                            If xmlNode2.Attributes(0).Name = "unitCode" Then
+                                                            If xmlNode2.Attributes.Count > 0 AndAlso xmlNode2.Attributes(0).Name = "unitCode" Then
                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Summary.TotalOuterPackUOM = xmlNode2.Attributes(0).Value
                                                             End If
                                                         Case "cbc:TotalGrossWeight"
                                                             objTranshipmentMovementPermit.TranshipmentMovement.Summary.TotalGrossWeightValue = Convert.ToDouble(xmlNode2.InnerText.Trim())
-                                                            If xmlNode2.Attributes(0).Name = "unitCode" Then
+                                                            If xmlNode2.Attributes.Count > 0 AndAlso xmlNode2.Attributes(0).Name = "unitCode" Then
                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Summary.TotalGrossWeightUOM = xmlNode2.Attributes(0).Value
                                                             End If
                                                     End Select

@@ -1131,17 +1131,17 @@ Partial Public Class NewTradeNetResponseXML
                                                                     Select Case strHdr
                                                                         Case "cbc:HarmonizedSystemQuantity"
                                                                             objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).ItemQuantity = Convert.ToDouble(xmlNode3.InnerText.Trim())
-                                                                            If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                 objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).ItemUOM = xmlNode3.Attributes(0).Value
                                                                             End If
                                                                         Case "cbc:TotalDutiableQuantity"
                                                                             objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).TotalDutiableQuantity = Convert.ToDouble(xmlNode3.InnerText.Trim())
-                                                                            If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                 objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).TotalDutiableUOM = xmlNode3.Attributes(0).Value
                                                                             End If
                                                                         Case "cbc:DutiableQuantity"
                                                                             objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).DutiableQuantity = Convert.ToDouble(xmlNode3.InnerText.Trim())
-                                                                            If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                 objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).DutiableUOM = xmlNode3.Attributes(0).Value
                                                                             End If
                                                                         Case "cbc:AlcoholPercent"
@@ -1211,7 +1211,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).CASCProductCode = xmlNode3.InnerText.Trim()
                                                                             Case "cbc:CASCProductQuantity"
                                                                                 objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).CASCProductQuantity = Convert.ToDouble(xmlNode3.InnerText.Trim())
-                                                                                If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                     objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).ItemCASCProducts(intResultsCounter1).CASCProductUOM = xmlNode3.Attributes(0).Value
                                                                                 End If
                                                                             Case "cac:AdditionalCASCIdentification"
@@ -1268,22 +1268,22 @@ Partial Public Class NewTradeNetResponseXML
                                                                     Select Case strHdr
                                                                         Case "cbc:OuterPackQuantity"
                                                                             objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).OuterPackQuantity = Convert.ToInt32(xmlNode3.InnerText.Trim())
-                                                                            If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                 objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).OuterPackUOM = xmlNode3.Attributes(0).Value
                                                                             End If
                                                                         Case "cbc:InPackQuantity"
                                                                             objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).InPackQuantity = Convert.ToInt32(xmlNode3.InnerText.Trim())
-                                                                            If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                 objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).InPackUOM = xmlNode3.Attributes(0).Value
                                                                             End If
                                                                         Case "cbc:InnerPackQuantity"
                                                                             objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).InnerPackQuantity = Convert.ToInt32(xmlNode3.InnerText.Trim())
-                                                                            If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                 objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).InnerPackUOM = xmlNode3.Attributes(0).Value
                                                                             End If
                                                                         Case "cbc:InmostPackQuantity"
                                                                             objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).InmostPackQuantity = Convert.ToInt32(xmlNode3.InnerText.Trim())
-                                                                            If xmlNode3.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then
                                                                                 objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).InmostPackUOM = xmlNode3.Attributes(0).Value
                                                                             End If
                                                                     End Select
@@ -1328,7 +1328,7 @@ Partial Public Class NewTradeNetResponseXML
                                                             objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).OutHAWBHUCRHBLNumber = xmlNode2.InnerText.Trim()
                                                         Case "cbc:EngineCapacity"
                                                             objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).EngineCapacityValue = Convert.ToDouble(xmlNode2.InnerText.Trim())
-                                                            If xmlNode2.Attributes(0).Name = "unitCode" Then
+                                                            If xmlNode2.Attributes.Count > 0 AndAlso xmlNode2.Attributes(0).Name = "unitCode" Then
                                                                 objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(intResultsCounter10).EngineCapacityCode = xmlNode2.Attributes(0).Value
                                                             End If
                                                     End Select
@@ -1352,12 +1352,12 @@ Partial Public Class NewTradeNetResponseXML
                                                         objTranshipmentMovementUpdatePermit.TranshipmentMovement.Summary.TotalCIFFOBAmount = Convert.ToDouble(xmlNode2.InnerText.Trim())
                                                     Case "cbc:TotalOuterPack"
                                                         objTranshipmentMovementUpdatePermit.TranshipmentMovement.Summary.TotalOuterPackValue = Convert.ToDouble(xmlNode2.InnerText.Trim())
-                                                        If xmlNode2.Attributes(0).Name = "unitCode" Then
+                                                        If xmlNode2.Attributes.Count > 0 AndAlso xmlNode2.Attributes(0).Name = "unitCode" Then
                                                             objTranshipmentMovementUpdatePermit.TranshipmentMovement.Summary.TotalOuterPackUOM = xmlNode2.Attributes(0).Value
                                                         End If
                                                     Case "cbc:TotalGrossWeight"
                                                         objTranshipmentMovementUpdatePermit.TranshipmentMovement.Summary.TotalGrossWeightValue = Convert.ToDouble(xmlNode2.InnerText.Trim())
-                                                        If xmlNode2.Attributes(0).Name = "unitCode" Then
+                                                        If xmlNode2.Attributes.Count > 0 AndAlso xmlNode2.Attributes(0).Name = "unitCode" Then
                                                             objTranshipmentMovementUpdatePermit.TranshipmentMovement.Summary.TotalGrossWeightUOM = xmlNode2.Attributes(0).Value
                                                         End If
                                                 End Select

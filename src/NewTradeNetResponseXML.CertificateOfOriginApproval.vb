@@ -885,7 +885,7 @@ Partial Public Class NewTradeNetResponseXML
                                                     ' Only the first attribute is checked. A unitCode
                                                     ' written after another attribute is not read, and
                                                     ' the unit stays as it was.
-                                                    If xmlNodeChildCertificateOfOriginItems.Attributes(0).Name = "unitCode" Then
+                                                    If xmlNodeChildCertificateOfOriginItems.Attributes.Count > 0 AndAlso xmlNodeChildCertificateOfOriginItems.Attributes(0).Name = "unitCode" Then
                                                         objCertificateOfOriginApproval.CertificateOfOrigin.Items(nCounter).ItemUOM = xmlNodeChildCertificateOfOriginItems.Attributes(0).Value
                                                     End If
                                                 Case "cbc:OriginCountry"
@@ -919,7 +919,7 @@ Partial Public Class NewTradeNetResponseXML
                                                         Select Case strChildNode
                                                             Case "cbc:ItemCertificateQuantity"
                                                                 objCertificateOfOriginApproval.CertificateOfOrigin.Items(nCounter).ItemCertificate.ItemCertificateQuantity = Convert.ToDouble(xmlNodeChild.InnerText.Trim)
-                                                                If xmlNodeChild.Attributes(0).Name = "unitCode" Then
+                                                                If xmlNodeChild.Attributes.Count > 0 AndAlso xmlNodeChild.Attributes(0).Name = "unitCode" Then
                                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Items(nCounter).ItemCertificate.ItemCertificateUOM = xmlNodeChild.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:ItemValue"
@@ -981,7 +981,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                 objCertificateOfOriginApproval.CertificateOfOrigin.Items(nCounter).ItemCertificate.TextileCategoryCode = xmlNodeChild.InnerText.Trim()
                                                             Case "cbc:TextileQuotaQuantity"
                                                                 objCertificateOfOriginApproval.CertificateOfOrigin.Items(nCounter).ItemCertificate.TextileQuotaQuantity = Convert.ToDouble(xmlNodeChild.InnerText.Trim())
-                                                                If xmlNodeChild.Attributes(0).Name = "unitCode" Then
+                                                                If xmlNodeChild.Attributes.Count > 0 AndAlso xmlNodeChild.Attributes(0).Name = "unitCode" Then
                                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Items(nCounter).ItemCertificate.TextileQuotaUOM = xmlNodeChild.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:ItemInvoiceNumber"
@@ -1044,12 +1044,12 @@ Partial Public Class NewTradeNetResponseXML
                                                 objCertificateOfOriginApproval.CertificateOfOrigin.Summary.TotalOuterPackValue = Convert.ToDouble(xmlNodeCertificateOfOriginSummary.InnerText.Trim)
                                                 ' As with item quantities, the unit is read only
                                                 ' when unitCode is the first attribute.
-                                                If xmlNodeCertificateOfOriginSummary.Attributes(0).Name = "unitCode" Then
+                                                If xmlNodeCertificateOfOriginSummary.Attributes.Count > 0 AndAlso xmlNodeCertificateOfOriginSummary.Attributes(0).Name = "unitCode" Then
                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Summary.TotalOuterPackUOM = xmlNodeCertificateOfOriginSummary.Attributes(0).Value
                                                 End If
                                             Case "cbc:TotalGrossWeight"
                                                 objCertificateOfOriginApproval.CertificateOfOrigin.Summary.TotalGrossWeightValue = Convert.ToDouble(xmlNodeCertificateOfOriginSummary.InnerText.Trim)
-                                                If xmlNodeCertificateOfOriginSummary.Attributes(0).Name = "unitCode" Then
+                                                If xmlNodeCertificateOfOriginSummary.Attributes.Count > 0 AndAlso xmlNodeCertificateOfOriginSummary.Attributes(0).Name = "unitCode" Then
                                                     objCertificateOfOriginApproval.CertificateOfOrigin.Summary.TotalGrossWeightUOM = xmlNodeCertificateOfOriginSummary.Attributes(0).Value
                                                 End If
                                         End Select

@@ -1641,22 +1641,21 @@ Partial Public Class NewTradeNetResponseXML
                                                                             ' culture. Empty text throws FormatException.
                                                                             objInNonPaymentPermit.InNonPayment.Items(intPermitItem).ItemQuantity() = Convert.ToDouble(xmlItem1.InnerText.Trim)
                                                                             ' Only the first attribute is checked. If unitCode
-                                                                            ' is not the first attribute, the UOM is left unset.
-                                                                            ' An element with no attributes at all makes
-                                                                            ' Attributes(0) throw.
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            ' is not the first attribute, or there is none, the
+                                                                            ' UOM is left unset.
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intPermitItem).ItemUOM() = xmlItem1.Attributes(0).Value
                                                                             End If
                                                                         Case "cbc:TotalDutiableQuantity"
                                                                             '36.Dutiable /Chargeable Weight/UOM
                                                                             objInNonPaymentPermit.InNonPayment.Items(intPermitItem).TotalDutiableQuantity() = Convert.ToDouble(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intPermitItem).TotalDutiableUOM() = xmlItem1.Attributes(0).Value
                                                                             End If
                                                                         Case "cbc:DutiableQuantity"
                                                                             '36.Dutiable /Chargeable Weight/UOM
                                                                             objInNonPaymentPermit.InNonPayment.Items(intPermitItem).DutiableQuantity() = Convert.ToDouble(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intPermitItem).DutiableUOM() = xmlItem1.Attributes(0).Value
                                                                             End If
                                                                         Case "cbc:AlcoholPercent"
@@ -1752,7 +1751,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 '116.Quota Purchased/Import Qty/UOM
                                                                                 objItemCASCProduct.CASCProductQuantity() = Convert.ToDouble(xmlItemHPCPC.InnerText.Trim)
 
-                                                                                If xmlItemHPCPC.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlItemHPCPC.Attributes.Count > 0 AndAlso xmlItemHPCPC.Attributes(0).Name = "unitCode" Then
                                                                                     objItemCASCProduct.CASCProductUOM() = xmlItemHPCPC.Attributes(0).Value
                                                                                 End If
 
@@ -1848,25 +1847,25 @@ Partial Public Class NewTradeNetResponseXML
                                                                             ' Pack quantities are parsed as whole numbers, and a
                                                                             ' value with a decimal part throws FormatException.
                                                                             objInNonPaymentPermit.InNonPayment.Items(intPermitItem).OuterPackQuantity = Convert.ToInt32(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intPermitItem).OuterPackUOM() = xmlItem1.Attributes(0).Value
                                                                             End If
                                                                         Case "cbc:InPackQuantity"
 
                                                                             objInNonPaymentPermit.InNonPayment.Items(intPermitItem).InPackQuantity = Convert.ToInt32(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intPermitItem).InPackUOM() = xmlItem1.Attributes(0).Value
                                                                             End If
 
                                                                         Case "cbc:InnerPackQuantity"
                                                                             objInNonPaymentPermit.InNonPayment.Items(intPermitItem).InnerPackQuantity = Convert.ToInt32(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intPermitItem).InnerPackUOM() = xmlItem1.Attributes(0).Value
                                                                             End If
 
                                                                         Case "cbc:InmostPackQuantity"
                                                                             objInNonPaymentPermit.InNonPayment.Items(intPermitItem).InmostPackQuantity = Convert.ToInt32(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intPermitItem).InmostPackUOM() = xmlItem1.Attributes(0).Value
                                                                             End If
 
@@ -1938,7 +1937,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                         Case "cbc:EngineCapacity"
                                                                             '63.Engine Capacity (cc)
                                                                             objInNonPaymentPermit.InNonPayment.Items(intPermitItem).EngineCapacityValue = Convert.ToDouble(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intPermitItem).EngineCapacityCode = xmlItem1.Attributes(0).Value
                                                                             End If
 
@@ -2085,9 +2084,8 @@ Partial Public Class NewTradeNetResponseXML
 
                                                     Case "cbc:TotalOuterPack"
                                                         objInNonPaymentPermit.InNonPayment.Summary.TotalOuterPackValue() = Convert.ToDouble(xmlDeclarantInfo15.InnerText.Trim)
-                                                        ' Only the first attribute is checked for unitCode,
-                                                        ' and an element with no attributes throws.
-                                                        If xmlDeclarantInfo15.Attributes(0).Name = "unitCode" Then
+                                                        ' Only the first attribute is checked for unitCode.
+                                                        If xmlDeclarantInfo15.Attributes.Count > 0 AndAlso xmlDeclarantInfo15.Attributes(0).Name = "unitCode" Then
                                                             objInNonPaymentPermit.InNonPayment.Summary.TotalOuterPackUOM() = xmlDeclarantInfo15.Attributes(0).Value
                                                         End If
 
@@ -2095,7 +2093,7 @@ Partial Public Class NewTradeNetResponseXML
                                                         '120.Individual Total Gross Weight
                                                         objInNonPaymentPermit.InNonPayment.Summary.TotalGrossWeightValue() = Convert.ToDouble(xmlDeclarantInfo15.InnerText.Trim)
 
-                                                        If xmlDeclarantInfo15.Attributes(0).Name = "unitCode" Then
+                                                        If xmlDeclarantInfo15.Attributes.Count > 0 AndAlso xmlDeclarantInfo15.Attributes(0).Name = "unitCode" Then
                                                             objInNonPaymentPermit.InNonPayment.Summary.TotalGrossWeightUOM() = xmlDeclarantInfo15.Attributes(0).Value
                                                         End If
 

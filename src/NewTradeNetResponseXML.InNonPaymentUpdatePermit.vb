@@ -1518,19 +1518,19 @@ Partial Public Class NewTradeNetResponseXML
                                                                         Select Case xmlBaseTag
                                                                             Case "cbc:HarmonizedSystemQuantity"
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).ItemQuantity() = Convert.ToDouble(xmlItem1.InnerText.Trim)
-                                                                                If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                     objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).ItemUOM() = xmlItem1.Attributes(0).Value
                                                                                 End If
                                                                             Case "cbc:TotalDutiableQuantity"
                                                                                 '36.Dutiable /Chargeable Weight/UOM
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).TotalDutiableQuantity() = Convert.ToDouble(xmlItem1.InnerText.Trim)
-                                                                                If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                     objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).TotalDutiableUOM() = xmlItem1.Attributes(0).Value
                                                                                 End If
                                                                             Case "cbc:DutiableQuantity"
                                                                                 '36.Dutiable /Chargeable Weight/UOM
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).DutiableQuantity() = Convert.ToDouble(xmlItem1.InnerText.Trim)
-                                                                                If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                     objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).DutiableUOM() = xmlItem1.Attributes(0).Value
                                                                                 End If
                                                                             Case "cbc:AlcoholPercent"
@@ -1617,7 +1617,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                                     '116.Quota Purchased/Import Qty/UOM
                                                                                     objItemCASCProduct.CASCProductQuantity() = Convert.ToDouble(xmlItemHPCPC.InnerText.Trim)
 
-                                                                                    If xmlItemHPCPC.Attributes(0).Name = "unitCode" Then
+                                                                                    If xmlItemHPCPC.Attributes.Count > 0 AndAlso xmlItemHPCPC.Attributes(0).Name = "unitCode" Then
                                                                                         objItemCASCProduct.CASCProductUOM() = xmlItemHPCPC.Attributes(0).Value
                                                                                     End If
 
@@ -1693,25 +1693,25 @@ Partial Public Class NewTradeNetResponseXML
                                                                         Select Case xmlBaseTag
                                                                             Case "cbc:OuterPackQuantity"
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).OuterPackQuantity = Convert.ToInt32(xmlItem1.InnerText.Trim)
-                                                                                If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                     objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).OuterPackUOM() = xmlItem1.Attributes(0).Value
                                                                                 End If
                                                                             Case "cbc:InPackQuantity"
 
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).InPackQuantity = Convert.ToInt32(xmlItem1.InnerText.Trim)
-                                                                                If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                     objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).InPackUOM() = xmlItem1.Attributes(0).Value
                                                                                 End If
 
                                                                             Case "cbc:InnerPackQuantity"
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).InnerPackQuantity = Convert.ToInt32(xmlItem1.InnerText.Trim)
-                                                                                If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                     objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).InnerPackUOM() = xmlItem1.Attributes(0).Value
                                                                                 End If
 
                                                                             Case "cbc:InmostPackQuantity"
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).InmostPackQuantity = Convert.ToInt32(xmlItem1.InnerText.Trim)
-                                                                                If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                     objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).InmostPackUOM() = xmlItem1.Attributes(0).Value
                                                                                 End If
 
@@ -1777,7 +1777,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                             Case "cbc:EngineCapacity"
                                                                                 '63.Engine Capacity (cc)
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).EngineCapacityValue = Convert.ToDouble(xmlItem1.InnerText.Trim)
-                                                                                If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                     objInNonPaymentUpdatePermit.InNonPayment.Items(intPermitItem).EngineCapacityCode = xmlItem1.Attributes(0).Value
                                                                                 End If
 
@@ -1913,7 +1913,7 @@ Partial Public Class NewTradeNetResponseXML
 
                                                         Case "cbc:TotalOuterPack"
                                                             objInNonPaymentUpdatePermit.InNonPayment.Summary.TotalOuterPackValue() = Convert.ToDouble(xmlDeclarantInfo15.InnerText.Trim)
-                                                            If xmlDeclarantInfo15.Attributes(0).Name = "unitCode" Then
+                                                            If xmlDeclarantInfo15.Attributes.Count > 0 AndAlso xmlDeclarantInfo15.Attributes(0).Name = "unitCode" Then
                                                                 objInNonPaymentUpdatePermit.InNonPayment.Summary.TotalOuterPackUOM() = xmlDeclarantInfo15.Attributes(0).Value
                                                             End If
 
@@ -1921,7 +1921,7 @@ Partial Public Class NewTradeNetResponseXML
                                                             '120.Individual Total Gross Weight
                                                             objInNonPaymentUpdatePermit.InNonPayment.Summary.TotalGrossWeightValue() = Convert.ToDouble(xmlDeclarantInfo15.InnerText.Trim)
 
-                                                            If xmlDeclarantInfo15.Attributes(0).Name = "unitCode" Then
+                                                            If xmlDeclarantInfo15.Attributes.Count > 0 AndAlso xmlDeclarantInfo15.Attributes(0).Name = "unitCode" Then
                                                                 objInNonPaymentUpdatePermit.InNonPayment.Summary.TotalGrossWeightUOM() = xmlDeclarantInfo15.Attributes(0).Value
                                                             End If
 

@@ -1039,19 +1039,19 @@ Partial Public Class NewTradeNetResponseXML
                                                                     Select Case xmlBaseTag
                                                                         Case "cbc:HarmonizedSystemQuantity"
                                                                             objInPaymentPermit.InPayment.Items(intPermitItem).ItemQuantity() = Convert.ToDouble(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInPaymentPermit.InPayment.Items(intPermitItem).ItemUOM() = xmlItem1.Attributes(0).Value
                                                                             End If
                                                                         Case "cbc:TotalDutiableQuantity"
                                                                             '36.Dutiable /Chargeable Weight/UOM
                                                                             objInPaymentPermit.InPayment.Items(intPermitItem).TotalDutiableQuantity() = Convert.ToDouble(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInPaymentPermit.InPayment.Items(intPermitItem).TotalDutiableUOM() = xmlItem1.Attributes(0).Value
                                                                             End If
                                                                         Case "cbc:DutiableQuantity"
                                                                             '36.Dutiable /Chargeable Weight/UOM
                                                                             objInPaymentPermit.InPayment.Items(intPermitItem).DutiableQuantity() = Convert.ToDouble(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInPaymentPermit.InPayment.Items(intPermitItem).DutiableUOM() = xmlItem1.Attributes(0).Value
                                                                             End If
                                                                         Case "cbc:AlcoholPercent"
@@ -1131,7 +1131,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 '116.Quota Purchased/Import Qty/UOM
                                                                                 objItemCASCProduct.CASCProductQuantity() = Convert.ToDouble(xmlItemHPCPC.InnerText.Trim)
 
-                                                                                If xmlItemHPCPC.Attributes(0).Name = "unitCode" Then
+                                                                                If xmlItemHPCPC.Attributes.Count > 0 AndAlso xmlItemHPCPC.Attributes(0).Name = "unitCode" Then
                                                                                     objItemCASCProduct.CASCProductUOM() = xmlItemHPCPC.Attributes(0).Value
                                                                                 End If
 
@@ -1207,25 +1207,25 @@ Partial Public Class NewTradeNetResponseXML
                                                                     Select Case xmlBaseTag
                                                                         Case "cbc:OuterPackQuantity"
                                                                             objInPaymentPermit.InPayment.Items(intPermitItem).OuterPackQuantity = Convert.ToInt32(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInPaymentPermit.InPayment.Items(intPermitItem).OuterPackUOM() = xmlItem1.Attributes(0).Value
                                                                             End If
                                                                         Case "cbc:InPackQuantity"
 
                                                                             objInPaymentPermit.InPayment.Items(intPermitItem).InPackQuantity = Convert.ToInt32(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInPaymentPermit.InPayment.Items(intPermitItem).InPackUOM() = xmlItem1.Attributes(0).Value
                                                                             End If
 
                                                                         Case "cbc:InnerPackQuantity"
                                                                             objInPaymentPermit.InPayment.Items(intPermitItem).InnerPackQuantity = Convert.ToInt32(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInPaymentPermit.InPayment.Items(intPermitItem).InnerPackUOM() = xmlItem1.Attributes(0).Value
                                                                             End If
 
                                                                         Case "cbc:InmostPackQuantity"
                                                                             objInPaymentPermit.InPayment.Items(intPermitItem).InmostPackQuantity = Convert.ToInt32(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInPaymentPermit.InPayment.Items(intPermitItem).InmostPackUOM() = xmlItem1.Attributes(0).Value
                                                                             End If
 
@@ -1291,7 +1291,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                         Case "cbc:EngineCapacity"
                                                                             '63.Engine Capacity (cc)
                                                                             objInPaymentPermit.InPayment.Items(intPermitItem).EngineCapacityValue = Convert.ToDouble(xmlItem1.InnerText.Trim)
-                                                                            If xmlItem1.Attributes(0).Name = "unitCode" Then
+                                                                            If xmlItem1.Attributes.Count > 0 AndAlso xmlItem1.Attributes(0).Name = "unitCode" Then
                                                                                 objInPaymentPermit.InPayment.Items(intPermitItem).EngineCapacityCode = xmlItem1.Attributes(0).Value
                                                                             End If
 
@@ -1443,7 +1443,7 @@ Partial Public Class NewTradeNetResponseXML
 
                                                     Case "cbc:TotalOuterPack"
                                                         objInPaymentPermit.InPayment.Summary.TotalOuterPackValue() = Convert.ToDouble(xmlDeclarantInfo15.InnerText.Trim)
-                                                        If xmlDeclarantInfo15.Attributes(0).Name = "unitCode" Then
+                                                        If xmlDeclarantInfo15.Attributes.Count > 0 AndAlso xmlDeclarantInfo15.Attributes(0).Name = "unitCode" Then
                                                             objInPaymentPermit.InPayment.Summary.TotalOuterPackUOM() = xmlDeclarantInfo15.Attributes(0).Value
                                                         End If
 
@@ -1451,7 +1451,7 @@ Partial Public Class NewTradeNetResponseXML
                                                         '120.Individual Total Gross Weight
                                                         objInPaymentPermit.InPayment.Summary.TotalGrossWeightValue() = Convert.ToDouble(xmlDeclarantInfo15.InnerText.Trim)
 
-                                                        If xmlDeclarantInfo15.Attributes(0).Name = "unitCode" Then
+                                                        If xmlDeclarantInfo15.Attributes.Count > 0 AndAlso xmlDeclarantInfo15.Attributes(0).Name = "unitCode" Then
                                                             objInPaymentPermit.InPayment.Summary.TotalGrossWeightUOM() = xmlDeclarantInfo15.Attributes(0).Value
                                                         End If
 

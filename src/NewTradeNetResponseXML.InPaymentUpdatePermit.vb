@@ -1194,13 +1194,13 @@ Partial Public Class NewTradeNetResponseXML
 																				' The unit is taken only when the element's first
 																				' attribute is unitCode. An element without
 																				' attributes cannot be handled here.
-																				If xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).ItemUOM = xmlNode4.Attributes(0).Value
+																				If xmlNode4.Attributes.Count > 0 AndAlso xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).ItemUOM = xmlNode4.Attributes(0).Value
 																			Case "cbc:TotalDutiableQuantity"
 																				objInPaymentUpdatePermit.InPayment.Items(intHBCountII).TotalDutiableQuantity = Convert.ToDouble(xmlNode4.InnerText.Trim)
-																				If xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).TotalDutiableUOM = xmlNode4.Attributes(0).Value
+																				If xmlNode4.Attributes.Count > 0 AndAlso xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).TotalDutiableUOM = xmlNode4.Attributes(0).Value
 																			Case "cbc:DutiableQuantity"
 																				objInPaymentUpdatePermit.InPayment.Items(intHBCountII).DutiableQuantity = Convert.ToDouble(xmlNode4.InnerText.Trim)
-																				If xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).DutiableUOM = xmlNode4.Attributes(0).Value
+																				If xmlNode4.Attributes.Count > 0 AndAlso xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).DutiableUOM = xmlNode4.Attributes(0).Value
 																			Case "cbc:AlcoholPercent"
 																				objInPaymentUpdatePermit.InPayment.Items(intHBCountII).AlcoholPercentQuantity = Convert.ToDouble(xmlNode4.InnerText.Trim)
 																		End Select
@@ -1272,7 +1272,7 @@ Partial Public Class NewTradeNetResponseXML
 																				Case "cbc:CASCProductCode" : objInPaymentUpdatePermit.InPayment.Items(intHBCountII).ItemCASCProducts(intHBCountR).CASCProductCode = xmlNode4.InnerText.Trim
 																				Case "cbc:CASCProductQuantity"
 																					objInPaymentUpdatePermit.InPayment.Items(intHBCountII).ItemCASCProducts(intHBCountR).CASCProductQuantity = Convert.ToDouble(xmlNode4.InnerText.Trim)
-																					If xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).ItemCASCProducts(intHBCountR).CASCProductUOM = xmlNode4.Attributes(0).Value
+																					If xmlNode4.Attributes.Count > 0 AndAlso xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).ItemCASCProducts(intHBCountR).CASCProductUOM = xmlNode4.Attributes(0).Value
 
 																				Case "cac:AdditionalCASCIdentification"
 																					' Up to 50 additional identifications are kept per
@@ -1345,16 +1345,16 @@ Partial Public Class NewTradeNetResponseXML
 																				' Pack quantities are parsed as whole numbers;
 																				' decimal text throws.
 																				objInPaymentUpdatePermit.InPayment.Items(intHBCountII).OuterPackQuantity = Convert.ToInt32(xmlNode4.InnerText.Trim)
-																				If xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).OuterPackUOM = xmlNode4.Attributes(0).Value
+																				If xmlNode4.Attributes.Count > 0 AndAlso xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).OuterPackUOM = xmlNode4.Attributes(0).Value
 																			Case "cbc:InPackQuantity"
 																				objInPaymentUpdatePermit.InPayment.Items(intHBCountII).InPackQuantity = Convert.ToInt32(xmlNode4.InnerText.Trim)
-																				If xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).InPackUOM = xmlNode4.Attributes(0).Value
+																				If xmlNode4.Attributes.Count > 0 AndAlso xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).InPackUOM = xmlNode4.Attributes(0).Value
 																			Case "cbc:InnerPackQuantity"
 																				objInPaymentUpdatePermit.InPayment.Items(intHBCountII).InnerPackQuantity = Convert.ToInt32(xmlNode4.InnerText.Trim)
-																				If xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).InnerPackUOM = xmlNode4.Attributes(0).Value
+																				If xmlNode4.Attributes.Count > 0 AndAlso xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).InnerPackUOM = xmlNode4.Attributes(0).Value
 																			Case "cbc:InmostPackQuantity"
 																				objInPaymentUpdatePermit.InPayment.Items(intHBCountII).InmostPackQuantity = Convert.ToInt32(xmlNode4.InnerText.Trim)
-																				If xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).InmostPackUOM = xmlNode4.Attributes(0).Value
+																				If xmlNode4.Attributes.Count > 0 AndAlso xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).InmostPackUOM = xmlNode4.Attributes(0).Value
 																		End Select
 																	End If
 																Next
@@ -1401,7 +1401,7 @@ Partial Public Class NewTradeNetResponseXML
 																		Select Case strNodeName
 																			Case "cbc:EngineCapacity"
 																				objInPaymentUpdatePermit.InPayment.Items(intHBCountII).EngineCapacityValue = Convert.ToDouble(xmlNode4.InnerText.Trim)
-																				If xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).EngineCapacityCode = xmlNode4.Attributes(0).Value
+																				If xmlNode4.Attributes.Count > 0 AndAlso xmlNode4.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Items(intHBCountII).EngineCapacityCode = xmlNode4.Attributes(0).Value
 																			Case "cbc:OriginalRegistrationDate" : objInPaymentUpdatePermit.InPayment.Items(intHBCountII).OriginalRegistrationDate = New Date(Convert.ToInt32(xmlNode4.InnerText.Trim.Substring(0, 4)), Convert.ToInt32(xmlNode4.InnerText.Trim.Substring(4, 2)), Convert.ToInt32(xmlNode4.InnerText.Trim.Substring(6, 2)))
 
 																		End Select
@@ -1508,10 +1508,10 @@ Partial Public Class NewTradeNetResponseXML
 														Case "cbc:TotalCIFFOBValue" : objInPaymentUpdatePermit.InPayment.Summary.TotalCIFFOBAmount = Convert.ToDouble(xmlNode3.InnerText.Trim)
 														Case "cbc:TotalOuterPack"
 															objInPaymentUpdatePermit.InPayment.Summary.TotalOuterPackValue = Convert.ToDouble(xmlNode3.InnerText.Trim)
-															If xmlNode3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Summary.TotalOuterPackUOM = xmlNode3.Attributes(0).Value
+															If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Summary.TotalOuterPackUOM = xmlNode3.Attributes(0).Value
 														Case "cbc:TotalGrossWeight"
 															objInPaymentUpdatePermit.InPayment.Summary.TotalGrossWeightValue = Convert.ToDouble(xmlNode3.InnerText.Trim)
-															If xmlNode3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Summary.TotalGrossWeightUOM = xmlNode3.Attributes(0).Value
+															If xmlNode3.Attributes.Count > 0 AndAlso xmlNode3.Attributes(0).Name = "unitCode" Then objInPaymentUpdatePermit.InPayment.Summary.TotalGrossWeightUOM = xmlNode3.Attributes(0).Value
 
 
 														Case "cac:TotalTariff"

@@ -1244,21 +1244,20 @@ Partial Public Class NewTradeNetResponseXML
                                                                 objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemQuantity = Convert.ToDouble(xmlNode5.InnerText.Trim)
                                                                 ' Attributes.Item(0) is the first attribute. The
                                                                 ' unit is stored only when unitCode is that first
-                                                                ' attribute. An element with no attributes makes
-                                                                ' Item(0) return Nothing, so the .Name access throws
-                                                                ' NullReferenceException. Every quantity-with-unit
-                                                                ' below and in the summary uses this pattern.
-                                                                If xmlNode5.Attributes.Item(0).Name = "unitCode" Then
+                                                                ' attribute; an element with no attributes keeps
+                                                                ' no unit. Every quantity-with-unit below and in
+                                                                ' the summary uses this pattern.
+                                                                If xmlNode5.Attributes.Count > 0 AndAlso xmlNode5.Attributes.Item(0).Name = "unitCode" Then
                                                                     objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemUOM = xmlNode5.Attributes.Item(0).Value
                                                                 End If
                                                             Case "cbc:TotalDutiableQuantity"
                                                                 objOutwardPermit.Outward.Items.Item(intItemRecCount).TotalDutiableQuantity = Convert.ToDouble(xmlNode5.InnerText.Trim)
-                                                                If xmlNode5.Attributes.Item(0).Name = "unitCode" Then
+                                                                If xmlNode5.Attributes.Count > 0 AndAlso xmlNode5.Attributes.Item(0).Name = "unitCode" Then
                                                                     objOutwardPermit.Outward.Items.Item(intItemRecCount).TotalDutiableUOM = xmlNode5.Attributes.Item(0).Value
                                                                 End If
                                                             Case "cbc:DutiableQuantity"
                                                                 objOutwardPermit.Outward.Items.Item(intItemRecCount).DutiableQuantity = Convert.ToDouble(xmlNode5.InnerText.Trim)
-                                                                If xmlNode5.Attributes.Item(0).Name = "unitCode" Then
+                                                                If xmlNode5.Attributes.Count > 0 AndAlso xmlNode5.Attributes.Item(0).Name = "unitCode" Then
                                                                     objOutwardPermit.Outward.Items.Item(intItemRecCount).DutiableUOM = xmlNode5.Attributes.Item(0).Value
                                                                 End If
                                                             Case "cbc:AlcoholPercent"
@@ -1298,7 +1297,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                     objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).CASCProductCode = xmlNode5.InnerText.Trim
                                                                 Case "cbc:CASCProductQuantity"
                                                                     objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).CASCProductQuantity = Convert.ToDouble(xmlNode5.InnerText.Trim)
-                                                                    If xmlNode5.Attributes.Item(0).Name = "unitCode" Then
+                                                                    If xmlNode5.Attributes.Count > 0 AndAlso xmlNode5.Attributes.Item(0).Name = "unitCode" Then
                                                                         objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCASCProducts.Item(intItemCASCProductRecCount).CASCProductUOM = xmlNode5.Attributes.Item(0).Value
                                                                     End If
 
@@ -1363,22 +1362,22 @@ Partial Public Class NewTradeNetResponseXML
                                                                 ' throws FormatException. Units follow the
                                                                 ' first-attribute rule described above.
                                                                 objOutwardPermit.Outward.Items.Item(intItemRecCount).OuterPackQuantity = Convert.ToInt32(xmlNode5.InnerText.Trim)
-                                                                If xmlNode5.Attributes.Item(0).Name = "unitCode" Then
+                                                                If xmlNode5.Attributes.Count > 0 AndAlso xmlNode5.Attributes.Item(0).Name = "unitCode" Then
                                                                     objOutwardPermit.Outward.Items.Item(intItemRecCount).OuterPackUOM = xmlNode5.Attributes.Item(0).Value
                                                                 End If
                                                             Case "cbc:InPackQuantity"
                                                                 objOutwardPermit.Outward.Items.Item(intItemRecCount).InPackQuantity = Convert.ToInt32(xmlNode5.InnerText.Trim)
-                                                                If xmlNode5.Attributes.Item(0).Name = "unitCode" Then
+                                                                If xmlNode5.Attributes.Count > 0 AndAlso xmlNode5.Attributes.Item(0).Name = "unitCode" Then
                                                                     objOutwardPermit.Outward.Items.Item(intItemRecCount).InPackUOM = xmlNode5.Attributes.Item(0).Value
                                                                 End If
                                                             Case "cbc:InnerPackQuantity"
                                                                 objOutwardPermit.Outward.Items.Item(intItemRecCount).InnerPackQuantity = Convert.ToInt32(xmlNode5.InnerText.Trim)
-                                                                If xmlNode5.Attributes.Item(0).Name = "unitCode" Then
+                                                                If xmlNode5.Attributes.Count > 0 AndAlso xmlNode5.Attributes.Item(0).Name = "unitCode" Then
                                                                     objOutwardPermit.Outward.Items.Item(intItemRecCount).InnerPackUOM = xmlNode5.Attributes.Item(0).Value
                                                                 End If
                                                             Case "cbc:InmostPackQuantity"
                                                                 objOutwardPermit.Outward.Items.Item(intItemRecCount).InmostPackQuantity = Convert.ToInt32(xmlNode5.InnerText.Trim)
-                                                                If xmlNode5.Attributes.Item(0).Name = "unitCode" Then
+                                                                If xmlNode5.Attributes.Count > 0 AndAlso xmlNode5.Attributes.Item(0).Name = "unitCode" Then
                                                                     objOutwardPermit.Outward.Items.Item(intItemRecCount).InmostPackUOM = xmlNode5.Attributes.Item(0).Value
                                                                 End If
                                                         End Select
@@ -1431,7 +1430,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                 ' no instance is created here, so a new Item must
                                                                 ' already carry one.
                                                                 objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCertificate.ItemCertificateQuantity = Convert.ToDouble(xmlNode5.InnerText.Trim)
-                                                                If xmlNode5.Attributes.Item(0).Name = "unitCode" Then
+                                                                If xmlNode5.Attributes.Count > 0 AndAlso xmlNode5.Attributes.Item(0).Name = "unitCode" Then
                                                                     objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCertificate.ItemCertificateUOM = xmlNode5.Attributes.Item(0).Value
                                                                 End If
                                                             Case "cbc:ItemValue"
@@ -1478,7 +1477,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                 objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCertificate.TextileCategoryCode = xmlNode5.InnerText.Trim
                                                             Case "cbc:TextileQuotaQuantity"
                                                                 objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCertificate.TextileQuotaQuantity = Convert.ToDouble(xmlNode5.InnerText.Trim)
-                                                                If xmlNode5.Attributes.Item(0).Name = "unitCode" Then
+                                                                If xmlNode5.Attributes.Count > 0 AndAlso xmlNode5.Attributes.Item(0).Name = "unitCode" Then
                                                                     objOutwardPermit.Outward.Items.Item(intItemRecCount).ItemCertificate.TextileQuotaUOM = xmlNode5.Attributes.Item(0).Value
                                                                 End If
                                                             Case "cbc:ItemInvoiceNumber"
@@ -1577,12 +1576,12 @@ Partial Public Class NewTradeNetResponseXML
                                                 objOutwardPermit.Outward.Summary.TotalCIFFOBAmount = Convert.ToDouble(xmlNode4.InnerText.Trim)
                                             Case "cbc:TotalOuterPack"
                                                 objOutwardPermit.Outward.Summary.TotalOuterPackValue = Convert.ToDouble(xmlNode4.InnerText.Trim)
-                                                If xmlNode4.Attributes.Item(0).Name = "unitCode" Then
+                                                If xmlNode4.Attributes.Count > 0 AndAlso xmlNode4.Attributes.Item(0).Name = "unitCode" Then
                                                     objOutwardPermit.Outward.Summary.TotalOuterPackUOM = xmlNode4.Attributes.Item(0).Value
                                                 End If
                                             Case "cbc:TotalGrossWeight"
                                                 objOutwardPermit.Outward.Summary.TotalGrossWeightValue = Convert.ToDouble(xmlNode4.InnerText.Trim)
-                                                If xmlNode4.Attributes.Item(0).Name = "unitCode" Then
+                                                If xmlNode4.Attributes.Count > 0 AndAlso xmlNode4.Attributes.Item(0).Name = "unitCode" Then
                                                     objOutwardPermit.Outward.Summary.TotalGrossWeightUOM = xmlNode4.Attributes.Item(0).Value
                                                 End If
                                         End Select

@@ -1393,17 +1393,17 @@ Partial Public Class NewTradeNetResponseXML
                                                                 ' Only the first attribute is examined. A unitCode
                                                                 ' attribute in any other position is not picked up,
                                                                 ' and the unit field then keeps its previous value.
-                                                                If xmlNodeI_1.Attributes(0).Name = "unitCode" Then
+                                                                If xmlNodeI_1.Attributes.Count > 0 AndAlso xmlNodeI_1.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemUOM = xmlNodeI_1.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:TotalDutiableQuantity"
                                                                 objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).TotalDutiableQuantity = Convert.ToDouble(xmlNodeI_1.InnerText.Trim)
-                                                                If xmlNodeI_1.Attributes(0).Name = "unitCode" Then
+                                                                If xmlNodeI_1.Attributes.Count > 0 AndAlso xmlNodeI_1.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).TotalDutiableUOM = xmlNodeI_1.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:DutiableQuantity"
                                                                 objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).DutiableQuantity = Convert.ToDouble(xmlNodeI_1.InnerText.Trim)
-                                                                If xmlNodeI_1.Attributes(0).Name = "unitCode" Then
+                                                                If xmlNodeI_1.Attributes.Count > 0 AndAlso xmlNodeI_1.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).DutiableUOM = xmlNodeI_1.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:AlcoholPercent"
@@ -1437,7 +1437,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                     objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).CASCProductCode = xmlNodeI_3.InnerText.Trim
                                                                 Case "cbc:CASCProductQuantity"
                                                                     objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).CASCProductQuantity = Convert.ToDouble(xmlNodeI_3.InnerText.Trim)
-                                                                    If xmlNodeI_3.Attributes(0).Name = "unitCode" Then
+                                                                    If xmlNodeI_3.Attributes.Count > 0 AndAlso xmlNodeI_3.Attributes(0).Name = "unitCode" Then
                                                                         objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCASCProducts(ns_ItemCASC).CASCProductUOM = xmlNodeI_3.Attributes(0).Value
                                                                     End If
                                                                 Case "cac:AdditionalCASCIdentification"
@@ -1508,22 +1508,22 @@ Partial Public Class NewTradeNetResponseXML
                                                                 ' unit is taken only from a first attribute named
                                                                 ' unitCode.
                                                                 objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).OuterPackQuantity = Convert.ToInt32(xmlNodeI_5.InnerText.Trim())
-                                                                If xmlNodeI_5.Attributes(0).Name = "unitCode" Then
+                                                                If xmlNodeI_5.Attributes.Count > 0 AndAlso xmlNodeI_5.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).OuterPackUOM = xmlNodeI_5.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:InPackQuantity"
                                                                 objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).InPackQuantity = Convert.ToInt32(xmlNodeI_5.InnerText.Trim())
-                                                                If xmlNodeI_5.Attributes(0).Name = "unitCode" Then
+                                                                If xmlNodeI_5.Attributes.Count > 0 AndAlso xmlNodeI_5.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).InPackUOM = xmlNodeI_5.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:InnerPackQuantity"
                                                                 objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).InnerPackQuantity = Convert.ToInt32(xmlNodeI_5.InnerText.Trim())
-                                                                If xmlNodeI_5.Attributes(0).Name = "unitCode" Then
+                                                                If xmlNodeI_5.Attributes.Count > 0 AndAlso xmlNodeI_5.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).InnerPackUOM = xmlNodeI_5.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:InmostPackQuantity"
                                                                 objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).InmostPackQuantity = Convert.ToInt32(xmlNodeI_5.InnerText.Trim())
-                                                                If xmlNodeI_5.Attributes(0).Name = "unitCode" Then
+                                                                If xmlNodeI_5.Attributes.Count > 0 AndAlso xmlNodeI_5.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).InmostPackUOM = xmlNodeI_5.Attributes(0).Value
                                                                 End If
                                                         End Select
@@ -1567,7 +1567,7 @@ Partial Public Class NewTradeNetResponseXML
                                                         Select Case xmlNodeI_IC.Name
                                                             Case "cbc:ItemCertificateQuantity"
                                                                 objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCertificate.ItemCertificateQuantity = Convert.ToDouble(xmlNodeI_IC.InnerText.Trim())
-                                                                If xmlNodeI_IC.Attributes(0).Name = "unitCode" Then
+                                                                If xmlNodeI_IC.Attributes.Count > 0 AndAlso xmlNodeI_IC.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCertificate.ItemCertificateUOM = xmlNodeI_IC.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:ItemValue"
@@ -1612,7 +1612,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                 objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCertificate.TextileCategoryCode = xmlNodeI_IC.InnerText.Trim
                                                             Case "cbc:TextileQuotaQuantity"
                                                                 objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCertificate.TextileQuotaQuantity = Convert.ToDouble(xmlNodeI_IC.InnerText.Trim())
-                                                                If xmlNodeI_IC.Attributes(0).Name = "unitCode" Then
+                                                                If xmlNodeI_IC.Attributes.Count > 0 AndAlso xmlNodeI_IC.Attributes(0).Name = "unitCode" Then
                                                                     objOutwardUpdatePermit.Outward.Items(ns_ItemSequence).ItemCertificate.TextileQuotaUOM = xmlNodeI_IC.Attributes(0).Value
                                                                 End If
                                                             Case "cbc:ItemInvoiceNumber"
@@ -1715,12 +1715,12 @@ Partial Public Class NewTradeNetResponseXML
                                                 ' The unit is read only when the first attribute is
                                                 ' named unitCode. Otherwise the earlier unit value
                                                 ' is kept.
-                                                If xmlNode2.Attributes(0).Name = "unitCode" Then
+                                                If xmlNode2.Attributes.Count > 0 AndAlso xmlNode2.Attributes(0).Name = "unitCode" Then
                                                     objOutwardUpdatePermit.Outward.Summary.TotalOuterPackUOM = xmlNode2.Attributes(0).Value
                                                 End If
                                             Case "cbc:TotalGrossWeight"
                                                 objOutwardUpdatePermit.Outward.Summary.TotalGrossWeightValue = Convert.ToDouble(xmlNode2.InnerText.Trim)
-                                                If xmlNode2.Attributes(0).Name = "unitCode" Then
+                                                If xmlNode2.Attributes.Count > 0 AndAlso xmlNode2.Attributes(0).Name = "unitCode" Then
                                                     objOutwardUpdatePermit.Outward.Summary.TotalGrossWeightUOM = xmlNode2.Attributes(0).Value
                                                 End If
                                         End Select

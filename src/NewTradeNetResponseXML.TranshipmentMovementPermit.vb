@@ -1242,23 +1242,20 @@ Partial Public Class NewTradeNetResponseXML
                                                                 ' from the first attribute, and only when that
                                                                 ' attribute is named unitCode.
                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemQuantity = Convert.ToDouble(node4.InnerText.Trim)
-                                                                ' The element must carry at least one attribute.
-                                                                ' Attributes.Item(0) returns Nothing on an element
-                                                                ' without attributes, and reading its Name then
-                                                                ' throws NullReferenceException. Only the first
-                                                                ' attribute is examined, so a unitCode listed after
-                                                                ' another attribute is not picked up.
-                                                                If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                ' Only the first attribute is examined, so a unitCode
+                                                                ' listed after another attribute is not picked up,
+                                                                ' and an element without attributes keeps no unit.
+                                                                If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemUOM = node4.Attributes.Item(0).Value
                                                                 End If
                                                             Case "cbc:TotalDutiableQuantity"
                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).TotalDutiableQuantity = Convert.ToDouble(node4.InnerText.Trim)
-                                                                If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).TotalDutiableUOM = node4.Attributes.Item(0).Value
                                                                 End If
                                                             Case "cbc:DutiableQuantity"
                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).DutiableQuantity = Convert.ToDouble(node4.InnerText.Trim)
-                                                                If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).DutiableUOM = node4.Attributes.Item(0).Value
                                                                 End If
                                                             Case "cbc:AlcoholPercent"
@@ -1291,9 +1288,9 @@ Partial Public Class NewTradeNetResponseXML
 
                                                                         Case "cbc:Amount"
                                                                             objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).UnitPriceAmount = Convert.ToDouble(node5.InnerText.Trim)
-                                                                            ' The currency follows the same rule as the units.
-                                                                            ' The element must have an attribute, and only the
-                                                                            ' first one is examined, by the name currencyID.
+                                                                            ' Unlike a unit, the currency needs an attribute on
+                                                                            ' the element, and only the first one is examined,
+                                                                            ' by the name currencyID.
                                                                             If node5.Attributes.Item(0).Name = "currencyID" Then
                                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).UnitPriceCurrencyCode = node5.Attributes.Item(0).Value
                                                                             End If
@@ -1342,7 +1339,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).CASCProductCode = node4.InnerText.Trim
                                                                 Case "cbc:CASCProductQuantity"
                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).CASCProductQuantity = Convert.ToDouble(node4.InnerText.Trim)
-                                                                    If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                    If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                         objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).CASCProductUOM = node4.Attributes.Item(0).Value
                                                                     End If
                                                                 Case "cac:AdditionalCASCIdentification"
@@ -1415,22 +1412,22 @@ Partial Public Class NewTradeNetResponseXML
                                                                 ' text throws FormatException. The unit follows the
                                                                 ' same first-attribute rule as the item quantities.
                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).OuterPackQuantity = Convert.ToInt32(node4.InnerText.Trim)
-                                                                If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).OuterPackUOM = node4.Attributes.Item(0).Value
                                                                 End If
                                                             Case "cbc:InPackQuantity"
                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).InPackQuantity = Convert.ToInt32(node4.InnerText.Trim)
-                                                                If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).InPackUOM = node4.Attributes.Item(0).Value
                                                                 End If
                                                             Case "cbc:InnerPackQuantity"
                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).InnerPackQuantity = Convert.ToInt32(node4.InnerText.Trim)
-                                                                If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).InnerPackUOM = node4.Attributes.Item(0).Value
                                                                 End If
                                                             Case "cbc:InmostPackQuantity"
                                                                 objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).InmostPackQuantity = Convert.ToInt32(node4.InnerText.Trim)
-                                                                If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).InmostPackUOM = node4.Attributes.Item(0).Value
                                                                 End If
                                                         End Select
@@ -1485,11 +1482,10 @@ Partial Public Class NewTradeNetResponseXML
                                                 Case "cbc:EngineCapacity"
                                                     ' Engine capacity is read as a double. The unit code
                                                     ' is kept only if it is the element's first
-                                                    ' attribute, and an element without attributes
-                                                    ' throws.
+                                                    ' attribute.
                                                     objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).EngineCapacityValue = Convert.ToDouble(node3.InnerText.Trim)
 
-                                                    If node3.Attributes.Item(0).Name = "unitCode" Then
+                                                    If node3.Attributes.Count > 0 AndAlso node3.Attributes.Item(0).Name = "unitCode" Then
                                                         objTranshipmentMovementPermit.TranshipmentMovement.Items(indexItem).EngineCapacityCode = node3.Attributes.Item(0).Value
                                                     End If
                                             End Select
@@ -1504,8 +1500,7 @@ Partial Public Class NewTradeNetResponseXML
                                         addCISCount = 0
                                     End If
                                 ' Summary totals are stored as sent. Their unit codes follow the
-                                ' same first-attribute rule as the item quantities, so each
-                                ' element must carry at least one attribute.
+                                ' same first-attribute rule as the item quantities.
                                 Case "tnp:Summary"
                                     For Each node3 As XmlNode In childNodes2
                                         childNodes3 = node3.ChildNodes
@@ -1522,12 +1517,12 @@ Partial Public Class NewTradeNetResponseXML
                                                 objTranshipmentMovementPermit.TranshipmentMovement.Summary.TotalCIFFOBAmount = Convert.ToDouble(node3.InnerText.Trim)
                                             Case "cbc:TotalOuterPack"
                                                 objTranshipmentMovementPermit.TranshipmentMovement.Summary.TotalOuterPackValue = Convert.ToDouble(node3.InnerText.Trim)
-                                                If node3.Attributes.Item(0).Name = "unitCode" Then
+                                                If node3.Attributes.Count > 0 AndAlso node3.Attributes.Item(0).Name = "unitCode" Then
                                                     objTranshipmentMovementPermit.TranshipmentMovement.Summary.TotalOuterPackUOM = node3.Attributes.Item(0).Value
                                                 End If
                                             Case "cbc:TotalGrossWeight"
                                                 objTranshipmentMovementPermit.TranshipmentMovement.Summary.TotalGrossWeightValue = Convert.ToDouble(node3.InnerText.Trim)
-                                                If node3.Attributes.Item(0).Name = "unitCode" Then
+                                                If node3.Attributes.Count > 0 AndAlso node3.Attributes.Item(0).Name = "unitCode" Then
                                                     objTranshipmentMovementPermit.TranshipmentMovement.Summary.TotalGrossWeightUOM = node3.Attributes.Item(0).Value
                                                 End If
                                         End Select

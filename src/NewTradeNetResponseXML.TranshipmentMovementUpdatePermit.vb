@@ -1176,17 +1176,17 @@ Partial Public Class NewTradeNetResponseXML
 
                                                                 Case "cbc:HarmonizedSystemQuantity"
                                                                     objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemQuantity = Convert.ToDouble(node4.InnerText.Trim)
-                                                                    If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                    If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                         objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemUOM = node4.Attributes.Item(0).Value
                                                                     End If
                                                                 Case "cbc:TotalDutiableQuantity"
                                                                     objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).TotalDutiableQuantity = Convert.ToDouble(node4.InnerText.Trim)
-                                                                    If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                    If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                         objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).TotalDutiableUOM = node4.Attributes.Item(0).Value
                                                                     End If
                                                                 Case "cbc:DutiableQuantity"
                                                                     objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).DutiableQuantity = Convert.ToDouble(node4.InnerText.Trim)
-                                                                    If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                    If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                         objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).DutiableUOM = node4.Attributes.Item(0).Value
                                                                     End If
                                                                 Case "cbc:AlcoholPercent"
@@ -1258,7 +1258,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                         objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).CASCProductCode = node4.InnerText.Trim
                                                                     Case "cbc:CASCProductQuantity"
                                                                         objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).CASCProductQuantity = Convert.ToDouble(node4.InnerText.Trim)
-                                                                        If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                        If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                             objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).ItemCASCProducts(subItemIndex).CASCProductUOM = node4.Attributes.Item(0).Value
                                                                         End If
                                                                     Case "cac:AdditionalCASCIdentification"
@@ -1317,22 +1317,22 @@ Partial Public Class NewTradeNetResponseXML
 
                                                                 Case "cbc:OuterPackQuantity"
                                                                     objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).OuterPackQuantity = Convert.ToInt32(node4.InnerText.Trim)
-                                                                    If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                    If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                         objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).OuterPackUOM = node4.Attributes.Item(0).Value
                                                                     End If
                                                                 Case "cbc:InPackQuantity"
                                                                     objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).InPackQuantity = Convert.ToInt32(node4.InnerText.Trim)
-                                                                    If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                    If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                         objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).InPackUOM = node4.Attributes.Item(0).Value
                                                                     End If
                                                                 Case "cbc:InnerPackQuantity"
                                                                     objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).InnerPackQuantity = Convert.ToInt32(node4.InnerText.Trim)
-                                                                    If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                    If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                         objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).InnerPackUOM = node4.Attributes.Item(0).Value
                                                                     End If
                                                                 Case "cbc:InmostPackQuantity"
                                                                     objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).InmostPackQuantity = Convert.ToInt32(node4.InnerText.Trim)
-                                                                    If node4.Attributes.Item(0).Name = "unitCode" Then
+                                                                    If node4.Attributes.Count > 0 AndAlso node4.Attributes.Item(0).Name = "unitCode" Then
                                                                         objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).InmostPackUOM = node4.Attributes.Item(0).Value
                                                                     End If
                                                             End Select
@@ -1381,7 +1381,7 @@ Partial Public Class NewTradeNetResponseXML
                                                     Case "cbc:EngineCapacity"
                                                         objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).EngineCapacityValue = Convert.ToDouble(node3.InnerText.Trim)
 
-                                                        If node3.Attributes.Item(0).Name = "unitCode" Then
+                                                        If node3.Attributes.Count > 0 AndAlso node3.Attributes.Item(0).Name = "unitCode" Then
                                                             objTranshipmentMovementUpdatePermit.TranshipmentMovement.Items(indexItem).EngineCapacityCode = node3.Attributes.Item(0).Value
                                                         End If
                                                 End Select
@@ -1405,12 +1405,12 @@ Partial Public Class NewTradeNetResponseXML
                                                     objTranshipmentMovementUpdatePermit.TranshipmentMovement.Summary.TotalCIFFOBAmount = Convert.ToDouble(node3.InnerText.Trim)
                                                 Case "cbc:TotalOuterPack"
                                                     objTranshipmentMovementUpdatePermit.TranshipmentMovement.Summary.TotalOuterPackValue = Convert.ToDouble(node3.InnerText.Trim)
-                                                    If node3.Attributes.Item(0).Name = "unitCode" Then
+                                                    If node3.Attributes.Count > 0 AndAlso node3.Attributes.Item(0).Name = "unitCode" Then
                                                         objTranshipmentMovementUpdatePermit.TranshipmentMovement.Summary.TotalOuterPackUOM = node3.Attributes.Item(0).Value
                                                     End If
                                                 Case "cbc:TotalGrossWeight"
                                                     objTranshipmentMovementUpdatePermit.TranshipmentMovement.Summary.TotalGrossWeightValue = Convert.ToDouble(node3.InnerText.Trim)
-                                                    If node3.Attributes.Item(0).Name = "unitCode" Then
+                                                    If node3.Attributes.Count > 0 AndAlso node3.Attributes.Item(0).Name = "unitCode" Then
                                                         objTranshipmentMovementUpdatePermit.TranshipmentMovement.Summary.TotalGrossWeightUOM = node3.Attributes.Item(0).Value
                                                     End If
                                             End Select

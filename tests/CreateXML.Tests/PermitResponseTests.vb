@@ -39,6 +39,14 @@ Public Class PermitResponseTests
         "<cac:AdditionalCASCIdentification><cbc:CASCCodeOne>K1</cbc:CASCCodeOne><cbc:CASCCodeTwo>K2</cbc:CASCCodeTwo><cbc:CASCCodeThree>K3</cbc:CASCCodeThree></cac:AdditionalCASCIdentification>" &
         "<cac:EndUseDescription><cbc:EndUseLine>FOR RESEARCH USE</cbc:EndUseLine></cac:EndUseDescription></cac:CASCProduct>"
 
+    ''' <summary>
+    ''' An item quantity, the end of the item and a summary total, each without a unit.
+    ''' </summary>
+    Friend Shared Function UnitlessElements(ByVal strPrefix As String) As String
+        Return "<cac:ItemQuantity><cbc:HarmonizedSystemQuantity>3</cbc:HarmonizedSystemQuantity></cac:ItemQuantity></" & strPrefix & ":Item>" &
+            "<" & strPrefix & ":Summary><cbc:TotalOuterPack>4</cbc:TotalOuterPack></" & strPrefix & ":Summary>"
+    End Function
+
     ''' <summary>A shipping marks block that holds two marks.</summary>
     Friend Const MarksElement As String = "<cac:ShippingMarksInformation><cbc:ShippingMarks>M1</cbc:ShippingMarks><cbc:ShippingMarks>M2</cbc:ShippingMarks></cac:ShippingMarksInformation>"
 
@@ -109,8 +117,9 @@ Public Class PermitResponseTests
     ''' Each permit kind is saved whole by its reader: the declaration under its message type
     ''' with the importer, the permit number, an update permit's update part, and the sent
     ''' message marked received ("R") and returned, a declarant without a telephone, and an item's
-    ''' CASC product with its one additional identification and end-use line, and each mark of a
-    ''' shipping marks block. (IPTPMT: DeclarationTests, InPaymentPermitItemRead.)
+    ''' CASC product with its one additional identification and end-use line, each mark of a
+    ''' shipping marks block, and a quantity and a total without a unit. (IPTPMT:
+    ''' DeclarationTests, InPaymentPermitItemRead.)
     ''' </summary>
     <Theory>
     <InlineData("inp", "InNonPaymentPermit", "INPPMT")>
@@ -123,7 +132,7 @@ Public Class PermitResponseTests
     Public Sub PermitResponseSavedWhole(ByVal strPrefix As String, ByVal strElement As String, ByVal strMessageType As String)
         Dim strFolder As String = TestDatabase.Create()
         StoreSent("202403050001", strMessageType)
-        WriteResponses(strFolder, PermitMessage(strPrefix, strElement, strMessageType, 1, "PN1", "<" & strPrefix & ":Item>" & CASCProductElement & MarksElement & "</" & strPrefix & ":Item>").
+        WriteResponses(strFolder, PermitMessage(strPrefix, strElement, strMessageType, 1, "PN1", "<" & strPrefix & ":Item>" & CASCProductElement & MarksElement & UnitlessElements(strPrefix)).
             Replace("<cac:ImporterParty>", "<cac:DeclarantParty><cac:PersonInformation><cbc:Name>DEE</cbc:Name></cac:PersonInformation></cac:DeclarantParty><cac:ImporterParty>"))
         Dim objMessages As TradeNetMessages = CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
 
@@ -145,7 +154,8 @@ Public Class PermitResponseTests
     ''' <summary>
     ''' A certificate of origin approval is saved by its reader: the declaration under COODCI
     ''' with its exporter, a declarant without a telephone, an agent's second name line and each
-    ''' outward transport, the certificate number in its permit row, the message received.
+    ''' outward transport, a total without a unit, the certificate number in its permit row, the
+    ''' message received.
     ''' </summary>
     <Fact>
     Public Sub CertificateOfOriginApprovalResponseSaved()
@@ -156,7 +166,8 @@ Public Class PermitResponseTests
             "<coo:Transport><cac:OutwardTransport><cbc:DischargePort>P1</cbc:DischargePort></cac:OutwardTransport><cac:OutwardTransport><cbc:DischargePort>P2</cbc:DischargePort></cac:OutwardTransport></coo:Transport>" &
             "<coo:Party><cac:DeclarantParty><cac:PersonInformation><cbc:Name>DEE</cbc:Name></cac:PersonInformation></cac:DeclarantParty>" &
             "<cac:DeclaringAgentParty><cac:PartyName><cbc:Name>AGENT</cbc:Name><cbc:Name>AND CO</cbc:Name></cac:PartyName></cac:DeclaringAgentParty>" &
-            "<cac:ExporterParty><cac:PartyDetail><cac:PartyName><cbc:Name>EXPORTER</cbc:Name></cac:PartyName></cac:PartyDetail></cac:ExporterParty></coo:Party></coo:OriginalApplication>" &
+            "<cac:ExporterParty><cac:PartyDetail><cac:PartyName><cbc:Name>EXPORTER</cbc:Name></cac:PartyName></cac:PartyDetail></cac:ExporterParty></coo:Party>" &
+            "<coo:Summary><cbc:TotalOuterPack>4</cbc:TotalOuterPack></coo:Summary></coo:OriginalApplication>" &
             "<coo:Approval><cbc:CertificateNumber>C123</cbc:CertificateNumber></coo:Approval></coo:CertificateOfOriginApproval>")
         Assert.Equal(1, CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder).Count)
 
@@ -237,13 +248,14 @@ Public Class PermitResponseTests
 
     ''' <summary>
     ''' An inward payment permit's item keeps its tariff's preferential code, spelled as the ipt
-    ''' messages spell it (InPaymentXML writes it so), and each mark of a shipping marks block.
+    ''' messages spell it (InPaymentXML writes it so), each mark of a shipping marks block, and a
+    ''' quantity and a total without a unit.
     ''' </summary>
     <Fact>
     Public Sub InPaymentPermitItemRead()
         Dim strFolder As String = TestDatabase.Create()
         StoreSent("202403050001", "IPTPMT")
-        WriteResponses(strFolder, PermitMessage("ipt", "InPaymentPermit", "IPTPMT", 1, "PN1", "<ipt:Item><cbc:ItemHarmonizedSystemCode>84713000</cbc:ItemHarmonizedSystemCode><cac:Tariff><cbc:PreferentialCode>PC1</cbc:PreferentialCode></cac:Tariff>" & MarksElement & "</ipt:Item>"))
+        WriteResponses(strFolder, PermitMessage("ipt", "InPaymentPermit", "IPTPMT", 1, "PN1", "<ipt:Item><cbc:ItemHarmonizedSystemCode>84713000</cbc:ItemHarmonizedSystemCode><cac:Tariff><cbc:PreferentialCode>PC1</cbc:PreferentialCode></cac:Tariff>" & MarksElement & UnitlessElements("ipt")))
         CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
 
         Dim objPermit As New InPaymentPermit("202403050001", "CR1", "U1")
@@ -251,6 +263,7 @@ Public Class PermitResponseTests
         Assert.Equal("84713000", objPermit.InPayment.Items(0).HSCode)
         Assert.Equal("PC1", objPermit.InPayment.Items(0).PreferentialCode)
         Assert.Equal("1 1 M1|1 2 M2|", StoredMarks("202403050001"))
+        Assert.Equal("3 4", objPermit.InPayment.Items(0).ItemQuantity & " " & objPermit.InPayment.Summary.TotalOuterPackValue)
     End Sub
 
     ''' <summary>
