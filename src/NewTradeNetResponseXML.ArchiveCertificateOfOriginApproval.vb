@@ -547,29 +547,28 @@ Partial Public Class NewTradeNetResponseXML
                                                                             Select Case strNodeName
                                                                                 Case "#text"
                                                                                 Case "cbc:Name"
-                                                                                    ' xmlNodeGrandChild3 here is the cac:PartyName
-                                                                                    ' element, not the cbc:Name child. Its InnerText is
-                                                                                    ' the text of all its names joined, then trimmed.
-                                                                                    ' Each cbc:Name in turn takes the next 35-character
-                                                                                    ' slice of that whole text. For an 80-character
-                                                                                    ' text, three Name elements give characters 1-35,
-                                                                                    ' 36-70 and 71-80. A text of 35 characters or fewer
-                                                                                    ' leaves PartyName2 and PartyName3 empty.
+                                                                                    ' Each cbc:Name fills the next empty slot from its
+                                                                                    ' own text: PartyName1 takes its first 35
+                                                                                    ' characters, PartyName2 the whole text or
+                                                                                    ' characters 36-70 of a longer one, and PartyName3
+                                                                                    ' characters 71-105 of a text longer than 70.
                                                                                     If Len(objParty.PartyName1) <= 0 Then
-                                                                                        If Len(xmlNodeGrandChild3.InnerText.Trim) > 35 Then
-                                                                                            objParty.PartyName1 = Mid(xmlNodeGrandChild3.InnerText.Trim, 1, 35)
+                                                                                        If Len(xmlNodeGrandChild4.InnerText.Trim) > 35 Then
+                                                                                            objParty.PartyName1 = Mid(xmlNodeGrandChild4.InnerText.Trim, 1, 35)
                                                                                         Else
-                                                                                            objParty.PartyName1 = xmlNodeGrandChild3.InnerText.Trim
+                                                                                            objParty.PartyName1 = xmlNodeGrandChild4.InnerText.Trim
                                                                                         End If
                                                                                     ElseIf Len(objParty.PartyName2) <= 0 Then
-                                                                                        If Len(xmlNodeGrandChild3.InnerText.Trim) > 70 Then
-                                                                                            objParty.PartyName2 = Mid(xmlNodeGrandChild3.InnerText.Trim, 36, 35)
-                                                                                        ElseIf Len(xmlNodeGrandChild3.InnerText.Trim) > 35 Then
-                                                                                            objParty.PartyName2 = Mid(xmlNodeGrandChild3.InnerText.Trim, 36, 35)
+                                                                                        If Len(xmlNodeGrandChild4.InnerText.Trim) > 70 Then
+                                                                                            objParty.PartyName2 = Mid(xmlNodeGrandChild4.InnerText.Trim, 36, 35)
+                                                                                        ElseIf Len(xmlNodeGrandChild4.InnerText.Trim) > 35 Then
+                                                                                            objParty.PartyName2 = Mid(xmlNodeGrandChild4.InnerText.Trim, 36, 35)
+                                                                                        Else
+                                                                                            objParty.PartyName2 = xmlNodeGrandChild4.InnerText.Trim
                                                                                         End If
                                                                                     ElseIf Len(objParty.PartyName3) <= 0 Then
-                                                                                        If Len(xmlNodeGrandChild3.InnerText.Trim) > 70 Then
-                                                                                            objParty.PartyName3 = Mid(xmlNodeGrandChild3.InnerText.Trim, 71, 35)
+                                                                                        If Len(xmlNodeGrandChild4.InnerText.Trim) > 70 Then
+                                                                                            objParty.PartyName3 = Mid(xmlNodeGrandChild4.InnerText.Trim, 71, 35)
                                                                                         End If
                                                                                     End If
                                                                             End Select
@@ -706,22 +705,21 @@ Partial Public Class NewTradeNetResponseXML
                                                                             Select Case strNodeName
                                                                                 Case "#text"
                                                                                 Case "cbc:Name"
-                                                                                    ' This uses the same slicing over the whole
-                                                                                    ' cac:PartyName text as the exporter, but with only
-                                                                                    ' two slices. For a 90-character text, PartyName1
-                                                                                    ' gets characters 1-35 and PartyName2 gets 36-70;
-                                                                                    ' characters 71-90 are not kept.
+                                                                                    ' The same slots as the exporter's, but only two;
+                                                                                    ' a third name is not kept.
                                                                                     If Len(objParty.PartyName1) <= 0 Then
-                                                                                        If Len(xmlNodeGrandChild3.InnerText.Trim) > 35 Then
-                                                                                            objParty.PartyName1 = Mid(xmlNodeGrandChild3.InnerText.Trim, 1, 35)
+                                                                                        If Len(xmlNodeGrandChild4.InnerText.Trim) > 35 Then
+                                                                                            objParty.PartyName1 = Mid(xmlNodeGrandChild4.InnerText.Trim, 1, 35)
                                                                                         Else
-                                                                                            objParty.PartyName1 = xmlNodeGrandChild3.InnerText.Trim
+                                                                                            objParty.PartyName1 = xmlNodeGrandChild4.InnerText.Trim
                                                                                         End If
                                                                                     ElseIf Len(objParty.PartyName2) <= 0 Then
-                                                                                        If Len(xmlNodeGrandChild3.InnerText.Trim) > 70 Then
-                                                                                            objParty.PartyName2 = Mid(xmlNodeGrandChild3.InnerText.Trim, 36, 35)
-                                                                                        ElseIf Len(xmlNodeGrandChild3.InnerText.Trim) > 35 Then
-                                                                                            objParty.PartyName2 = Mid(xmlNodeGrandChild3.InnerText.Trim, 36, 35)
+                                                                                        If Len(xmlNodeGrandChild4.InnerText.Trim) > 70 Then
+                                                                                            objParty.PartyName2 = Mid(xmlNodeGrandChild4.InnerText.Trim, 36, 35)
+                                                                                        ElseIf Len(xmlNodeGrandChild4.InnerText.Trim) > 35 Then
+                                                                                            objParty.PartyName2 = Mid(xmlNodeGrandChild4.InnerText.Trim, 36, 35)
+                                                                                        Else
+                                                                                            objParty.PartyName2 = xmlNodeGrandChild4.InnerText.Trim
                                                                                         End If
 
                                                                                     End If

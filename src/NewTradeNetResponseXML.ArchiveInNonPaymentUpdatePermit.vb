@@ -925,16 +925,16 @@ Partial Public Class NewTradeNetResponseXML
                                                                                                 Select Case strInfoType
                                                                                                     Case "cbc:Name"
                                                                                                         If Len(objParty.PartyName1) <= 0 Then
-                                                                                                            If Len(xmlNd4.InnerText.Trim) > 35 Then
-                                                                                                                objParty.PartyName1 = Mid(xmlNd4.InnerText.Trim, 1, 35)
+                                                                                                            If Len(xmlNd5.InnerText.Trim) > 35 Then
+                                                                                                                objParty.PartyName1 = Mid(xmlNd5.InnerText.Trim, 1, 35)
                                                                                                             Else
-                                                                                                                objParty.PartyName1 = xmlNd4.InnerText.Trim
+                                                                                                                objParty.PartyName1 = xmlNd5.InnerText.Trim
                                                                                                             End If
                                                                                                         ElseIf Len(objParty.PartyName2) <= 0 Then
-                                                                                                            If Len(xmlNd4.InnerText.Trim) > 35 Then
-                                                                                                                objParty.PartyName2 = Mid(xmlNd4.InnerText.Trim, 36, 35)
+                                                                                                            If Len(xmlNd5.InnerText.Trim) > 35 Then
+                                                                                                                objParty.PartyName2 = Mid(xmlNd5.InnerText.Trim, 36, 35)
                                                                                                             Else
-                                                                                                                objParty.PartyName2 = xmlNd4.InnerText.Trim
+                                                                                                                objParty.PartyName2 = xmlNd5.InnerText.Trim
 
                                                                                                             End If
                                                                                                         End If
@@ -1088,16 +1088,16 @@ Partial Public Class NewTradeNetResponseXML
                                                                                                 Select Case strInfoType
                                                                                                     Case "cbc:Name"
                                                                                                         If Len(objParty.PartyName1) <= 0 Then
-                                                                                                            If Len(xmlNd4.InnerText.Trim) > 50 Then
-                                                                                                                objParty.PartyName1 = Mid(xmlNd4.InnerText.Trim, 1, 50)
+                                                                                                            If Len(xmlNd5.InnerText.Trim) > 50 Then
+                                                                                                                objParty.PartyName1 = Mid(xmlNd5.InnerText.Trim, 1, 50)
                                                                                                             Else
-                                                                                                                objParty.PartyName1 = xmlNd4.InnerText.Trim
+                                                                                                                objParty.PartyName1 = xmlNd5.InnerText.Trim
                                                                                                             End If
                                                                                                         ElseIf Len(objParty.PartyName2) <= 0 Then
-                                                                                                            If Len(xmlNd4.InnerText.Trim) > 50 Then
-                                                                                                                objParty.PartyName2 = Mid(xmlNd4.InnerText.Trim, 51, 50)
+                                                                                                            If Len(xmlNd5.InnerText.Trim) > 50 Then
+                                                                                                                objParty.PartyName2 = Mid(xmlNd5.InnerText.Trim, 51, 50)
                                                                                                             Else
-                                                                                                                objParty.PartyName2 = xmlNd4.InnerText.Trim
+                                                                                                                objParty.PartyName2 = xmlNd5.InnerText.Trim
                                                                                                             End If
                                                                                                         End If
                                                                                                 End Select

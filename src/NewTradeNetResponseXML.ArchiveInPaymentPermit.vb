@@ -948,16 +948,16 @@ Partial Public Class NewTradeNetResponseXML
                                                                                                                             Select Case xmlNodeName
                                                                                                                                 Case "cbc:Name"
                                                                                                                                     If Len(objParty.PartyName1) <= 0 Then
-                                                                                                                                        If Len(xmlNodeInner4.InnerText.Trim()) > 50 Then
-                                                                                                                                            objParty.PartyName1 = Mid(xmlNodeInner4.InnerText.Trim(), 1, 50)
+                                                                                                                                        If Len(xmlNodeInner5.InnerText.Trim()) > 50 Then
+                                                                                                                                            objParty.PartyName1 = Mid(xmlNodeInner5.InnerText.Trim(), 1, 50)
                                                                                                                                         Else
-                                                                                                                                            objParty.PartyName1 = xmlNodeInner4.InnerText.Trim()
+                                                                                                                                            objParty.PartyName1 = xmlNodeInner5.InnerText.Trim()
                                                                                                                                         End If
                                                                                                                                     ElseIf Len(objParty.PartyName2) <= 0 Then
-                                                                                                                                        If Len(xmlNodeInner4.InnerText.Trim()) > 50 Then
-                                                                                                                                            objParty.PartyName2 = Mid(xmlNodeInner4.InnerText.Trim(), 51, 50)
+                                                                                                                                        If Len(xmlNodeInner5.InnerText.Trim()) > 50 Then
+                                                                                                                                            objParty.PartyName2 = Mid(xmlNodeInner5.InnerText.Trim(), 51, 50)
                                                                                                                                         Else
-                                                                                                                                            objParty.PartyName2 = xmlNodeInner4.InnerText.Trim()
+                                                                                                                                            objParty.PartyName2 = xmlNodeInner5.InnerText.Trim()
                                                                                                                                         End If
                                                                                                                                     End If
                                                                                                                             End Select

@@ -955,16 +955,16 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 Select Case objBase3.Name
                                                                                     Case "cbc:Name"
                                                                                         If Len(objParty.PartyName1) <= 0 Then
-                                                                                            If Len(objBase2.InnerText.Trim) > 35 Then
-                                                                                                objParty.PartyName1 = Mid(objBase2.InnerText.Trim, 1, 35)
+                                                                                            If Len(objBase3.InnerText.Trim) > 35 Then
+                                                                                                objParty.PartyName1 = Mid(objBase3.InnerText.Trim, 1, 35)
                                                                                             Else
-                                                                                                objParty.PartyName1 = objBase2.InnerText.Trim
+                                                                                                objParty.PartyName1 = objBase3.InnerText.Trim
                                                                                             End If
                                                                                         ElseIf Len(objParty.PartyName2) <= 0 Then
-                                                                                            If Len(objBase2.InnerText.Trim) > 35 Then
-                                                                                                objParty.PartyName2 = Mid(objBase2.InnerText.Trim, 36, 35)
+                                                                                            If Len(objBase3.InnerText.Trim) > 35 Then
+                                                                                                objParty.PartyName2 = Mid(objBase3.InnerText.Trim, 36, 35)
                                                                                             Else
-                                                                                                objParty.PartyName2 = objBase2.InnerText.Trim
+                                                                                                objParty.PartyName2 = objBase3.InnerText.Trim
                                                                                             End If
                                                                                         End If
                                                                                 End Select
@@ -1161,16 +1161,16 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 Select Case objBase3.Name
                                                                                     Case "cbc:Name"
                                                                                         If Len(objParty.PartyName1) <= 0 Then
-                                                                                            If Len(objBase2.InnerText.Trim) > 35 Then
-                                                                                                objParty.PartyName1 = Mid(objBase2.InnerText.Trim, 1, 35)
+                                                                                            If Len(objBase3.InnerText.Trim) > 35 Then
+                                                                                                objParty.PartyName1 = Mid(objBase3.InnerText.Trim, 1, 35)
                                                                                             Else
-                                                                                                objParty.PartyName1 = objBase2.InnerText.Trim
+                                                                                                objParty.PartyName1 = objBase3.InnerText.Trim
                                                                                             End If
                                                                                         ElseIf Len(objParty.PartyName2) <= 0 Then
-                                                                                            If Len(objBase2.InnerText.Trim) > 35 Then
-                                                                                                objParty.PartyName2 = Mid(objBase2.InnerText.Trim, 36, 35)
+                                                                                            If Len(objBase3.InnerText.Trim) > 35 Then
+                                                                                                objParty.PartyName2 = Mid(objBase3.InnerText.Trim, 36, 35)
                                                                                             Else
-                                                                                                objParty.PartyName2 = objBase2.InnerText.Trim
+                                                                                                objParty.PartyName2 = objBase3.InnerText.Trim
                                                                                             End If
                                                                                         End If
                                                                                 End Select

@@ -943,16 +943,16 @@ Partial Public Class NewTradeNetResponseXML
                                                                             Select Case xmlBase8.Name
                                                                                 Case "cbc:Name"
                                                                                     If Len(PartyMap.PartyName1) <= 0 Then
-                                                                                        If Len(xmlBase7.InnerText.Trim()) > 35 Then
-                                                                                            PartyMap.PartyName1 = Mid(xmlBase7.InnerText.Trim(), 1, 35)
+                                                                                        If Len(xmlBase8.InnerText.Trim()) > 35 Then
+                                                                                            PartyMap.PartyName1 = Mid(xmlBase8.InnerText.Trim(), 1, 35)
                                                                                         Else
-                                                                                            PartyMap.PartyName1 = xmlBase7.InnerText.Trim()
+                                                                                            PartyMap.PartyName1 = xmlBase8.InnerText.Trim()
                                                                                         End If
                                                                                     ElseIf Len(PartyMap.PartyName2) <= 0 Then
-                                                                                        If Len(xmlBase7.InnerText.Trim()) > 35 Then
-                                                                                            PartyMap.PartyName2 = Mid(xmlBase7.InnerText.Trim(), 36, 35)
+                                                                                        If Len(xmlBase8.InnerText.Trim()) > 35 Then
+                                                                                            PartyMap.PartyName2 = Mid(xmlBase8.InnerText.Trim(), 36, 35)
                                                                                         Else
-                                                                                            PartyMap.PartyName2 = xmlBase7.InnerText.Trim()
+                                                                                            PartyMap.PartyName2 = xmlBase8.InnerText.Trim()
                                                                                         End If
                                                                                     End If
                                                                             End Select
@@ -1126,16 +1126,16 @@ Partial Public Class NewTradeNetResponseXML
                                                                             Select Case xmlBase8.Name
                                                                                 Case "cbc:Name"
                                                                                     If Len(PartyMap.PartyName1) <= 0 Then
-                                                                                        If Len(xmlBase7.InnerText.Trim()) > 35 Then
-                                                                                            PartyMap.PartyName1 = Mid(xmlBase7.InnerText.Trim(), 1, 35)
+                                                                                        If Len(xmlBase8.InnerText.Trim()) > 35 Then
+                                                                                            PartyMap.PartyName1 = Mid(xmlBase8.InnerText.Trim(), 1, 35)
                                                                                         Else
-                                                                                            PartyMap.PartyName1 = xmlBase7.InnerText.Trim()
+                                                                                            PartyMap.PartyName1 = xmlBase8.InnerText.Trim()
                                                                                         End If
                                                                                     ElseIf Len(PartyMap.PartyName2) <= 0 Then
-                                                                                        If Len(xmlBase7.InnerText.Trim()) > 35 Then
-                                                                                            PartyMap.PartyName2 = Mid(xmlBase7.InnerText.Trim(), 36, 35)
+                                                                                        If Len(xmlBase8.InnerText.Trim()) > 35 Then
+                                                                                            PartyMap.PartyName2 = Mid(xmlBase8.InnerText.Trim(), 36, 35)
                                                                                         Else
-                                                                                            PartyMap.PartyName2 = xmlBase7.InnerText.Trim()
+                                                                                            PartyMap.PartyName2 = xmlBase8.InnerText.Trim()
                                                                                         End If
                                                                                     End If
                                                                             End Select

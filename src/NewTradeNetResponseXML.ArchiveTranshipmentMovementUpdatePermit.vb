@@ -788,16 +788,16 @@ Partial Public Class NewTradeNetResponseXML
                                                                                                 Select Case strHdr
                                                                                                     Case "cbc:Name"
                                                                                                         If Len(objParty.PartyName1) <= 0 Then
-                                                                                                            If Len(xmlNode4.InnerText.Trim()) > 50 Then
-                                                                                                                objParty.PartyName1 = Mid(xmlNode4.InnerText.Trim(), 1, 50)
+                                                                                                            If Len(xmlNode5.InnerText.Trim()) > 50 Then
+                                                                                                                objParty.PartyName1 = Mid(xmlNode5.InnerText.Trim(), 1, 50)
                                                                                                             Else
-                                                                                                                objParty.PartyName1 = xmlNode4.InnerText.Trim()
+                                                                                                                objParty.PartyName1 = xmlNode5.InnerText.Trim()
                                                                                                             End If
                                                                                                         ElseIf Len(objParty.PartyName2) <= 0 Then
-                                                                                                            If Len(xmlNode4.InnerText.Trim()) > 50 Then
-                                                                                                                objParty.PartyName2 = Mid(xmlNode4.InnerText.Trim(), 51, 50)
+                                                                                                            If Len(xmlNode5.InnerText.Trim()) > 50 Then
+                                                                                                                objParty.PartyName2 = Mid(xmlNode5.InnerText.Trim(), 51, 50)
                                                                                                             Else
-                                                                                                                objParty.PartyName2 = xmlNode4.InnerText.Trim()
+                                                                                                                objParty.PartyName2 = xmlNode5.InnerText.Trim()
                                                                                                             End If
                                                                                                         End If
                                                                                                 End Select

@@ -611,24 +611,26 @@ Partial Public Class NewTradeNetResponseXML
                                                                             Select Case strChildNode
                                                                                 Case "cbc:Name"
                                                                                     If Len(objParty.PartyName1) <= 0 Then
-                                                                                        If Len(xmlNodeGrandChild.InnerText.Trim) > 35 Then
-                                                                                            objParty.PartyName1 = Mid(xmlNodeGrandChild.InnerText.Trim, 1, 35)
+                                                                                        If Len(xmlNodeChild.InnerText.Trim) > 35 Then
+                                                                                            objParty.PartyName1 = Mid(xmlNodeChild.InnerText.Trim, 1, 35)
                                                                                         Else
-                                                                                            objParty.PartyName1 = xmlNodeGrandChild.InnerText.Trim
+                                                                                            objParty.PartyName1 = xmlNodeChild.InnerText.Trim
                                                                                         End If
                                                                                     Else
                                                                                         If Len(objParty.PartyName2) <= 0 Then
-                                                                                            If Len(xmlNodeGrandChild.InnerText.Trim) > 70 Then
-                                                                                                objParty.PartyName2 = Mid(xmlNodeGrandChild.InnerText.Trim, 36, 35)
+                                                                                            If Len(xmlNodeChild.InnerText.Trim) > 70 Then
+                                                                                                objParty.PartyName2 = Mid(xmlNodeChild.InnerText.Trim, 36, 35)
                                                                                             Else
-                                                                                                If Len(xmlNodeGrandChild.InnerText.Trim) > 35 Then
-                                                                                                    objParty.PartyName2 = Mid(xmlNodeGrandChild.InnerText.Trim, 36, 35)
+                                                                                                If Len(xmlNodeChild.InnerText.Trim) > 35 Then
+                                                                                                    objParty.PartyName2 = Mid(xmlNodeChild.InnerText.Trim, 36, 35)
+                                                                                                Else
+                                                                                                    objParty.PartyName2 = xmlNodeChild.InnerText.Trim
                                                                                                 End If
                                                                                             End If
                                                                                         Else
                                                                                             If Len(objParty.PartyName3) <= 0 Then
-                                                                                                If Len(xmlNodeGrandChild.InnerText.Trim) > 70 Then
-                                                                                                    objParty.PartyName3 = Mid(xmlNodeGrandChild.InnerText.Trim, 71, 35)
+                                                                                                If Len(xmlNodeChild.InnerText.Trim) > 70 Then
+                                                                                                    objParty.PartyName3 = Mid(xmlNodeChild.InnerText.Trim, 71, 35)
                                                                                                 End If
                                                                                             End If
                                                                                         End If
@@ -765,18 +767,20 @@ Partial Public Class NewTradeNetResponseXML
                                                                             Select Case strChildNode
                                                                                 Case "cbc:Name"
                                                                                     If Len(objParty.PartyName1) <= 0 Then
-                                                                                        If Len(xmlNodeGrandChild.InnerText.Trim) > 35 Then
-                                                                                            objParty.PartyName1 = Mid(xmlNodeGrandChild.InnerText.Trim, 1, 35)
+                                                                                        If Len(xmlNodeChild.InnerText.Trim) > 35 Then
+                                                                                            objParty.PartyName1 = Mid(xmlNodeChild.InnerText.Trim, 1, 35)
                                                                                         Else
-                                                                                            objParty.PartyName1 = xmlNodeGrandChild.InnerText.Trim
+                                                                                            objParty.PartyName1 = xmlNodeChild.InnerText.Trim
                                                                                         End If
                                                                                     Else
                                                                                         If Len(objParty.PartyName2) <= 0 Then
-                                                                                            If Len(xmlNodeGrandChild.InnerText.Trim) > 70 Then
-                                                                                                objParty.PartyName2 = Mid(xmlNodeGrandChild.InnerText.Trim, 36, 35)
+                                                                                            If Len(xmlNodeChild.InnerText.Trim) > 70 Then
+                                                                                                objParty.PartyName2 = Mid(xmlNodeChild.InnerText.Trim, 36, 35)
                                                                                             Else
-                                                                                                If Len(xmlNodeGrandChild.InnerText.Trim) > 35 Then
-                                                                                                    objParty.PartyName2 = Mid(xmlNodeGrandChild.InnerText.Trim, 36, 35)
+                                                                                                If Len(xmlNodeChild.InnerText.Trim) > 35 Then
+                                                                                                    objParty.PartyName2 = Mid(xmlNodeChild.InnerText.Trim, 36, 35)
+                                                                                                Else
+                                                                                                    objParty.PartyName2 = xmlNodeChild.InnerText.Trim
                                                                                                 End If
                                                                                             End If
                                                                                         End If

@@ -701,16 +701,16 @@ Partial Public Class NewTradeNetResponseXML
                                                                                                 Select Case xmlBaseTag
                                                                                                     Case "cbc:Name"
                                                                                                         If Len(objParty.PartyName1) <= 0 Then
-                                                                                                            If Len(xmlPON2.InnerText.Trim) > 50 Then
-                                                                                                                objParty.PartyName1 = Mid(xmlPON2.InnerText.Trim, 1, 50)
+                                                                                                            If Len(xmlCargoInfo14.InnerText.Trim) > 50 Then
+                                                                                                                objParty.PartyName1 = Mid(xmlCargoInfo14.InnerText.Trim, 1, 50)
                                                                                                             Else
-                                                                                                                objParty.PartyName1 = xmlPON2.InnerText.Trim
+                                                                                                                objParty.PartyName1 = xmlCargoInfo14.InnerText.Trim
                                                                                                             End If
                                                                                                         ElseIf Len(objParty.PartyName2) <= 0 Then
-                                                                                                            If Len(xmlPON2.InnerText.Trim) > 50 Then
-                                                                                                                objParty.PartyName2 = Mid(xmlPON2.InnerText.Trim, 51, 50)
+                                                                                                            If Len(xmlCargoInfo14.InnerText.Trim) > 50 Then
+                                                                                                                objParty.PartyName2 = Mid(xmlCargoInfo14.InnerText.Trim, 51, 50)
                                                                                                             Else
-                                                                                                                objParty.PartyName2 = xmlPON2.InnerText.Trim
+                                                                                                                objParty.PartyName2 = xmlCargoInfo14.InnerText.Trim
                                                                                                             End If
                                                                                                         End If
                                                                                                 End Select

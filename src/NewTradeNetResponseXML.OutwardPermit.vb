@@ -855,16 +855,16 @@ Partial Public Class NewTradeNetResponseXML
                                                                             Select Case xmlNode7.Name
                                                                                 Case "cbc:Name"
                                                                                     If Len(objParty.PartyName1) <= 0 Then
-                                                                                        If Len(xmlNode6.InnerText.Trim) > 35 Then
-                                                                                            objParty.PartyName1 = Mid(xmlNode6.InnerText.Trim, 1, 35)
+                                                                                        If Len(xmlNode7.InnerText.Trim) > 35 Then
+                                                                                            objParty.PartyName1 = Mid(xmlNode7.InnerText.Trim, 1, 35)
                                                                                         Else
-                                                                                            objParty.PartyName1 = xmlNode6.InnerText.Trim
+                                                                                            objParty.PartyName1 = xmlNode7.InnerText.Trim
                                                                                         End If
                                                                                     ElseIf Len(objParty.PartyName2) <= 0 Then
-                                                                                        If Len(xmlNode6.InnerText.Trim) > 35 Then
-                                                                                            objParty.PartyName2 = Mid(xmlNode6.InnerText.Trim, 36, 35)
+                                                                                        If Len(xmlNode7.InnerText.Trim) > 35 Then
+                                                                                            objParty.PartyName2 = Mid(xmlNode7.InnerText.Trim, 36, 35)
                                                                                         Else
-                                                                                            objParty.PartyName2 = xmlNode6.InnerText.Trim
+                                                                                            objParty.PartyName2 = xmlNode7.InnerText.Trim
                                                                                         End If
                                                                                     End If
                                                                             End Select
@@ -1039,16 +1039,16 @@ Partial Public Class NewTradeNetResponseXML
                                                                             Select Case xmlNode7.Name
                                                                                 Case "cbc:Name"
                                                                                     If Len(objParty.PartyName1) <= 0 Then
-                                                                                        If Len(xmlNode6.InnerText.Trim) > 35 Then
-                                                                                            objParty.PartyName1 = Mid(xmlNode6.InnerText.Trim, 1, 35)
+                                                                                        If Len(xmlNode7.InnerText.Trim) > 35 Then
+                                                                                            objParty.PartyName1 = Mid(xmlNode7.InnerText.Trim, 1, 35)
                                                                                         Else
-                                                                                            objParty.PartyName1 = xmlNode6.InnerText.Trim
+                                                                                            objParty.PartyName1 = xmlNode7.InnerText.Trim
                                                                                         End If
                                                                                     ElseIf Len(objParty.PartyName2) <= 0 Then
-                                                                                        If Len(xmlNode6.InnerText.Trim) > 35 Then
-                                                                                            objParty.PartyName2 = Mid(xmlNode6.InnerText.Trim, 36, 35)
+                                                                                        If Len(xmlNode7.InnerText.Trim) > 35 Then
+                                                                                            objParty.PartyName2 = Mid(xmlNode7.InnerText.Trim, 36, 35)
                                                                                         Else
-                                                                                            objParty.PartyName2 = xmlNode6.InnerText.Trim
+                                                                                            objParty.PartyName2 = xmlNode7.InnerText.Trim
                                                                                         End If
                                                                                     End If
                                                                             End Select

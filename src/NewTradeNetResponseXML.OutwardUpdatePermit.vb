@@ -1012,16 +1012,16 @@ Partial Public Class NewTradeNetResponseXML
                                                                             Select Case xmlNode5.Name
                                                                                 Case "cbc:Name"
                                                                                     If Len(objPartyGroup.PartyName1) <= 0 Then
-                                                                                        If Len(xmlNode4.InnerText.Trim) > 35 Then
-                                                                                            objPartyGroup.PartyName1 = Mid(xmlNode4.InnerText.Trim, 1, 35)
+                                                                                        If Len(xmlNode5.InnerText.Trim) > 35 Then
+                                                                                            objPartyGroup.PartyName1 = Mid(xmlNode5.InnerText.Trim, 1, 35)
                                                                                         Else
-                                                                                            objPartyGroup.PartyName1 = xmlNode4.InnerText.Trim
+                                                                                            objPartyGroup.PartyName1 = xmlNode5.InnerText.Trim
                                                                                         End If
                                                                                     ElseIf Len(objPartyGroup.PartyName2) <= 0 Then
-                                                                                        If Len(xmlNode4.InnerText.Trim) > 35 Then
-                                                                                            objPartyGroup.PartyName2 = Mid(xmlNode4.InnerText.Trim, 36, 35)
+                                                                                        If Len(xmlNode5.InnerText.Trim) > 35 Then
+                                                                                            objPartyGroup.PartyName2 = Mid(xmlNode5.InnerText.Trim, 36, 35)
                                                                                         Else
-                                                                                            objPartyGroup.PartyName2 = xmlNode4.InnerText.Trim
+                                                                                            objPartyGroup.PartyName2 = xmlNode5.InnerText.Trim
                                                                                         End If
                                                                                     End If
                                                                             End Select
@@ -1196,16 +1196,16 @@ Partial Public Class NewTradeNetResponseXML
                                                                             Select Case xmlNode5.Name
                                                                                 Case "cbc:Name"
                                                                                     If Len(objPartyGroup.PartyName1) <= 0 Then
-                                                                                        If Len(xmlNode4.InnerText.Trim) > 35 Then
-                                                                                            objPartyGroup.PartyName1 = Mid(xmlNode4.InnerText.Trim, 1, 35)
+                                                                                        If Len(xmlNode5.InnerText.Trim) > 35 Then
+                                                                                            objPartyGroup.PartyName1 = Mid(xmlNode5.InnerText.Trim, 1, 35)
                                                                                         Else
-                                                                                            objPartyGroup.PartyName1 = xmlNode4.InnerText.Trim
+                                                                                            objPartyGroup.PartyName1 = xmlNode5.InnerText.Trim
                                                                                         End If
                                                                                     ElseIf Len(objPartyGroup.PartyName2) <= 0 Then
-                                                                                        If Len(xmlNode4.InnerText.Trim) > 35 Then
-                                                                                            objPartyGroup.PartyName2 = Mid(xmlNode4.InnerText.Trim, 36, 35)
+                                                                                        If Len(xmlNode5.InnerText.Trim) > 35 Then
+                                                                                            objPartyGroup.PartyName2 = Mid(xmlNode5.InnerText.Trim, 36, 35)
                                                                                         Else
-                                                                                            objPartyGroup.PartyName2 = xmlNode4.InnerText.Trim
+                                                                                            objPartyGroup.PartyName2 = xmlNode5.InnerText.Trim
                                                                                         End If
                                                                                     End If
                                                                             End Select

@@ -864,16 +864,16 @@ Partial Public Class NewTradeNetResponseXML
 
                                                                                 Case "cbc:Name"
                                                                                     If Len(objParty.PartyName1) <= 0 Then
-                                                                                        If Len(node5.InnerText.Trim) > 50 Then
-                                                                                            objParty.PartyName1 = Mid(node5.InnerText.Trim, 1, 50)
+                                                                                        If Len(node6.InnerText.Trim) > 50 Then
+                                                                                            objParty.PartyName1 = Mid(node6.InnerText.Trim, 1, 50)
                                                                                         Else
-                                                                                            objParty.PartyName1 = node5.InnerText.Trim
+                                                                                            objParty.PartyName1 = node6.InnerText.Trim
                                                                                         End If
                                                                                     ElseIf Len(objParty.PartyName2) <= 0 Then
-                                                                                        If Len(node5.InnerText.Trim) > 50 Then
-                                                                                            objParty.PartyName2 = Mid(node5.InnerText.Trim, 51, 50)
+                                                                                        If Len(node6.InnerText.Trim) > 50 Then
+                                                                                            objParty.PartyName2 = Mid(node6.InnerText.Trim, 51, 50)
                                                                                         Else
-                                                                                            objParty.PartyName2 = node5.InnerText.Trim
+                                                                                            objParty.PartyName2 = node6.InnerText.Trim
                                                                                         End If
                                                                                     End If
                                                                             End Select

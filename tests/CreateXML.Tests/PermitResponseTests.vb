@@ -47,6 +47,11 @@ Public Class PermitResponseTests
             "<" & strPrefix & ":Summary><cbc:TotalOuterPack>4</cbc:TotalOuterPack></" & strPrefix & ":Summary>"
     End Function
 
+    ''' <summary>A party of the element name with two name lines, EXPORT CO and PTE LTD.</summary>
+    Friend Shared Function TwoNameParty(ByVal strParty As String) As String
+        Return "<cac:" & strParty & "><cac:PartyDetail><cac:PartyName><cbc:Name>EXPORT CO</cbc:Name><cbc:Name>PTE LTD</cbc:Name></cac:PartyName></cac:PartyDetail></cac:" & strParty & ">"
+    End Function
+
     ''' <summary>A shipping marks block that holds two marks.</summary>
     Friend Const MarksElement As String = "<cac:ShippingMarksInformation><cbc:ShippingMarks>M1</cbc:ShippingMarks><cbc:ShippingMarks>M2</cbc:ShippingMarks></cac:ShippingMarksInformation>"
 
@@ -116,10 +121,10 @@ Public Class PermitResponseTests
     ''' <summary>
     ''' Each permit kind is saved whole by its reader: the declaration under its message type
     ''' with the importer, the permit number, an update permit's update part, and the sent
-    ''' message marked received ("R") and returned, a declarant without a telephone, and an item's
-    ''' CASC product with its one additional identification and end-use line, each mark of a
-    ''' shipping marks block, and a quantity and a total without a unit. (IPTPMT:
-    ''' DeclarationTests, InPaymentPermitItemRead.)
+    ''' message marked received ("R") and returned, a declarant without a telephone, an exporter's
+    ''' (an ipt claimant's) two name lines, an item's CASC product with its one additional
+    ''' identification and end-use line, each mark of a shipping marks block, and a quantity and
+    ''' a total without a unit. (IPTPMT: DeclarationTests, InPaymentPermitItemRead.)
     ''' </summary>
     <Theory>
     <InlineData("inp", "InNonPaymentPermit", "INPPMT")>
@@ -133,7 +138,8 @@ Public Class PermitResponseTests
         Dim strFolder As String = TestDatabase.Create()
         StoreSent("202403050001", strMessageType)
         WriteResponses(strFolder, PermitMessage(strPrefix, strElement, strMessageType, 1, "PN1", "<" & strPrefix & ":Item>" & CASCProductElement & MarksElement & UnitlessElements(strPrefix)).
-            Replace("<cac:ImporterParty>", "<cac:DeclarantParty><cac:PersonInformation><cbc:Name>DEE</cbc:Name></cac:PersonInformation></cac:DeclarantParty><cac:ImporterParty>"))
+            Replace("<cac:ImporterParty>", "<cac:DeclarantParty><cac:PersonInformation><cbc:Name>DEE</cbc:Name></cac:PersonInformation></cac:DeclarantParty>" &
+            TwoNameParty(If(strPrefix = "ipt", "ClaimantParty", "ExporterParty")) & "<cac:ImporterParty>"))
         Dim objMessages As TradeNetMessages = CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
 
         Assert.Equal(1, objMessages.Count)
@@ -145,6 +151,7 @@ Public Class PermitResponseTests
         Assert.Equal("K1 K2 K3 FOR RESEARCH USE|", StoredCASCAdditionals("202403050001"))
         Assert.Equal("1 1 M1|1 2 M2|", StoredMarks("202403050001"))
         Assert.Equal("DEE|", StoredParties("DT"))
+        Assert.Equal("EXPORT CO PTE LTD|", StoredParties(If(strPrefix = "ipt", "CC", "EX")))
         If strMessageType.EndsWith("UPT") Then
             Dim objUpdate As New Update("202403050001", "CR1", "U1", True)
             Assert.Equal("PRG", objUpdate.UpdateIndicatorCode)
@@ -153,9 +160,9 @@ Public Class PermitResponseTests
 
     ''' <summary>
     ''' A certificate of origin approval is saved by its reader: the declaration under COODCI
-    ''' with its exporter, a declarant without a telephone, an agent's second name line and each
-    ''' outward transport, a total without a unit, the certificate number in its permit row, the
-    ''' message received.
+    ''' with its exporter's two name lines, a declarant without a telephone, an agent's second
+    ''' name line and each outward transport, a total without a unit, the certificate number in
+    ''' its permit row, the message received.
     ''' </summary>
     <Fact>
     Public Sub CertificateOfOriginApprovalResponseSaved()
@@ -166,7 +173,7 @@ Public Class PermitResponseTests
             "<coo:Transport><cac:OutwardTransport><cbc:DischargePort>P1</cbc:DischargePort></cac:OutwardTransport><cac:OutwardTransport><cbc:DischargePort>P2</cbc:DischargePort></cac:OutwardTransport></coo:Transport>" &
             "<coo:Party><cac:DeclarantParty><cac:PersonInformation><cbc:Name>DEE</cbc:Name></cac:PersonInformation></cac:DeclarantParty>" &
             "<cac:DeclaringAgentParty><cac:PartyName><cbc:Name>AGENT</cbc:Name><cbc:Name>AND CO</cbc:Name></cac:PartyName></cac:DeclaringAgentParty>" &
-            "<cac:ExporterParty><cac:PartyDetail><cac:PartyName><cbc:Name>EXPORTER</cbc:Name></cac:PartyName></cac:PartyDetail></cac:ExporterParty></coo:Party>" &
+            TwoNameParty("ExporterParty") & "</coo:Party>" &
             "<coo:Summary><cbc:TotalOuterPack>4</cbc:TotalOuterPack></coo:Summary></coo:OriginalApplication>" &
             "<coo:Approval><cbc:CertificateNumber>C123</cbc:CertificateNumber></coo:Approval></coo:CertificateOfOriginApproval>")
         Assert.Equal(1, CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder).Count)
@@ -174,7 +181,7 @@ Public Class PermitResponseTests
         Dim objApproval As New CertificateOfOriginApproval("202403050001", "CR1", "U1", "COO", "COODCI")
         objApproval.LoadRecord("202403050001", "CR1", "U1", "COODCI")
         Assert.Equal("C123", objApproval.HeaderPermitNumber)
-        Assert.Equal("EXPORTER", objApproval.HeaderExporterName)
+        Assert.Equal("EXPORT CO|EXPORT CO PTE LTD|", objApproval.HeaderExporterName & "|" & StoredParties("EX"))
         Assert.Equal("DEE|AGENT AND CO|", StoredParties("DT") & StoredParties("AE"))
         Dim strPorts As String = ""
         For Each rowTransport As DataRow In DataAccess.Query("SELECT Discharge_Port FROM ttec_ted_transport").Rows
@@ -248,14 +255,15 @@ Public Class PermitResponseTests
 
     ''' <summary>
     ''' An inward payment permit's item keeps its tariff's preferential code, spelled as the ipt
-    ''' messages spell it (InPaymentXML writes it so), each mark of a shipping marks block, and a
-    ''' quantity and a total without a unit.
+    ''' messages spell it (InPaymentXML writes it so), each mark of a shipping marks block, a
+    ''' quantity and a total without a unit, and a claimant's two name lines.
     ''' </summary>
     <Fact>
     Public Sub InPaymentPermitItemRead()
         Dim strFolder As String = TestDatabase.Create()
         StoreSent("202403050001", "IPTPMT")
-        WriteResponses(strFolder, PermitMessage("ipt", "InPaymentPermit", "IPTPMT", 1, "PN1", "<ipt:Item><cbc:ItemHarmonizedSystemCode>84713000</cbc:ItemHarmonizedSystemCode><cac:Tariff><cbc:PreferentialCode>PC1</cbc:PreferentialCode></cac:Tariff>" & MarksElement & UnitlessElements("ipt")))
+        WriteResponses(strFolder, PermitMessage("ipt", "InPaymentPermit", "IPTPMT", 1, "PN1", "<ipt:Item><cbc:ItemHarmonizedSystemCode>84713000</cbc:ItemHarmonizedSystemCode><cac:Tariff><cbc:PreferentialCode>PC1</cbc:PreferentialCode></cac:Tariff>" & MarksElement & UnitlessElements("ipt")).
+            Replace("<cac:ImporterParty>", TwoNameParty("ClaimantParty") & "<cac:ImporterParty>"))
         CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
 
         Dim objPermit As New InPaymentPermit("202403050001", "CR1", "U1")
@@ -264,6 +272,7 @@ Public Class PermitResponseTests
         Assert.Equal("PC1", objPermit.InPayment.Items(0).PreferentialCode)
         Assert.Equal("1 1 M1|1 2 M2|", StoredMarks("202403050001"))
         Assert.Equal("3 4", objPermit.InPayment.Items(0).ItemQuantity & " " & objPermit.InPayment.Summary.TotalOuterPackValue)
+        Assert.Equal("EXPORT CO PTE LTD|", StoredParties("CC"))
     End Sub
 
     ''' <summary>

@@ -284,8 +284,8 @@ Public Class ReceiveTests
 
     ''' <summary>
     ''' The archive round trip: an inward payment permit, an approval, an error reply, a fee, a
-    ''' rejection and an outward update permit with two outward transports, an item certificate's
-    ''' line, refund reasons and summary totals without a unit
+    ''' rejection and an outward update permit with two outward transports, an exporter's two name
+    ''' lines, an item certificate's line, refund reasons and summary totals without a unit
     ''' (jobs 1 to 6 of 5 March 2024), both permits' items with a CASC product, received,
     ''' archived by WriteNewTradeNetArchieve one file a job, and the files read back
     ''' by saveArchiveOutboundMessage into an empty database, dates and times kept.
@@ -309,7 +309,8 @@ Public Class ReceiveTests
             response(PermitResponseTests.PermitMessage("out", "OutwardUpdatePermit", "OUTUPT", 6, "PN6", "<out:Transport><cac:OutwardTransport><cbc:DischargePort>P1</cbc:DischargePort></cac:OutwardTransport>" &
             "<cac:OutwardTransport><cbc:DischargePort>P2</cbc:DischargePort></cac:OutwardTransport></out:Transport><out:Item><cac:ItemCertificate><cac:ItemCertificateDescription><cbc:Line>LINE ONE</cbc:Line></cac:ItemCertificateDescription></cac:ItemCertificate>" & PermitResponseTests.CASCProductElement & "</out:Item>" &
             "<out:Summary><cbc:TotalOuterPack>4</cbc:TotalOuterPack><cbc:TotalGrossWeight>2.5</cbc:TotalGrossWeight></out:Summary>").
-            Replace("</cbc:UpdateIndicatorCode>", "</cbc:UpdateIndicatorCode>" & PermitResponseTests.RefundElement)))
+            Replace("</cbc:UpdateIndicatorCode>", "</cbc:UpdateIndicatorCode>" & PermitResponseTests.RefundElement).
+            Replace("<cac:ImporterParty>", PermitResponseTests.TwoNameParty("ExporterParty") & "<cac:ImporterParty>")))
         Dim objReceived As TradeNetMessages = CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
         Assert.Equal(6, objReceived.Count)
         ' An afternoon time, which a 12-hour clock would not keep.
@@ -353,6 +354,7 @@ Public Class ReceiveTests
         Assert.Equal("LINE ONE", objOutward.Outward.Items(0).ItemCertificate.ItemDescriptions(0).Description1)
         Assert.Equal("P1 P2", objOutward.Outward.Transports(0).DischargePort & " " & objOutward.Outward.Transports(1).DischargePort)
         Assert.Equal("4 2.5", objOutward.Outward.Summary.TotalOuterPackValue & " " & objOutward.Outward.Summary.TotalGrossWeightValue)
+        Assert.Equal("EXPORT CO PTE LTD|", PermitResponseTests.StoredParties("EX"))
         Assert.Equal("RC1|WHY ONE|WHY TWO", objOutward.UpdateOutward.Refund.ReasonCode & "|" & objOutward.UpdateOutward.Refund.Reason1 & "|" & objOutward.UpdateOutward.Refund.Reason2)
         Assert.Equal("K1 K2 K3 FOR RESEARCH USE|", PermitResponseTests.StoredCASCAdditionals("202403050006"))
     End Sub
