@@ -412,7 +412,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                                     Select Case xmlBaseTag
                                                                                         Case "cbc:SealID"
                                                                                             '97.Seal Number
-                                                                                            objInNonPaymentPermit.InNonPayment.CargoTransportEquipments(intHCPC).TransportEquipmentSealID() = xmlCargoInfo11.InnerText.Trim
+                                                                                            objInNonPaymentPermit.InNonPayment.CargoTransportEquipments(intHCPC).TransportEquipmentSealID() = xmlCargoInfo12.InnerText.Trim
                                                                                     End Select
                                                                                 End If
                                                                             Next

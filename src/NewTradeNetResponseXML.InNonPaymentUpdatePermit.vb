@@ -430,7 +430,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                                         Select Case xmlBaseTag
                                                                                             Case "cbc:SealID"
                                                                                                 '97.Seal Number
-                                                                                                objInNonPaymentUpdatePermit.InNonPayment.CargoTransportEquipments(intHCPC).TransportEquipmentSealID() = xmlCargoInfo11.InnerText.Trim
+                                                                                                objInNonPaymentUpdatePermit.InNonPayment.CargoTransportEquipments(intHCPC).TransportEquipmentSealID() = xmlCargoInfo12.InnerText.Trim
                                                                                         End Select
                                                                                     End If
                                                                                 Next

@@ -295,7 +295,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                                     Select Case xmlBaseTag
                                                                                         Case "cbc:SealID"
                                                                                             '97.Seal Number
-                                                                                            objInPaymentPermit.InPayment.CargoTransportEquipments(intHCPC).TransportEquipmentSealID() = xmlCargoInfo11.InnerText.Trim
+                                                                                            objInPaymentPermit.InPayment.CargoTransportEquipments(intHCPC).TransportEquipmentSealID() = xmlCargoInfo12.InnerText.Trim
                                                                                     End Select
                                                                                 End If
                                                                             Next

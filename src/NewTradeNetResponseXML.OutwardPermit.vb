@@ -414,7 +414,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                     Dim xmlNodeList6 As System.Xml.XmlNodeList = xmlNode6.ChildNodes
                                                                     Select Case xmlNode6.Name
                                                                         Case "cbc:SealID"
-                                                                            objOutwardPermit.Outward.CargoTransportEquipments.Item(intCargoTransportEquipmentRecCount).TransportEquipmentSealID = xmlNode5.InnerText.Trim
+                                                                            objOutwardPermit.Outward.CargoTransportEquipments.Item(intCargoTransportEquipmentRecCount).TransportEquipmentSealID = xmlNode6.InnerText.Trim
                                                                     End Select
                                                                 Next
 

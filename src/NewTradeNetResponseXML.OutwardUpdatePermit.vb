@@ -573,7 +573,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                     strNodeName = xmlNode4.Name
                                                                     Select Case strNodeName
                                                                         Case "cbc:SealID"
-                                                                            objOutwardUpdatePermit.Outward.CargoTransportEquipments(j_Party).TransportEquipmentSealID = xmlNode3.InnerText.Trim
+                                                                            objOutwardUpdatePermit.Outward.CargoTransportEquipments(j_Party).TransportEquipmentSealID = xmlNode4.InnerText.Trim
                                                                     End Select
                                                                 Next
                                                         End Select

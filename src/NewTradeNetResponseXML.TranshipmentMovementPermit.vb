@@ -343,7 +343,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                         Case "#text"
 
                                                                         Case "cbc:SealID"
-                                                                            objTranshipmentMovementPermit.TranshipmentMovement.CargoTransportEquipments(subItemIndex).TransportEquipmentSealID = node4.InnerText.Trim
+                                                                            objTranshipmentMovementPermit.TranshipmentMovement.CargoTransportEquipments(subItemIndex).TransportEquipmentSealID = node5.InnerText.Trim
                                                                     End Select
                                                                 Next
                                                         End Select

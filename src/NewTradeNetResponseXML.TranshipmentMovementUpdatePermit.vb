@@ -369,7 +369,7 @@ Partial Public Class NewTradeNetResponseXML
                                                                             Case "#text"
 
                                                                             Case "cbc:SealID"
-                                                                                objTranshipmentMovementUpdatePermit.TranshipmentMovement.CargoTransportEquipments(subItemIndex).TransportEquipmentSealID = node4.InnerText.Trim
+                                                                                objTranshipmentMovementUpdatePermit.TranshipmentMovement.CargoTransportEquipments(subItemIndex).TransportEquipmentSealID = node5.InnerText.Trim
                                                                         End Select
                                                                     Next
                                                             End Select

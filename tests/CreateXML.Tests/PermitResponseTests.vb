@@ -47,6 +47,12 @@ Public Class PermitResponseTests
             "<" & strPrefix & ":Summary><cbc:TotalOuterPack>4</cbc:TotalOuterPack></" & strPrefix & ":Summary>"
     End Function
 
+    ''' <summary>A cargo whose one transport equipment has a seal block with seal ID S1 and more.</summary>
+    Friend Shared Function SealedCargo(ByVal strPrefix As String) As String
+        Return "<" & strPrefix & ":Cargo><cac:TransportEquipment><cbc:EquipmentID>E1</cbc:EquipmentID><cac:TransportEquipmentSeal><cbc:SealID>S1</cbc:SealID>" &
+            "<cbc:SealIssuerTypeCode>AA</cbc:SealIssuerTypeCode></cac:TransportEquipmentSeal></cac:TransportEquipment></" & strPrefix & ":Cargo>"
+    End Function
+
     ''' <summary>A party of the element name with two name lines, EXPORT CO and PTE LTD.</summary>
     Friend Shared Function TwoNameParty(ByVal strParty As String) As String
         Return "<cac:" & strParty & "><cac:PartyDetail><cac:PartyName><cbc:Name>EXPORT CO</cbc:Name><cbc:Name>PTE LTD</cbc:Name></cac:PartyName></cac:PartyDetail></cac:" & strParty & ">"
@@ -121,10 +127,11 @@ Public Class PermitResponseTests
     ''' <summary>
     ''' Each permit kind is saved whole by its reader: the declaration under its message type
     ''' with the importer, the permit number, an update permit's update part, and the sent
-    ''' message marked received ("R") and returned, a declarant without a telephone, an exporter's
-    ''' (an ipt claimant's) two name lines, an item's CASC product with its one additional
-    ''' identification and end-use line, each mark of a shipping marks block, and a quantity and
-    ''' a total without a unit. (IPTPMT: DeclarationTests, InPaymentPermitItemRead.)
+    ''' message marked received ("R") and returned, the seal ID of a seal block that holds more, a
+    ''' declarant without a telephone, an exporter's (an ipt claimant's) two name lines, an item's
+    ''' CASC product with its one additional identification and end-use line, each mark of a
+    ''' shipping marks block, and a quantity and a total without a unit. (IPTPMT:
+    ''' DeclarationTests, InPaymentPermitItemRead.)
     ''' </summary>
     <Theory>
     <InlineData("inp", "InNonPaymentPermit", "INPPMT")>
@@ -137,7 +144,7 @@ Public Class PermitResponseTests
     Public Sub PermitResponseSavedWhole(ByVal strPrefix As String, ByVal strElement As String, ByVal strMessageType As String)
         Dim strFolder As String = TestDatabase.Create()
         StoreSent("202403050001", strMessageType)
-        WriteResponses(strFolder, PermitMessage(strPrefix, strElement, strMessageType, 1, "PN1", "<" & strPrefix & ":Item>" & CASCProductElement & MarksElement & UnitlessElements(strPrefix)).
+        WriteResponses(strFolder, PermitMessage(strPrefix, strElement, strMessageType, 1, "PN1", SealedCargo(strPrefix) & "<" & strPrefix & ":Item>" & CASCProductElement & MarksElement & UnitlessElements(strPrefix)).
             Replace("<cac:ImporterParty>", "<cac:DeclarantParty><cac:PersonInformation><cbc:Name>DEE</cbc:Name></cac:PersonInformation></cac:DeclarantParty>" &
             TwoNameParty(If(strPrefix = "ipt", "ClaimantParty", "ExporterParty")) & "<cac:ImporterParty>"))
         Dim objMessages As TradeNetMessages = CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
@@ -152,6 +159,7 @@ Public Class PermitResponseTests
         Assert.Equal("1 1 M1|1 2 M2|", StoredMarks("202403050001"))
         Assert.Equal("DEE|", StoredParties("DT"))
         Assert.Equal("EXPORT CO PTE LTD|", StoredParties(If(strPrefix = "ipt", "CC", "EX")))
+        Assert.Equal("S1", DataAccess.Query("SELECT Transport_Equipment_Seal_ID FROM ttec_ted_cargo_transport_equipment").Rows(0)(0).ToString())
         If strMessageType.EndsWith("UPT") Then
             Dim objUpdate As New Update("202403050001", "CR1", "U1", True)
             Assert.Equal("PRG", objUpdate.UpdateIndicatorCode)
@@ -256,13 +264,14 @@ Public Class PermitResponseTests
     ''' <summary>
     ''' An inward payment permit's item keeps its tariff's preferential code, spelled as the ipt
     ''' messages spell it (InPaymentXML writes it so), each mark of a shipping marks block, a
-    ''' quantity and a total without a unit, and a claimant's two name lines.
+    ''' quantity and a total without a unit, a claimant's two name lines, and the seal ID of a seal
+    ''' block that holds more.
     ''' </summary>
     <Fact>
     Public Sub InPaymentPermitItemRead()
         Dim strFolder As String = TestDatabase.Create()
         StoreSent("202403050001", "IPTPMT")
-        WriteResponses(strFolder, PermitMessage("ipt", "InPaymentPermit", "IPTPMT", 1, "PN1", "<ipt:Item><cbc:ItemHarmonizedSystemCode>84713000</cbc:ItemHarmonizedSystemCode><cac:Tariff><cbc:PreferentialCode>PC1</cbc:PreferentialCode></cac:Tariff>" & MarksElement & UnitlessElements("ipt")).
+        WriteResponses(strFolder, PermitMessage("ipt", "InPaymentPermit", "IPTPMT", 1, "PN1", SealedCargo("ipt") & "<ipt:Item><cbc:ItemHarmonizedSystemCode>84713000</cbc:ItemHarmonizedSystemCode><cac:Tariff><cbc:PreferentialCode>PC1</cbc:PreferentialCode></cac:Tariff>" & MarksElement & UnitlessElements("ipt")).
             Replace("<cac:ImporterParty>", TwoNameParty("ClaimantParty") & "<cac:ImporterParty>"))
         CreateXML.NewTradeNetResponseXML.saveOutboundMessage("U1", strFolder)
 
@@ -273,6 +282,7 @@ Public Class PermitResponseTests
         Assert.Equal("1 1 M1|1 2 M2|", StoredMarks("202403050001"))
         Assert.Equal("3 4", objPermit.InPayment.Items(0).ItemQuantity & " " & objPermit.InPayment.Summary.TotalOuterPackValue)
         Assert.Equal("EXPORT CO PTE LTD|", StoredParties("CC"))
+        Assert.Equal("S1", objPermit.InPayment.CargoTransportEquipments(0).TransportEquipmentSealID)
     End Sub
 
     ''' <summary>
