@@ -35,7 +35,7 @@ Partial Public Class NewTradeNetResponseXML
         ' This counts additional CASC identifications within one CASC product. It is cleared after
         ' each product and after each item, so every product starts its additional sequence at 1.
         Dim intCASCAddNum As Integer = 0
-        ' This counts shipping-marks blocks within one item. It is cleared after each item, so
+        ' This counts shipping marks within one item. It is cleared after each item, so
         ' every item starts its numbering at 1.
         Dim intShipMNum As Integer = 0
         ' This is the index and numbering base for goods descriptions within the current item. It
@@ -1829,9 +1829,9 @@ Partial Public Class NewTradeNetResponseXML
                                                             Next
 
                                                         Case "cac:ShippingMarksInformation"
-                                                            ' At most 31 cac:ShippingMarksInformation blocks are
-                                                            ' kept per item. The counter is cleared after each
-                                                            ' item.
+                                                            ' cac:ShippingMarksInformation blocks are kept while
+                                                            ' the item has fewer than 31 marks. The counter
+                                                            ' counts each mark and is cleared after each item.
                                                             If intShipMNum < 31 Then
                                                                 For Each xmlNd3 As XmlNode In xmlElem3
                                                                     strInfoType = xmlNd3.Name
@@ -1846,13 +1846,12 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intItemNum).ItemMarksAndNumbers(intShipMNum).ItemNumber = intItemNum + 1
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intItemNum).ItemMarksAndNumbers(intShipMNum).SequenceNumber = intShipMNum + 1
                                                                                 objInNonPaymentPermit.InNonPayment.Items(intItemNum).ItemMarksAndNumbers(intShipMNum).MarksAndNumbers = xmlNd3.InnerText.Trim
+                                                                                intShipMNum = intShipMNum + 1
 
                                                                         End Select
 
                                                                     End If
                                                                 Next
-
-                                                                intShipMNum = intShipMNum + 1
 
                                                             End If
 

@@ -1644,13 +1644,12 @@ Partial Public Class NewTradeNetResponseXML
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).ItemMarksAndNumbers(intShipMNum).ItemNumber = intItemNum + 1
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).ItemMarksAndNumbers(intShipMNum).SequenceNumber = intShipMNum + 1
                                                                                 objInNonPaymentUpdatePermit.InNonPayment.Items(intItemNum).ItemMarksAndNumbers(intShipMNum).MarksAndNumbers = xmlNd3.InnerText.Trim
+                                                                                intShipMNum = intShipMNum + 1
 
                                                                         End Select
 
                                                                     End If
                                                                 Next
-
-                                                                intShipMNum = intShipMNum + 1
 
                                                             End If
 

@@ -1615,9 +1615,9 @@ Partial Public Class NewTradeNetResponseXML
                                                                             Next
 
                                                                         Case "cac:ShippingMarksInformation"
-                                                                            ' At most 31 cac:ShippingMarksInformation elements
-                                                                            ' per item are read. The counter advances once per
-                                                                            ' element and is zeroed for each item.
+                                                                            ' cac:ShippingMarksInformation elements are read
+                                                                            ' while the item has fewer than 31 marks. The counter
+                                                                            ' advances once per mark and is zeroed for each item.
                                                                             If numOfMarkNo < 31 Then
                                                                                 For Each xmlNodeInner3 In xmlChildNodes2
                                                                                     xmlNodeName = xmlNodeInner3.Name
@@ -1635,12 +1635,12 @@ Partial Public Class NewTradeNetResponseXML
                                                                                                     objInPaymentPermit.InPayment.Items(numOfItem).ItemMarksAndNumbers(numOfMarkNo).ItemNumber = numOfItem + 1
                                                                                                     objInPaymentPermit.InPayment.Items(numOfItem).ItemMarksAndNumbers(numOfMarkNo).SequenceNumber = numOfMarkNo + 1
                                                                                                     objInPaymentPermit.InPayment.Items(numOfItem).ItemMarksAndNumbers(numOfMarkNo).MarksAndNumbers = xmlNodeInner3.InnerText.Trim()
+                                                                                                    numOfMarkNo = numOfMarkNo + 1
                                                                                             End Select
                                                                                     End Select
 
                                                                                 Next
 
-                                                                                numOfMarkNo = numOfMarkNo + 1
                                                                             End If
 
                                                                         Case "cac:LotIdentification"

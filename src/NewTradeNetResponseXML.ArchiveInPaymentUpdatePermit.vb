@@ -1232,9 +1232,9 @@ Partial Public Class NewTradeNetResponseXML
                                                         End Select
                                                     Next
                                                 Case "cac:ShippingMarksInformation"
-                                                    ' Shipping-mark blocks are capped at 31 per item.
-                                                    ' The counter advances once per
-                                                    ' cac:ShippingMarksInformation block.
+                                                    ' Shipping-mark blocks are read while the item has
+                                                    ' fewer than 31 marks. The counter advances once per
+                                                    ' mark.
                                                     If intShippingMarkCount < 31 Then
                                                         For Each element3 As XmlNode In xmlname3
                                                             objValue = Trim(element3.Name)
@@ -1250,9 +1250,9 @@ Partial Public Class NewTradeNetResponseXML
                                                                     objInPaymentUpdatePermit.InPayment.Items(intItemCount).ItemMarksAndNumbers(intShippingMarkCount).ItemNumber = intItemCount + 1
                                                                     objInPaymentUpdatePermit.InPayment.Items(intItemCount).ItemMarksAndNumbers(intShippingMarkCount).SequenceNumber = intShippingMarkCount + 1
                                                                     objInPaymentUpdatePermit.InPayment.Items(intItemCount).ItemMarksAndNumbers(intShippingMarkCount).MarksAndNumbers = Trim(element3.InnerText)
+                                                                    intShippingMarkCount = intShippingMarkCount + 1
                                                             End Select
                                                         Next
-                                                        intShippingMarkCount = intShippingMarkCount + 1
                                                     End If
                                                 Case "cac:LotIdentification"
                                                     For Each element3 As XmlNode In xmlname3

@@ -1555,9 +1555,9 @@ Partial Public Class NewTradeNetResponseXML
                                                             End Select
                                                         Next
                                                     Case "cac:ShippingMarksInformation"
-                                                        ' intCtr3 counts cac:ShippingMarksInformation
-                                                        ' elements within the current item, so at most 31 of
-                                                        ' them are read, for counter values 0 to 30.
+                                                        ' intCtr3 counts the marks within the current item;
+                                                        ' a cac:ShippingMarksInformation element is read
+                                                        ' while it is below 31.
                                                         If intCtr3 < 31 Then
                                                             Dim objBase As XmlNode
                                                             For Each objBase In xmlBase1
@@ -1570,10 +1570,10 @@ Partial Public Class NewTradeNetResponseXML
                                                                         objOutwardPermit.Outward.Items(intCtr6).ItemMarksAndNumbers(intCtr3).ItemNumber = intCtr6 + 1
                                                                         objOutwardPermit.Outward.Items(intCtr6).ItemMarksAndNumbers(intCtr3).SequenceNumber = intCtr3 + 1
                                                                         objOutwardPermit.Outward.Items(intCtr6).ItemMarksAndNumbers(intCtr3).MarksAndNumbers = objBase.InnerText.Trim
+                                                                        intCtr3 += 1
 
                                                                 End Select
                                                             Next
-                                                            intCtr3 += 1
 
                                                         End If
                                                     Case "cac:LotIdentification"

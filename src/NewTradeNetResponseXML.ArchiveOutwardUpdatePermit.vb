@@ -1490,9 +1490,9 @@ Partial Public Class NewTradeNetResponseXML
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemMarksAndNumbers(intMarksCtr).ItemNumber = intItemCtr + 1
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemMarksAndNumbers(intMarksCtr).SequenceNumber = intMarksCtr + 1
                                                                     objOutwardUpdatePermit.Outward.Items(intItemCtr).ItemMarksAndNumbers(intMarksCtr).MarksAndNumbers = xmlBase6.InnerText.Trim()
+                                                                    intMarksCtr += 1
                                                             End Select
                                                         Next
-                                                        intMarksCtr += 1
                                                     End If
                                                 Case "cac:LotIdentification"
                                                     For Each xmlBase6 In xmlBase6Child
