@@ -896,7 +896,7 @@ Public Class PermitXML
                                 arr(iLineCount) += CardMessage.Substring(i, 1) 'Save word
                             Next
                             iStart += StringWidth - tmpExtra.Length
-                            If iStart + StringWidth > CardMessage.Length Then
+                            If iStart + StringWidth + 1 >= CardMessage.Length Then
                                 bBreak = True
                                 Exit For
                             Else
@@ -913,7 +913,7 @@ Public Class PermitXML
                     arr(iLineCount) += CardMessage.Substring(iStart, iBreak)
                     iLineCount += 1
                     iStart += StringWidth
-                    If iStart + StringWidth > CardMessage.Length Then Exit For
+                    If iStart + StringWidth + 1 >= CardMessage.Length Then Exit For
                 End If
             Next
             arr(iLineCount) = CardMessage.Substring(iStart + 1, CardMessage.Length - (iStart + 1))

@@ -117,4 +117,14 @@ Public Class PermitXMLTests
     Public Sub WrapTextCutsALongWord()
         Assert.Equal(New Object() {"hello abcd", "efghijklmn", "opqrstuvwx", "yz end "}, PermitXML.WrapText("hello abcdefghijklmnopqrstuvwxyz end", 10).ToArray())
     End Sub
+
+    ''' <summary>
+    ''' FormatStringWithBreaks breaks a two-line message after the last space that fits, or at a
+    ''' space right at the width, and keeps the second line whole.
+    ''' </summary>
+    <Fact>
+    Public Sub FormatStringWithBreaksKeepsTheLastLine()
+        Assert.Equal(New Object() {"the quick", "brown fox"}, PermitXML.FormatStringWithBreaks("the quick brown fox", 10).ToArray())
+        Assert.Equal(New Object() {"abcdefghij", "klmnopqrst"}, PermitXML.FormatStringWithBreaks("abcdefghij klmnopqrst", 10).ToArray())
+    End Sub
 End Class
